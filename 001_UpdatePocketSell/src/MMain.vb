@@ -43,7 +43,7 @@ Module MMain
     End Structure
 
     ''' <summary>
-    ''' Splits on the last "\" and then the last ".", e.g. "C:\App\a.b.exe" gives path "C:\App\",
+    ''' Splits on the last "\" (or "/", as Mono writes the paths it lists) and then the last ".", e.g. "C:\App\a.b.exe" gives path "C:\App\",
     ''' name "a.b", extension "exe". With no "\", the path is empty.
     ''' </summary>
     Public Function SmontaPercorso(NomeFile As String) As DatPercorsoFile
@@ -52,7 +52,7 @@ Module MMain
         Dim X As Integer
         X = Len(NomeFile)
         Do While X >= 1
-            If Mid(NomeFile, X, 1) = "\" Then
+            If Mid(NomeFile, X, 1) = "\" Or Mid(NomeFile, X, 1) = "/" Then
                 Exit Do
             End If
             X -= 1
