@@ -386,6 +386,10 @@ Partial Friend Class CDati
 
             If Not Sistema.EseguiSQL(Sql_Command, errore, "136", False) Then Return False
 
+            ' Runs after every successful update, whether the field is new or not, and before the
+            ' open modules are rebuilt, so that CreaCTabellaDB below reads the saved field.
+            CaricaTabelleBase(Sistema, errore)
+
             ' Runs only for a field created in this call, and never for separators or buttons.
             If Not NoAggiornaModuli AndAlso Nuovo And Not IsNothing(MMain.FM) And Campo.TipoCampo <> CDati.TipoCampo.Separatore And Campo.TipoCampo <> CDati.TipoCampo.Pulsante Then
                 'se il campo è nuovo faccio visualizzare la colonna anche nei moduli almeno lo vedo
@@ -408,9 +412,6 @@ Partial Friend Class CDati
                     End If
                 Next
             End If
-
-            ' Runs after every successful update, whether the field is new or not.
-            CaricaTabelleBase(Sistema, errore)
 
         Catch ex As Exception
             errore.CodiceErrore = "E045"

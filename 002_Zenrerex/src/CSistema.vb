@@ -457,6 +457,8 @@ Class CSistema
             If CaricaListe(errore) = False Then
                 Return False
             End If
+            ' The $ constants of expressions and prints (so_constant).
+            MMain.DB.Costanti = MMain.DB.ElencoCostanti(Me)
             If CaricaConfermeRipartitori(errore) = False Then
                 Return False
             End If
