@@ -122,7 +122,7 @@ Friend Class CBoxData
     Private Sub SimpleButton4_Click(sender As Object, e As EventArgs) Handles SimpleButton4.Click
         'Aggiorno il controllo padre del box data, in questo caso il calendario.
         If Not IsNothing(_ControlloPadre) Then
-            _ControlloPadre.Text = CalendarControl1.EditValue
+            _ControlloPadre(False) = CalendarControl1.EditValue
         End If
         'Aggiorno a video.
         If Not IsNothing(RigaAttuale) Then
@@ -146,7 +146,7 @@ Friend Class CBoxData
     Private Sub SimpleButton1_Click(sender As Object, e As EventArgs) Handles SimpleButton1.Click
         'Aggiorno il controllo padre del box data, in questo caso il calendario.
         If Not IsNothing(_ControlloPadre) Then
-            _ControlloPadre.Text = ""
+            _ControlloPadre(False) = DBNull.Value
         End If
         'Aggiorno a video.
         If Not IsNothing(RigaAttuale) Then
@@ -166,7 +166,7 @@ Friend Class CBoxData
     Private Sub CalendarControl1_DoubleClick(sender As Object, e As EventArgs) Handles CalendarControl1.DoubleClick
         'Aggiorno il controllo padre del box data, in questo caso il calendario.
         If Not IsNothing(_ControlloPadre) Then
-            _ControlloPadre.Text = CalendarControl1.EditValue
+            _ControlloPadre(False) = CalendarControl1.EditValue
         End If
         'Aggiorno a video.
         If Not IsNothing(RigaAttuale) Then

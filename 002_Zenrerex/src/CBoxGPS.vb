@@ -173,7 +173,7 @@ Friend Class CBoxGPS
                 If IsNothing(dr) Then
                     Exit Sub
                 End If
-                Dim campo As CDati.CCampo
+                Dim campo As CDati.CCampoControllo
                 ' The record field and the grid row are independent targets, so both are filled
                 ' when both parents are set.
                 If Not IsNothing(_ControlloPadre) Then

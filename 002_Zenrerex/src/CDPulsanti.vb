@@ -32,7 +32,7 @@ Partial Class CDPulsanti
                 Dim lP As Single = 0.0F
                 ' L codes 1 to 4 mean full, half, quarter and eighth of the usable width, and any
                 ' other value leaves the width at 0. ImpostaParametri maps the same codes.
-                Select Case DirectCast(pn.Tag(0), JObject)("L")
+                Select Case CInt(DirectCast(pn.Tag(0), JObject)("L"))
                     Case 1 : lP = LX
                     Case 2 : lP = LX / 2.0F
                     Case 3 : lP = LX / 4.0F

@@ -223,7 +223,7 @@ Friend Class CDashBoard
     ''' otherwise the USERS map in the module parameters is used, and an entry is created for a user
     ''' who has none.
     ''' </summary>
-    Public Property VoceMenu() As FMain.CVoceMenu
+    Public Property VoceMenu() As FMain.CVoceMenu Implements IPagina.VoceMenu
         Get
             Return _VoceMenu
         End Get

@@ -11,7 +11,7 @@ Partial Friend Class CDati
     ''' database is new, a core table or column had to be added, the stored version differs from
     ''' the running build, or ForzaControllo is set.
     ''' </summary>
-    Public Function CreaDataBaseBase(ByRef Sistema As CSistema, NomeUtente As String, PasswordUtente As String, PasswordInChiaro As Boolean, ByRef errore As CQuaraRix.CErrore, Optional ForzaControllo As Boolean = False) As Boolean
+    Public Function CreaDataBaseBase(ByRef Sistema As CSistema, NomeUtente As String, PasswordUtente As String, PasswordInChiaro As Boolean, ByRef errore As CPocketSell.CErrore, Optional ForzaControllo As Boolean = False) As Boolean
         errore.Reset()
 
         ' An empty system name is rejected before any file or connection is touched. Otherwise

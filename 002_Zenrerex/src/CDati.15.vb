@@ -563,7 +563,7 @@ Partial Friend Class CDati
                         For Each colonnaConf As Newtonsoft.Json.Linq.JObject In ListaColonneOrdinamento
                             If colonnaConf("NC").ToString = Campoapp.NomeCampo Then
                                 Campoapp.IndiceColonna = colonnaConf("IN")
-                                Campoapp.VisualizzaColonna = NT.CONVBO(colonnaConf("VS"))
+                                Campoapp.VisualizzaColonna = NT.CONVBO(CInt(colonnaConf("VS")))
                                 Campoapp.LarghezzaColonna = colonnaConf("WD")
                                 If colonnaConf.TryGetValue("SO", Nothing) Then
                                     Campoapp.Ordinamento = CType(CInt(colonnaConf("SO")), OrdineColonna)

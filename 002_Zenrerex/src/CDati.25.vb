@@ -82,7 +82,7 @@ Partial Friend Class CDati
                         campo.ValoreCampoOLD = campo.ValoreCampo
 
                         If Not IsNothing(campo.Controllo) Then
-                            campo.Controllo.ValoreCampo = campo.ValoreCampo
+                            campo.Controllo(True) = campo.ValoreCampo
                             If campo.ValoreCampo <> "" Then
                                 ' The value must be JSON holding a "gguidfile" key; otherwise this
                                 ' throws.
@@ -129,7 +129,7 @@ Partial Friend Class CDati
                             campo.ValoreCampo = ControllaNull(campo.TipoCampo, dtx.Rows(0).Item(campo.NomeCampo))
                             campo.ValoreCampoOLD = campo.ValoreCampo
                             If Not IsNothing(campo.Controllo) Then
-                                campo.Controllo.ValoreCampo = campo.ValoreCampo
+                                campo.Controllo(True) = campo.ValoreCampo
                                 Dim Cfile As CFile = campo.Controllo
                                 If Not IsDBNull(dtx.Rows(0).Item("file_" & campo.NomeCampo)) Then
                                     Cfile.TextEdit1.Text = dtx.Rows(0).Item("file_" & campo.NomeCampo)
@@ -143,7 +143,7 @@ Partial Friend Class CDati
                             If campo.TipoCampo = CDati.TipoCampo.PosizioneGeografica Then
                                 campo.ValoreCampo = ControllaNull(campo.TipoCampo, dtx.Rows(0).Item(campo.NomeCampo))
                                 campo.ValoreCampoOLD = campo.ValoreCampo
-                                If Not IsNothing(campo.Controllo) Then campo.Controllo.ValoreCampo = campo.ValoreCampo
+                                If Not IsNothing(campo.Controllo) Then campo.Controllo(True) = campo.ValoreCampo
                                 ' A geographic position needs "dat_", "lat_" and "lng_" companion
                                 ' fields and columns.
                                 Dettaglio.ElencoCampi("dat_" & campo.NomeCampo).ValoreCampo = ControllaNull(CDati.TipoCampo.Testo, dtx.Rows(0).Item("dat_" & campo.NomeCampo))
@@ -157,7 +157,7 @@ Partial Friend Class CDati
                                     campo.ValoreCampo = ControllaNull(campo.TipoCampo, dtx.Rows(0).Item(campo.NomeCampo))
                                     campo.ValoreCampoOLD = campo.ValoreCampo
                                     If Not IsNothing(campo.Controllo) Then
-                                        campo.Controllo.ValoreCampo = campo.ValoreCampo
+                                        campo.Controllo(True) = campo.ValoreCampo
                                         ' The control is filled only when the "dat_" column is not
                                         ' null, but the text shown comes from the main column.
                                         If Not IsDBNull(dtx.Rows(0).Item("dat_" & campo.NomeCampo)) Then
@@ -178,7 +178,7 @@ Partial Friend Class CDati
                                     campo.ValoreCampo = ControllaNull(campo.TipoCampo, dtx.Rows(0).Item(campo.NomeCampo))
                                     campo.ValoreCampoOLD = campo.ValoreCampo
                                     If Not IsNothing(campo.Controllo) Then
-                                        campo.Controllo.ValoreCampo = campo.ValoreCampo
+                                        campo.Controllo(True) = campo.ValoreCampo
 
 
                                     End If

@@ -11,14 +11,6 @@ Partial Class CDati
 
     Partial Class CCampo
 
-        Public TipoCampo As TipoCampo = TipoCampo.Nessuno
-
-        Public Parametri As New Dictionary(Of String, Object)
-        Public Espressione As New Dictionary(Of String, Object)
-
-
-        Public Stile As New Dictionary(Of String, Object)
-
 
         Public Enum TipLarghezza
             Nessuna = 0
@@ -50,7 +42,6 @@ Partial Class CDati
         End Sub
 
 
-        Public Ordinamento As OrdineColonna = OrdineColonna.Nessuno
 
     End Class
 

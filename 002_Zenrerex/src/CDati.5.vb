@@ -61,13 +61,13 @@ Partial Class CDati
                 cl.ColumnName = "CC"
                 cl.DataType = System.Type.GetType("System.Int32")
                 tb.Columns.Add(cl)
-                Dim gCol As GridColumn = AggiungiColonnaGriglia(NT.Sistema, F.CTabella1.VistaGriglia, F.CTabella1, New CCampo("gruppo", NT.TR("GROUP"), TipoCampo.Testo), False, errore, False)
+                Dim gCol As GridColumn = AggiungiColonnaGriglia(NT.Sistema, F.CTabella1.VistaGriglia, F.CTabella1, New CCampo(TipoCampo.Testo, "gruppo", NT.TR("GROUP"), 0), False, errore, False)
                 gCol.OptionsColumn.FixedWidth = True
                 gCol.Width = 150
                 If IsNothing(gCol) Then
                     Return False
                 End If
-                If IsNothing(AggiungiColonnaGriglia(NT.Sistema, F.CTabella1.VistaGriglia, F.CTabella1, New CCampo("descrizione", NT.TR("DESCRIPTION"), TipoCampo.Testo), False, errore, False)) Then Return False
+                If IsNothing(AggiungiColonnaGriglia(NT.Sistema, F.CTabella1.VistaGriglia, F.CTabella1, New CCampo(TipoCampo.Testo, "descrizione", NT.TR("DESCRIPTION"), 0), False, errore, False)) Then Return False
 
                 Dim R As DataRow
 
@@ -160,14 +160,14 @@ Partial Class CDati
                 myCol.ColumnName = "CC"
                 myCol.DataType = System.Type.GetType("System.Int32")
                 tb.Columns.Add(myCol)
-                Dim gCol As GridColumn = AggiungiColonnaGriglia(NT.Sistema, F.CTabella1.VistaGriglia, F.CTabella1, New CCampo("gruppo", NT.TR("GROUP"), TipoCampo.Testo), False, errore, False)
+                Dim gCol As GridColumn = AggiungiColonnaGriglia(NT.Sistema, F.CTabella1.VistaGriglia, F.CTabella1, New CCampo(TipoCampo.Testo, "gruppo", NT.TR("GROUP"), 0), False, errore, False)
 
                 gCol.OptionsColumn.FixedWidth = True
                 gCol.Width = 150
                 If IsNothing(gCol) Then
                     Return False
                 End If
-                If IsNothing(AggiungiColonnaGriglia(NT.Sistema, F.CTabella1.VistaGriglia, F.CTabella1, New CCampo("descrizione", NT.TR("DESCRIPTION"), TipoCampo.Testo), False, errore, False)) Then Return False
+                If IsNothing(AggiungiColonnaGriglia(NT.Sistema, F.CTabella1.VistaGriglia, F.CTabella1, New CCampo(TipoCampo.Testo, "descrizione", NT.TR("DESCRIPTION"), 0), False, errore, False)) Then Return False
                 ' Each non-empty group is preceded by a header row with CC = 5 and an empty
                 ' description.
                 If LTable.Count > 0 Then
@@ -330,7 +330,7 @@ Partial Class CDati
             ' field "foto" also drops thumb_foto, and a PosizioneGeografica field drops dat_, lat_
             ' and lng_ columns. The first case lists the types without a companion column.
             Select Case TCampo
-                Case TipoCampo.Testo, TipoCampo.Etichetta, TipoCampo.Numero, TipoCampo.Data, TipoCampo.DataOra, TipoCampo.Si_No, TipoCampo.Memo, TipoCampo.RichEditor, TipoCampo.Valuta, TipoCampo.Percentuale, TipoCampo.Distanza, TipoCampo.Automatico, TipoCampo.SelezioneMappa, TipoCampo.Sezione
+                Case TipoCampo.Testo, TipoCampo.Nota, TipoCampo.NumeroIntero, TipoCampo.NumeroVirgola, TipoCampo.Data, TipoCampo.Check, TipoCampo.Valuta, TipoCampo.Percentuale, TipoCampo.ContatoreGlobale, TipoCampo.Separatore
                 Case TipoCampo.Immagine, TipoCampo.Firma
                     If Not Sistema.EseguiSQL("ALTER TABLE " & NomeTabella & " DROP COLUMN thumb_" & NomeCampo, errore, "30", False) Then Return False
                 Case TipoCampo.File

@@ -308,15 +308,15 @@ Partial Friend Class CDati
         Try
             ' Scripts are keyed as table name, "-", event. One compiled script per key, but a list
             ' of Lua scripts.
-            If Sistema.IndiceScript.ContainsKey(NomeTabella & "-" & CScript.Evento.BeforeMoveToStorage) Then
-                Dim sc As IScript = Sistema.IndiceScript(NomeTabella & "-" & CScript.Evento.BeforeMoveToStorage)
+            If Sistema.IndiceScript.ContainsKey(NomeTabella & "-" & CEditorScript.TipoScript.PreArchiviazioneRiga) Then
+                Dim sc As IScript = Sistema.IndiceScript(NomeTabella & "-" & CEditorScript.TipoScript.PreArchiviazioneRiga)
                 If sc.Execute(MMain.FM, MMain.NT, MMain.DB, NomeTabella, GGUIDRiferimento, errore) = False Then
                     Return False
                 End If
             End If
 
-            If Sistema.IndiceScriptLUA.ContainsKey(NomeTabella & "-" & CScript.Evento.BeforeMoveToStorage) Then
-                For Each sc As CLUA.CScriptLUA In Sistema.IndiceScriptLUA(NomeTabella & "-" & CScript.Evento.BeforeMoveToStorage)
+            If Sistema.IndiceScriptLUA.ContainsKey(NomeTabella & "-" & CEditorScript.TipoScript.PreArchiviazioneRiga) Then
+                For Each sc As CLUA.CScriptLUA In Sistema.IndiceScriptLUA(NomeTabella & "-" & CEditorScript.TipoScript.PreArchiviazioneRiga)
                     ' Each Lua script gets gguidrow, tablename and arc as globals before it runs.
                     sc.Script.Globals.Item("gguidrow") = GGUIDRiferimento
                     sc.Script.Globals.Item("tablename") = NomeTabella
@@ -369,15 +369,15 @@ Partial Friend Class CDati
             End If
 
 
-            If Sistema.IndiceScript.ContainsKey(NomeTabella & "-" & CScript.Evento.AfterMoveToStorage) Then
-                Dim sc As IScript = Sistema.IndiceScript(NomeTabella & "-" & CScript.Evento.AfterMoveToStorage)
+            If Sistema.IndiceScript.ContainsKey(NomeTabella & "-" & CEditorScript.TipoScript.PostArchiviazioneRiga) Then
+                Dim sc As IScript = Sistema.IndiceScript(NomeTabella & "-" & CEditorScript.TipoScript.PostArchiviazioneRiga)
                 If sc.Execute(MMain.FM, MMain.NT, MMain.DB, NomeTabella, GGUIDRiferimento, errore) = False Then
                     Return False
                 End If
             End If
 
-            If Sistema.IndiceScriptLUA.ContainsKey(NomeTabella & "-" & CScript.Evento.AfterMoveToStorage) Then
-                For Each sc As CLUA.CScriptLUA In Sistema.IndiceScriptLUA(NomeTabella & "-" & CScript.Evento.AfterMoveToStorage)
+            If Sistema.IndiceScriptLUA.ContainsKey(NomeTabella & "-" & CEditorScript.TipoScript.PostArchiviazioneRiga) Then
+                For Each sc As CLUA.CScriptLUA In Sistema.IndiceScriptLUA(NomeTabella & "-" & CEditorScript.TipoScript.PostArchiviazioneRiga)
                     sc.Script.Globals.Item("gguidrow") = GGUIDRiferimento
                     sc.Script.Globals.Item("tablename") = NomeTabella
                     sc.Script.Globals.Item("arc") = NumeroArchivio

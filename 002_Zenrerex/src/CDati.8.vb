@@ -15,14 +15,14 @@ Partial Friend Class CDati
         errore.Reset()
         Try
             ' _____ SCRIPT LUA IA FL30
-            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL30) Then
-                If MMain.NT.Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL30).Execute(MMain.FM, MMain.NT, MMain.DB, Me, errore) = False Then
+            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PreArchiviazioneScheda) Then
+                If MMain.NT.Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PreArchiviazioneScheda).Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, errore) = False Then
                     Return False
                 End If
             End If
             ' _____ SCRIPT LUA LA IA FL30
-            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL30) Then
-                For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL30)
+            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PreArchiviazioneScheda) Then
+                For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PreArchiviazioneScheda)
                     ' Each Lua script's "dataview" global is pointed at this Dettaglio before it
                     ' runs, so the script sees the record being processed.
                     CType(s.Script.Globals.Item("dataview"), CLUA.DataView).Dettaglio = Dettaglio
@@ -49,14 +49,14 @@ Partial Friend Class CDati
 
 
             ' _____ SCRIPT LUA IA FL31
-            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL31) Then
-                If Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL31).Execute(MMain.FM, MMain.NT, MMain.DB, Me, errore) = False Then
+            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PostArchiviazioneScheda) Then
+                If Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PostArchiviazioneScheda).Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, errore) = False Then
                     Return False
                 End If
             End If
             ' _____ SCRIPT LUA LA IA FL31
-            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL31) Then
-                For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL31)
+            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PostArchiviazioneScheda) Then
+                For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PostArchiviazioneScheda)
                     CType(s.Script.Globals.Item("dataview"), CLUA.DataView).Dettaglio = Dettaglio
                     If MMain.LUA.Esegui(s, errore, False) = False Then
                         Return False
@@ -176,14 +176,14 @@ Partial Friend Class CDati
         errore.Reset()
         Try
             ' _____ SCRIPT LUA IA FL5
-            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL5) Then
-                If Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL5).Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, errore) = False Then
+            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PreCestinoScheda) Then
+                If Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PreCestinoScheda).Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, errore) = False Then
                     Return False
                 End If
             End If
             ' _____ SCRIPT LUA LA IA FL5
-            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL5) Then
-                For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL5)
+            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PreCestinoScheda) Then
+                For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PreCestinoScheda)
                     CType(s.Script.Globals.Item("dataview"), CLUA.DataView).Dettaglio = Dettaglio
                     If MMain.LUA.Esegui(s, errore, False) = False Then
                         Return False
@@ -246,14 +246,14 @@ Partial Friend Class CDati
             Next
 
             ' _____ SCRIPT LUA AL FL6
-            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL6) Then
-                If Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL6).Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, errore) = False Then
+            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PostCestinoScheda) Then
+                If Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PostCestinoScheda).Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, errore) = False Then
                     Return False
                 End If
             End If
             ' _____ SCRIPT LUA LA IA FL6
-            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL6) Then
-                For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CPocketSell.CSistema.IA.FL6)
+            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PostCestinoScheda) Then
+                For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.PostCestinoScheda)
                     CType(s.Script.Globals.Item("dataview"), CLUA.DataView).Dettaglio = Dettaglio
                     If MMain.LUA.Esegui(s, errore, False) = False Then
                         Return False

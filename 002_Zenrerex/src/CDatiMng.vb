@@ -72,7 +72,7 @@ Partial Friend Class CDati
 
                             Dettaglio.ElencoCampi(nomecounter).ValoreCampo = ValoreNuovoContatore(Sistema, gguidcounter, valore)
 
-                            If Not IsNothing(Dettaglio.ElencoCampi(nomecounter).Controllo) Then Dettaglio.ElencoCampi(nomecounter).Controllo.Value = Dettaglio.ElencoCampi(nomecounter).ValoreCampo
+                            If Not IsNothing(Dettaglio.ElencoCampi(nomecounter).Controllo) Then Dettaglio.ElencoCampi(nomecounter).Controllo(True) = Dettaglio.ElencoCampi(nomecounter).ValoreCampo
 
                             NT.CambioValoreCampoDettaglio(Dettaglio, Dettaglio.ElencoCampi(nomecounter))
 
@@ -80,16 +80,16 @@ Partial Friend Class CDati
                             ElencoCounters.Add(New Object() {gguidcounter, valore})
 
                             'Eseguo lo script C#
-                            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.TipoScript.OnChangedField) Then
-                                Dim script As IScript = Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CPocketSell.TipoScript.OnChangedField)
+                            If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.AcquisizioneContatoreScheda) Then
+                                Dim script As IScript = Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.AcquisizioneContatoreScheda)
                                 If script.Execute(FM, NT, DB, Dettaglio, errore) = False Then
                                     FM.VisualizzaErrore(errore.MessaggioErrore)
                                 End If
                             End If
 
                             'Eseguo lo script LUA
-                            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.TipoScript.OnChangedField) Then
-                                For Each cs As CLUA.CScriptLUA In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CPocketSell.TipoScript.OnChangedField)
+                            If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.AcquisizioneContatoreScheda) Then
+                                For Each cs As CLUA.CScriptLUA In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.AcquisizioneContatoreScheda)
                                     DirectCast(cs.Script.Globals("dataview"), CLUA.DataView).Dettaglio = Dettaglio
                                     If LUA.Esegui(cs, errore, True) = False Then
                                         Return False
@@ -147,7 +147,7 @@ Partial Friend Class CDati
 
 
                                 DirectCast(Elemento("campo"), CCampoControllo).ValoreCampo = valorecounter("valore").ToString
-                                If Not IsNothing(DirectCast(Elemento("campo"), CCampoControllo).Controllo) Then DirectCast(Elemento("campo"), CCampoControllo).Controllo.Value = DirectCast(Elemento("campo"), CCampoControllo).ValoreCampo
+                                If Not IsNothing(DirectCast(Elemento("campo"), CCampoControllo).Controllo) Then DirectCast(Elemento("campo"), CCampoControllo).Controllo(True) = DirectCast(Elemento("campo"), CCampoControllo).ValoreCampo
 
                                 NT.CambioValoreCampoDettaglio(Dettaglio, DirectCast(Elemento("campo"), CCampoControllo))
 
@@ -172,7 +172,7 @@ Partial Friend Class CDati
                                     If diversita Then
 
                                         DirectCast(Elemento("campodata"), CCampoControllo).ValoreCampo = NT.NumToTid(valorecounter("data"))
-                                        If Not IsNothing(DirectCast(Elemento("campodata"), CCampoControllo).Controllo) Then DirectCast(Elemento("campodata"), CCampoControllo).Controllo.Value = DirectCast(Elemento("campodata"), CCampoControllo).ValoreCampo
+                                        If Not IsNothing(DirectCast(Elemento("campodata"), CCampoControllo).Controllo) Then DirectCast(Elemento("campodata"), CCampoControllo).Controllo(True) = DirectCast(Elemento("campodata"), CCampoControllo).ValoreCampo
 
                                         NT.CambioValoreCampoDettaglio(Dettaglio, DirectCast(Elemento("campodata"), CCampoControllo))
 
@@ -189,7 +189,7 @@ Partial Friend Class CDati
                                             If NT.CBOX(messaggiodata, FMessaggio.TipoPulsanti.SINO, FMessaggio.TipoIcona.Domanda) = FMessaggio.TipoMessaggio.Si Then
 
                                                 DirectCast(Elemento("campodata"), CCampoControllo).ValoreCampo = NT.NumToTid(valorecounter("data"))
-                                                If Not IsNothing(DirectCast(Elemento("campodata"), CCampoControllo).Controllo) Then DirectCast(Elemento("campodata"), CCampoControllo).Controllo.Value = DirectCast(Elemento("campodata"), CCampoControllo).ValoreCampo
+                                                If Not IsNothing(DirectCast(Elemento("campodata"), CCampoControllo).Controllo) Then DirectCast(Elemento("campodata"), CCampoControllo).Controllo(True) = DirectCast(Elemento("campodata"), CCampoControllo).ValoreCampo
 
                                                 NT.CambioValoreCampoDettaglio(Dettaglio, DirectCast(Elemento("campodata"), CCampoControllo))
 
@@ -202,8 +202,8 @@ Partial Friend Class CDati
                                 End If
 
                                 'Eseguo lo script C#
-                                If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CPocketSell.TipoScript.OnChangedField) Then
-                                    Dim script As IScript = Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CPocketSell.TipoScript.OnChangedField)
+                                If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.AcquisizioneContatoreScheda) Then
+                                    Dim script As IScript = Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.AcquisizioneContatoreScheda)
                                     If script.Execute(FM, NT, DB, Dettaglio, errore) = False Then
                                         If Not IsNothing(FM) Then FM.VisualizzaErrore(errore.MessaggioErrore)
                                     End If

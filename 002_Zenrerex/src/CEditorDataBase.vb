@@ -51,7 +51,7 @@ Friend Class CEditorDataBase
     ''' Carica l'elenco dei database su griglia.
     ''' </summary>
 #Enable Warning BC42301 ' Il commento XML non è valido. Elemento '<param>' previsto.
-    Public Function CaricaDataBase(ByRef errore As CQuaraRix.CErrore) As Boolean
+    Public Function CaricaDataBase(ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
             'Carica le colonne se non caricate
@@ -346,7 +346,7 @@ Friend Class CEditorDataBase
         End Select
     End Sub
 
-    Public Function PreparaModello(ByRef errore As CQuaraRix.CErrore) As Boolean
+    Public Function PreparaModello(ByRef errore As CPocketSell.CErrore) As Boolean
         errore.MessaggioErrore = ""
         Try
             '************************************************************
@@ -830,7 +830,7 @@ Friend Class CEditorDataBase
                 Dim result As DialogResult = OpenFileDialog1.ShowDialog
                 If OpenFileDialog1.FileName = "" Or Not result = DialogResult.OK Then Exit Sub
                 Dim percorso As String = OpenFileDialog1.FileName
-                Dim f As CQuaraRix.DatPercorsoFile = NT.SmontaPercorso(percorso)
+                Dim f As CPocketSell.DatPercorsoFile = NT.SmontaPercorso(percorso)
                 Dim pstruttura As New Dictionary(Of String, Object)
                 If LCase(f.EstensioneFile) = "txt" Then
                     pstruttura = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(File.ReadAllText(percorso))

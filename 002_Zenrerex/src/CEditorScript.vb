@@ -58,7 +58,7 @@ Partial Friend Class CEditorScript
         PulsanteProgramma = 45
     End Enum
 
-    Public ReadOnly Property MODATT As Boolean
+    Public ReadOnly Property MODATT As Boolean Implements IOpzioni.MODATT
         Get
             For Each Riga As DataRow In CTabella1.TabellaDati.Rows
                 If Riga.RowState <> DataRowState.Deleted Then
@@ -779,7 +779,7 @@ Partial Friend Class CEditorScript
         Return True
     End Function
 
-    Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean
+    Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean Implements IOpzioni.Salva
         errore.Reset()
         Try
             CTabella1.VistaGriglia.CloseEditor()

@@ -500,7 +500,7 @@ Friend Class CEditorUtenti
         Return True
     End Function
 
-    Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean
+    Public Function Salva(ByRef errore As CPocketSell.CErrore) As Boolean Implements IOpzioni.Salva
 
         errore.Reset()
 

@@ -57,7 +57,7 @@ Friend Class CEspressioni
                 End If
                 'Script virtuale triggerizzato (25 - trv)
                 If MMain.NT.Sistema.IndiceScript.ContainsKey(Tabella.NomeTabella & "-" & 25) Then
-                    If CObj(MMain.NT.Sistema.IndiceScript(Tabella.NomeTabella & "-" & 25)).Execute(MMain.FM, MMain.NT, MMain.DB, Me, Riga, Tabella.ElencoCampi(chiave), errore) = False Then
+                    If CObj(MMain.NT.Sistema.IndiceScript(Tabella.NomeTabella & "-" & 25)).Execute(MMain.FM, MMain.NT, MMain.DB, Tabella, Riga, Tabella.ElencoCampi(chiave), errore) = False Then
                         MMain.FM.VisualizzaErrore(errore.MessaggioErrore)
                     End If
                 End If
@@ -360,7 +360,7 @@ Friend Class CEspressioni
                                         If Not CampiCalcolati.Contains(abbField) Then
                                             Dettaglio.ElencoCampi(abbField).ValoreCampo = tabDest
                                             If Not IsNothing(Dettaglio.ElencoCampi(abbField).Controllo) Then
-                                                Dettaglio.ElencoCampi(abbField).Controllo.SetValore(tabDest)
+                                                Dettaglio.ElencoCampi(abbField).Controllo(False) = tabDest
                                             End If
 
                                             Dettaglio.CambioValoreCampo(Dettaglio.ElencoCampi(abbField))
@@ -376,7 +376,7 @@ Friend Class CEspressioni
                                 If Not CampiCalcolati.Contains(abbField) Then
                                     Dettaglio.ElencoCampi(abbField).ValoreCampo = MMain.DB.ValoreDefaultCampo(Dettaglio.ElencoCampi(abbField).TipoCampo)
                                     If Not IsNothing(Dettaglio.ElencoCampi(abbField).Controllo) Then
-                                        Dettaglio.ElencoCampi(abbField).Controllo.SetValore(Dettaglio.ElencoCampi(abbField).ValoreCampo)
+                                        Dettaglio.ElencoCampi(abbField).Controllo(False) = Dettaglio.ElencoCampi(abbField).ValoreCampo
                                     End If
                                     Dettaglio.CambioValoreCampo(Dettaglio.ElencoCampi(abbField))
                                 End If
@@ -388,7 +388,7 @@ Friend Class CEspressioni
                             If Not CampiCalcolati.Contains(abbField) Then
                                 Dettaglio.ElencoCampi(MMain.NT.NPAR(abbinamento.Item("TO").ToString)).ValoreCampo = MMain.DB.ValoreDefaultCampo(Dettaglio.ElencoCampi(abbField).TipoCampo)
                                 If Not IsNothing(Dettaglio.ElencoCampi(abbField).Controllo) Then
-                                    Dettaglio.ElencoCampi(abbField).Controllo.SetValore(Dettaglio.ElencoCampi(abbField).ValoreCampo)
+                                    Dettaglio.ElencoCampi(abbField).Controllo(False) = Dettaglio.ElencoCampi(abbField).ValoreCampo
                                 End If
                                 Dettaglio.CambioValoreCampo(Dettaglio.ElencoCampi(abbField))
                             End If
@@ -408,7 +408,7 @@ Friend Class CEspressioni
                             tipoabb1 = MMain.DB.CreaAbbinamenti(MMain.NT.Sistema, Dettaglio, destField)
                             Dettaglio.ElencoCampi(abbField).ValoreCampo = tipoabb1
                             If Not IsNothing(Dettaglio.ElencoCampi(abbField).Controllo) Then
-                                Dettaglio.ElencoCampi(abbField).Controllo.SetValore(Dettaglio.ElencoCampi(abbField).ValoreCampo)
+                                Dettaglio.ElencoCampi(abbField).Controllo(False) = Dettaglio.ElencoCampi(abbField).ValoreCampo
                             End If
                             Dettaglio.CambioValoreCampo(Dettaglio.ElencoCampi(abbField))
                             CampiCalcolati.Add(abbField)
@@ -423,7 +423,7 @@ Friend Class CEspressioni
                     If Not CampiCalcolati.Contains(abbField) Then
                         Dettaglio.ElencoCampi(MMain.NT.NPAR(abbinamento.Item("TO").ToString)).ValoreCampo = MMain.DB.ValoreDefaultCampo(Dettaglio.ElencoCampi(abbField).TipoCampo)
                         If Not IsNothing(Dettaglio.ElencoCampi(abbField).Controllo) Then
-                            Dettaglio.ElencoCampi(abbField).Controllo.SetValore(Dettaglio.ElencoCampi(abbField).ValoreCampo)
+                            Dettaglio.ElencoCampi(abbField).Controllo(False) = Dettaglio.ElencoCampi(abbField).ValoreCampo
                         End If
                     End If
 
@@ -473,7 +473,7 @@ Friend Class CEspressioni
                             risultato = Val(Replace(risultato, ",", "."))
                         End If
                         Dettaglio.ElencoCampi(chiave).ValoreCampo = risultato
-                        Dettaglio.ElencoCampi(chiave).Controllo.SetValore(risultato, True)
+                        Dettaglio.ElencoCampi(chiave).Controllo(True) = risultato
                     End If
                     Dettaglio.CambioValoreCampo(Dettaglio.ElencoCampi(chiave))
                 End If

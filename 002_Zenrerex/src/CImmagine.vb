@@ -13,7 +13,7 @@ Class CImmagine
 
     'Tab Campo di appartenenza
     Private _PaginaTab As DevExpress.XtraTab.XtraTabPage = Nothing
-    Public Property PaginaTab() As DevExpress.XtraTab.XtraTabPage
+    Public Property PaginaTab() As DevExpress.XtraTab.XtraTabPage Implements IControlloCampo.PaginaTab
         Get
             Return _PaginaTab
         End Get

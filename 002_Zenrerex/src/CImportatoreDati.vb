@@ -186,7 +186,7 @@ Friend Class CImportatoreDati
 
         Dim FS As New FSceltaSuTabella
         FS.Text = MMain.NT.TR("SELECTTABLE")
-        If IsNothing(MMain.DB.AggiungiColonnaGriglia(MMain.NT.Sistema, FS.CTabella1.VistaGriglia, FS.CTabella1, New CDati.CCampo("tablename", MMain.NT.TR("TABLE"), CDati.TipoCampo.Testo), True, MMain.Errore, False)) Then
+        If IsNothing(MMain.DB.AggiungiColonnaGriglia(MMain.NT.Sistema, FS.CTabella1.VistaGriglia, FS.CTabella1, New CDati.CCampo(CDati.TipoCampo.Testo, "tablename", MMain.NT.TR("TABLE"), 0), True, MMain.Errore, False)) Then
             MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
             Exit Sub
         End If
@@ -646,7 +646,7 @@ Friend Class CImportatoreDati
         'Apertura template
         Dim FS As New FSceltaSuTabella
         FS.Text = MMain.NT.TR("TEMPLATEIMPORT")
-        If IsNothing(MMain.DB.AggiungiColonnaGriglia(MMain.NT.Sistema, FS.CTabella1.VistaGriglia, FS.CTabella1, New CDati.CCampo("timpdescription", MMain.NT.TR("TEMPLATEIMPORT"), CDati.TipoCampo.Testo), True, MMain.Errore, False)) Then
+        If IsNothing(MMain.DB.AggiungiColonnaGriglia(MMain.NT.Sistema, FS.CTabella1.VistaGriglia, FS.CTabella1, New CDati.CCampo(CDati.TipoCampo.Testo, "timpdescription", MMain.NT.TR("TEMPLATEIMPORT"), 0), True, MMain.Errore, False)) Then
             MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
             Exit Sub
         End If

@@ -2364,7 +2364,7 @@ salto1:
         End Function
 
         Public Function convertfiletobase64() As String
-            Return Convert.ToBase64String(IO.File.ReadAllBytes(file.FullName))
+            Return Convert.ToBase64String(System.IO.File.ReadAllBytes(file.FullName))
         End Function
 
     End Class
@@ -2434,7 +2434,7 @@ salto1:
         End Function
 
         Public Function newfileinfo(pathfile As String) As FileInfo
-            If IO.File.Exists(pathfile) = False Then Return Nothing
+            If System.IO.File.Exists(pathfile) = False Then Return Nothing
             Return New FileInfo With {.file = New System.IO.FileInfo(pathfile)}
         End Function
 

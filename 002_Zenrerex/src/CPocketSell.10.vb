@@ -614,26 +614,25 @@ Partial Class CPocketSell
             ElseIf Oggetto = "STAMPA" Then
 
                 ' Order matters here. Both kinds of Stampa scripts for the table run first, and
-                ' any failure stops before a document is produced. These scripts receive Me, not
-                ' D.
+                ' any failure stops before a document is produced.
                 Dim S As CStampa
                 Dim R As Object
                 Dim Stampato As Collections.Generic.Dictionary(Of String, Object)
                 Dim TXTEXT As TXTextControl.TextControl
 
                 'E1 - Forzo gli aggiornamenti della tabella
-                If MMain.NT.Sistema.IndiceScript.ContainsKey(D.NomeTabella & "-" & ActionDettaglio.Stampa) Then
+                If MMain.NT.Sistema.IndiceScript.ContainsKey(D.NomeTabella & "-" & CEditorScript.TipoScript.PreStampaScheda) Then
                     Dim STAMPA As Object
-                    STAMPA = MMain.NT.Sistema.IndiceScript(D.NomeTabella & "-" & ActionDettaglio.Stampa)
-                    R = STAMPA.Execute(MMain.FM, MMain.NT, MMain.DB, Me, MMain.Errore)
+                    STAMPA = MMain.NT.Sistema.IndiceScript(D.NomeTabella & "-" & CEditorScript.TipoScript.PreStampaScheda)
+                    R = STAMPA.Execute(MMain.FM, MMain.NT, MMain.DB, D, MMain.Errore)
                     If R = False Then
                         MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
                         Exit Sub
                     End If
                 End If
 
-                If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(D.NomeTabella & "-" & ActionDettaglio.Stampa) Then
-                    For Each SLUA In MMain.NT.Sistema.IndiceScriptLUA(D.NomeTabella & "-" & ActionDettaglio.Stampa)
+                If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(D.NomeTabella & "-" & CEditorScript.TipoScript.PreStampaScheda) Then
+                    For Each SLUA In MMain.NT.Sistema.IndiceScriptLUA(D.NomeTabella & "-" & CEditorScript.TipoScript.PreStampaScheda)
                         CType(SLUA.Script.Globals("dataview"), CLUA.DataView).Dettaglio = D
                         If Not MMain.LUA.Esegui(SLUA, MMain.Errore, True) Then
                             MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
@@ -674,20 +673,20 @@ Partial Class CPocketSell
                 Next
 
                 'E1 - Forzo gli aggiornamenti della tabella
-                If MMain.NT.Sistema.IndiceScript.ContainsKey(D.NomeTabella & "-" & ActionDettaglio.Archivia) Then
+                If MMain.NT.Sistema.IndiceScript.ContainsKey(D.NomeTabella & "-" & CEditorScript.TipoScript.PostStampaScheda) Then
                     ' The Archivia scripts run after the document is produced but before the
                     ' preview. A failure here stops the preview even though printing worked.
                     Dim STAMPA As Object
-                    STAMPA = MMain.NT.Sistema.IndiceScript(D.NomeTabella & "-" & ActionDettaglio.Archivia)
-                    R = STAMPA.Execute(MMain.FM, MMain.NT, MMain.DB, Me, MMain.Errore)
+                    STAMPA = MMain.NT.Sistema.IndiceScript(D.NomeTabella & "-" & CEditorScript.TipoScript.PostStampaScheda)
+                    R = STAMPA.Execute(MMain.FM, MMain.NT, MMain.DB, D, MMain.Errore)
                     If R = False Then
                         MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
                         Exit Sub
                     End If
                 End If
 
-                If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(D.NomeTabella & "-" & ActionDettaglio.Archivia) Then
-                    For Each SLUA In MMain.NT.Sistema.IndiceScriptLUA(D.NomeTabella & "-" & ActionDettaglio.Archivia)
+                If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(D.NomeTabella & "-" & CEditorScript.TipoScript.PostStampaScheda) Then
+                    For Each SLUA In MMain.NT.Sistema.IndiceScriptLUA(D.NomeTabella & "-" & CEditorScript.TipoScript.PostStampaScheda)
                         CType(SLUA.Script.Globals("dataview"), CLUA.DataView).Dettaglio = D
                         If Not MMain.LUA.Esegui(SLUA, MMain.Errore, True) Then
                             MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
@@ -783,9 +782,9 @@ Partial Class CPocketSell
 
 
                 'E1 - Forzo gli aggiornamenti della tabella
-                If MMain.NT.Sistema.IndiceScript.ContainsKey(D.NomeTabella & "-" & ActionDettaglio.EliminaDefinitivamente) Then
+                If MMain.NT.Sistema.IndiceScript.ContainsKey(D.NomeTabella & "-" & CEditorScript.TipoScript.PreEliminazioneScheda) Then
                     Dim STAMPA As Object
-                    STAMPA = MMain.NT.Sistema.IndiceScript(D.NomeTabella & "-" & ActionDettaglio.EliminaDefinitivamente)
+                    STAMPA = MMain.NT.Sistema.IndiceScript(D.NomeTabella & "-" & CEditorScript.TipoScript.PreEliminazioneScheda)
                     R = STAMPA.Execute(MMain.FM, MMain.NT, MMain.DB, D, MMain.Errore)
                     If R = False Then
                         MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
@@ -793,8 +792,8 @@ Partial Class CPocketSell
                     End If
                 End If
 
-                If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(D.NomeTabella & "-" & ActionDettaglio.EliminaDefinitivamente) Then
-                    For Each SLUA In MMain.NT.Sistema.IndiceScriptLUA(D.NomeTabella & "-" & ActionDettaglio.EliminaDefinitivamente)
+                If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(D.NomeTabella & "-" & CEditorScript.TipoScript.PreEliminazioneScheda) Then
+                    For Each SLUA In MMain.NT.Sistema.IndiceScriptLUA(D.NomeTabella & "-" & CEditorScript.TipoScript.PreEliminazioneScheda)
                         CType(SLUA.Script.Globals("dataview"), CLUA.DataView).Dettaglio = D
                         If Not MMain.LUA.Esegui(SLUA, MMain.Errore, False) Then
                             MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
@@ -832,10 +831,10 @@ Partial Class CPocketSell
                 End If
 
                 'E1 - Forzo gli aggiornamenti della tabella
-                If MMain.NT.Sistema.IndiceScript.ContainsKey(D.NomeTabella & "-" & ActionDettaglio.DopoEliminaDefinitivamente) Then
+                If MMain.NT.Sistema.IndiceScript.ContainsKey(D.NomeTabella & "-" & CEditorScript.TipoScript.PostEliminazioneScheda) Then
                     ' These scripts receive D after its record has been removed from the database.
                     Dim STAMPA As Object
-                    STAMPA = MMain.NT.Sistema.IndiceScript(D.NomeTabella & "-" & ActionDettaglio.DopoEliminaDefinitivamente)
+                    STAMPA = MMain.NT.Sistema.IndiceScript(D.NomeTabella & "-" & CEditorScript.TipoScript.PostEliminazioneScheda)
                     R = STAMPA.Execute(MMain.FM, MMain.NT, MMain.DB, D, MMain.Errore)
                     If R = False Then
                         MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
@@ -843,8 +842,8 @@ Partial Class CPocketSell
                     End If
                 End If
 
-                If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(D.NomeTabella & "-" & ActionDettaglio.DopoEliminaDefinitivamente) Then
-                    For Each SLUA In MMain.NT.Sistema.IndiceScriptLUA(D.NomeTabella & "-" & ActionDettaglio.DopoEliminaDefinitivamente)
+                If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(D.NomeTabella & "-" & CEditorScript.TipoScript.PostEliminazioneScheda) Then
+                    For Each SLUA In MMain.NT.Sistema.IndiceScriptLUA(D.NomeTabella & "-" & CEditorScript.TipoScript.PostEliminazioneScheda)
                         CType(SLUA.Script.Globals("dataview"), CLUA.DataView).Dettaglio = D
                         If Not MMain.LUA.Esegui(SLUA, MMain.Errore, True) Then
                             MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)

@@ -83,14 +83,6 @@ Partial Friend Class CPocketSell
 
     End Class
 
-    Public Structure DatPercorsoFile
-        Public PercorsoCompleto As String
-        Public PercorsoFile As String
-        Public NomeFile As String
-        Public NomeFileCompleto As String
-        Public EstensioneFile As String
-    End Structure
-
     Public Enum SuperSemi
         Zenrerex = 12324348
         Ardesya = 348270402

@@ -116,7 +116,7 @@ Partial Class CPocketSell
         If IsNothing(DB.AggiungiColonnaGriglia(Sistema,
                                            sc.CTabella1.VistaGriglia,
                                            sc.CTabella1,
-                                           New CDati.CCampo("archivename", TR("ARCHIVE"), CDati.TipoCampo.Testo),
+                                           New CDati.CCampo(CDati.TipoCampo.Testo, "archivename", TR("ARCHIVE"), 0),
                                            True, Errore, False)) Then
             FM.VisualizzaErrore(Errore.MessaggioErrore)
             Return ""
@@ -180,7 +180,7 @@ Partial Class CPocketSell
         If IsNothing(DB.AggiungiColonnaGriglia(Sistema,
                                            sc.CTabella1.VistaGriglia,
                                            sc.CTabella1,
-                                           New CDati.CCampo("nomecampo", TR("FIELDNAME"), CDati.TipoCampo.Testo),
+                                           New CDati.CCampo(CDati.TipoCampo.Testo, "nomecampo", TR("FIELDNAME"), 0),
                                            False, Errore, False)) Then
             FM.VisualizzaErrore(Errore.MessaggioErrore)
             Return ""
@@ -377,11 +377,11 @@ Partial Class CPocketSell
     ''' </summary>
     Public Sub SalvaVersioneProgramma(Versione As Integer)
 
-        If IO.File.Exists(PercorsoProgramma & "VERS.TXT") Then
-            IO.File.Delete(PercorsoProgramma & "VERS.TXT")
+        If System.IO.File.Exists(PercorsoProgramma & "VERS.TXT") Then
+            System.IO.File.Delete(PercorsoProgramma & "VERS.TXT")
         End If
 
-        IO.File.WriteAllText(PercorsoProgramma & "VERS.TXT", Versione.ToString)
+        System.IO.File.WriteAllText(PercorsoProgramma & "VERS.TXT", Versione.ToString)
 
         VersioneProgramma = Versione
     End Sub

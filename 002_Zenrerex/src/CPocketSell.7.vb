@@ -162,7 +162,7 @@ Partial Class CPocketSell
                                 SistemaI.TaglioCloud = RegistrazioneISistema("TCLOUD").ToString()
                             End If
                             If RegistrazioneISistema.TryGetValue("PRUSER", Nothing) = True Then
-                                SistemaI.Prezzo_Per_Utenti = MMain.NT.CONVBO(RegistrazioneISistema("PRUSER"))
+                                SistemaI.Prezzo_Per_Utenti = MMain.NT.CONVBO(RegistrazioneISistema("PRUSER").ToObject(Of Integer))
                             End If
                             If RegistrazioneISistema.TryGetValue("QTUSER", Nothing) = True Then
                                 SistemaI.Quota_Utenti = RegistrazioneISistema("QTUSER")
@@ -276,9 +276,9 @@ Partial Class CPocketSell
 
             ' Scripts are keyed by the table name, a dash and the close script kind. The compiled
             ' script runs before any Lua script.
-            If MMain.NT.Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptChiusura) Then
-                With MMain.NT.Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptChiusura)
-                    If .Execute(MMain.FM, MMain.NT, MMain.DB, Me, errore) = False Then
+            If MMain.NT.Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ChiudiScheda) Then
+                With MMain.NT.Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ChiudiScheda)
+                    If .Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, errore) = False Then
                         ' Answering Yes continues despite the failure, and the Lua scripts still
                         ' run.
                         If MsgBox(errore.MessaggioErrore & vbCrLf & MMain.NT.TR("CLOSE") & "?", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo, MMain.NomeProgramma) = MsgBoxResult.No Then
@@ -289,8 +289,8 @@ Partial Class CPocketSell
 
 
             End If
-            If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptChiusura) Then
-                For Each s In MMain.NT.Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptChiusura)
+            If MMain.NT.Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ChiudiScheda) Then
+                For Each s In MMain.NT.Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ChiudiScheda)
                     ' Each Lua script has its own dataview global, so the current view is assigned
                     ' right before each run. If that global is not a DataView, the cast throws.
                     CType(s.Script.Globals("dataview"), CLUA.DataView).Dettaglio = Dettaglio
@@ -365,8 +365,8 @@ Partial Class CPocketSell
 
             Try
                 If Campo.ValoreCampo <> Campo.ValoreCampoOLD Then
-                    If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptExit) Then
-                        With Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptExit)
+                    If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ValoreCambiatoScheda) Then
+                        With Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ValoreCambiatoScheda)
                             Dim retVal = .Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, Campo, MMain.Errore)
                             If retVal = False Then
                                 MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
@@ -374,9 +374,9 @@ Partial Class CPocketSell
                             End If
                         End With
                     End If
-                    If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptExit) Then
+                    If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ValoreCambiatoScheda) Then
 
-                        For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptExit)
+                        For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ValoreCambiatoScheda)
                             CType(s.Script.Globals("dataview"), CLUA.DataView).Dettaglio = Dettaglio
                             ' Both the dataview and datafield globals are set before each Lua run.
                             ' Each must hold the matching CLUA type, or the cast throws.
@@ -411,16 +411,16 @@ Partial Class CPocketSell
             If IsNothing(MMain.NT.Sistema) = False Then
                 Try
                     If Campo.ValoreCampo <> Campo.ValoreCampoOLD Then
-                        If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptExit) Then
-                            With Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptExit)
+                        If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ValoreCambiatoScheda) Then
+                            With Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ValoreCambiatoScheda)
                                 Dim retVal = .Execute(MMain.FM, MMain.NT, MMain.DB, Dettaglio, Campo, MMain.Errore)
                                 If retVal = False Then
                                     MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
                                 End If
                             End With
                         End If
-                        If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptExit) Then
-                            For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CDati.CScript.ScriptExit)
+                        If Sistema.IndiceScriptLUA.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ValoreCambiatoScheda) Then
+                            For Each s In Sistema.IndiceScriptLUA(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.ValoreCambiatoScheda)
                                 CType(s.Script.Globals("dataview"), CLUA.DataView).Dettaglio = Dettaglio
                                 CType(s.Script.Globals("datafield"), CLUA.DataField).Campo = Campo
                                 If MMain.LUA.Esegui(s, MMain.Errore, True) = False Then

@@ -191,7 +191,7 @@ Partial Class CPocketSell
                                         ' The bound control is updated too, so a shown form
                                         ' matches the copied value.
                                         If Not IsNothing(D.ElencoCampi(c).Controllo) Then
-                                            D.ElencoCampi(c).Controllo.Valore = Dettaglio.ElencoCampi(c).ValoreCampo
+                                            D.ElencoCampi(c).Controllo(False) = Dettaglio.ElencoCampi(c).ValoreCampo
                                         End If
                                     End If
                                 End If

@@ -33,7 +33,6 @@ Friend Partial Class CPocketSell
     Public CNMCP As OleDbConnection
     Public CNPRINTER As OleDbConnection
 
-    Const SKEY As String = "YOUR_SECRET_KEY"
 
     'variabili per le connessioni a più sistemi
 
@@ -308,7 +307,7 @@ Friend Partial Class CPocketSell
                         If CInt(el("type")) = 1 Then
                             Dim Img As Image = Image.FromStream(New MemoryStream(bytes))
 
-                            If Not DB.InserisciFile(Sistema, el("tablename").ToString, el("gguidrif").ToString, el("filename").ToString, Img, el("type"), errore) Then
+                            If Not DB.InserisciFile(Sistema, el("tablename").ToString, el("gguidrif").ToString, el("filename").ToString, Img, CInt(el("type")), errore) Then
 
                                 Return False
 
@@ -321,7 +320,7 @@ Friend Partial Class CPocketSell
                                 ListaGuidFileAggiornate.Add(el("gguidrif").ToString)
                             End If
                         Else
-                            If Not DB.InserisciFile(Sistema, el("tablename").ToString, el("gguidrif").ToString, el("filename").ToString, bytes, el("type"), errore) Then
+                            If Not DB.InserisciFile(Sistema, el("tablename").ToString, el("gguidrif").ToString, el("filename").ToString, bytes, CInt(el("type")), errore) Then
 
                                 Return False
 

@@ -1,10 +1,6 @@
 Imports VBC = Microsoft.VisualBasic
 
-Partial Class CQuaraRix
-    Private _PercorsoProgramma As String
-    Public AccountMCP As Dictionary(Of String, CSettaggi)
-    Public AccountAttuale As String
-    Public IDAnonimo As String
+Partial Class CPocketSell
 
 	Public Function LeggiSerialePC() As String
 

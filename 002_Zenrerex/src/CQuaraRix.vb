@@ -7,16 +7,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports System.Net
 
-Partial Friend Class CQuaraRix
-    Public Proxy As String
-    Public PortaProxy As String
-    Public RigheCopiate As List(Of DataRow)
-    Public RigheTabelleCopiate As List(Of List(Of Generic.Dictionary(Of String, Object)))
-    Public TabellaCopiata As String
-    Public VersioneProgramma As Integer
-    Public PercorsoTempUpdate As String
-    Public SuperU As Boolean
-    Public Sistema As CSistema
+Partial Friend Class CPocketSell
 
     Public Function IncollaRigheTabella(Tabella As CTabella, ByRef errore As CErrore) As Boolean
 

@@ -572,7 +572,7 @@ Friend Class CStampa
             Titolo = Template("titolo").ToString
             Dim c As List(Of String) = MMain.NT.EstraiListaCondizioni(Titolo)
             For Each condizione As String In c
-                Titolo = Replace(Titolo, condizione, StringheSQL(TabellaBase)(0)(MMain.NT.NPAR(condizione)), 1, -1, CompareMethod.Binary)
+                Titolo = Replace(Titolo, condizione, StringheSQL(TabellaBase).Rows(0)(MMain.NT.NPAR(condizione)), 1, -1, CompareMethod.Binary)
             Next
             ParametriStampa.Add("TITOLO", Titolo)
             AltezzaPagina = Template("altezzapagina")
@@ -764,7 +764,7 @@ Friend Class CStampa
             Titolo = Template("titolo").ToString
             Dim c As List(Of String) = MMain.NT.EstraiListaCondizioni(Titolo)
             For Each condizione As String In c
-                Titolo = Replace(Titolo, condizione, StringheSQL(TabellaBase)(0)(MMain.NT.NPAR(condizione)), 1, -1, CompareMethod.Binary)
+                Titolo = Replace(Titolo, condizione, StringheSQL(TabellaBase).Rows(0)(MMain.NT.NPAR(condizione)), 1, -1, CompareMethod.Binary)
             Next
             ParametriStampa.Add("TITOLO", Titolo)
             BloccoInizioReport = New CBLoccoStampa
@@ -1340,14 +1340,14 @@ Friend Class CStampa
                                         If StringheSQL(CodiceT).Rows.Count > 0 Then
                                             If IndiceRiga = -1 Then
                                                 Try
-                                                    Valore = StringheSQL(CodiceT)(IndiceRigaDati).Item(NomeCampo)
+                                                    Valore = StringheSQL(CodiceT).Rows(IndiceRigaDati).Item(NomeCampo)
                                                 Catch ex As Exception
 
                                                 End Try
                                             Else
                                                 If StringheSQL(CodiceT).Rows.Count >= IndiceRiga Then
                                                     Try
-                                                        Valore = StringheSQL(CodiceT)(IndiceRiga - 1).Item(NomeCampo)
+                                                        Valore = StringheSQL(CodiceT).Rows(IndiceRiga - 1).Item(NomeCampo)
                                                     Catch ex As Exception
 
                                                     End Try
@@ -1569,14 +1569,14 @@ Friend Class CStampa
                                 If StringheSQL(CodicetabellaT).Rows.Count > 0 Then
                                     If IndiceRigaT = -1 Then
                                         Try
-                                            imgT = RecuperaImmagine(StringheSQL(CodicetabellaT)(IndiceRigaDati), ssic("NT").ToString, NomeCampoT, errore)
+                                            imgT = RecuperaImmagine(StringheSQL(CodicetabellaT).Rows(IndiceRigaDati), ssic("NT").ToString, NomeCampoT, errore)
                                         Catch ex As Exception
 
                                         End Try
                                     Else
                                         If StringheSQL(CodicetabellaT).Rows.Count - 1 >= IndiceRigaT Then
                                             Try
-                                                imgT = RecuperaImmagine(StringheSQL(CodicetabellaT)(IndiceRigaT), ssic("NT").ToString, NomeCampoT, errore)
+                                                imgT = RecuperaImmagine(StringheSQL(CodicetabellaT).Rows(IndiceRigaT), ssic("NT").ToString, NomeCampoT, errore)
                                             Catch ex As Exception
 
                                             End Try

@@ -7,7 +7,7 @@ Partial Friend Class FMain
     ''' <summary>
     ''' errore is ByRef so the handler can hand back a new error object to the caller.
     ''' </summary>
-    Public Delegate Sub CallBackAggiornaAnagrafiche(ByVal NomeTabella As String, ByVal Riga As DataRow, ByRef errore As CQuaraRix.CErrore)
+    Public Delegate Sub CallBackAggiornaAnagrafiche(ByVal NomeTabella As String, ByVal Riga As DataRow, ByRef errore As CPocketSell.CErrore)
     Public Delegate Sub CallBackVisualizzaErrore(ByVal messaggio As String)
     Public Delegate Sub CallBackTitoloForm()
     Public Delegate Sub CallBackIconaSinc()

@@ -227,7 +227,7 @@ Partial Class FMain
         Panel1.Visible = False
         If PrimaPartenza Then
             Dim fv As New FVendita
-            If SuperSEME = CQuaraRix.SuperSemi.Zenrerex Then fv.Label24.Text = Replace(NT.TR("TRYFOREVER"), "\n", vbCrLf)
+            If SuperSEME = CPocketSell.SuperSemi.Zenrerex Then fv.Label24.Text = Replace(NT.TR("TRYFOREVER"), "\n", vbCrLf)
             fv.PictureBox7.Image = My.Resources.cloud_computing512
             fv.XtraTabControl1.SelectedTabPage = fv.XtraTabPage2
             fv.Height = 345

@@ -47,18 +47,18 @@ Partial Friend Class FMain
 
             ' The key is "**" & NomeProgramma & "-" & script type. A failing before-sync script
             ' shows its error and restores the panel, but the sync still goes ahead.
-            If NT.Sistema.IndiceScript.ContainsKey("**" & NomeProgramma & "-" & CDati.TipoScript.PrimaDellaSyncronizzazione) = True Then
-                Dim Scp As Object = NT.Sistema.IndiceScript("**" & NomeProgramma & "-" & CDati.TipoScript.PrimaDellaSyncronizzazione)
+            If NT.Sistema.IndiceScript.ContainsKey("**" & NomeProgramma & "-" & CEditorScript.TipoScript.InizioSincronizzazione) = True Then
+                Dim Scp As Object = NT.Sistema.IndiceScript("**" & NomeProgramma & "-" & CEditorScript.TipoScript.InizioSincronizzazione)
                 If Scp.Execute(FM, NT, DB, errore) = False Then
                     FM.VisualizzaErrore(errore.MessaggioErrore)
                     TableLayoutPanel2.Visible = True
                     PictureBox1.Visible = False
                 End If
             End If
-            If NT.Sistema.IndiceScriptLUA.ContainsKey("**" & NomeProgramma & "-" & CDati.TipoScript.PrimaDellaSyncronizzazione) = True Then
+            If NT.Sistema.IndiceScriptLUA.ContainsKey("**" & NomeProgramma & "-" & CEditorScript.TipoScript.InizioSincronizzazione) = True Then
                 ' Each key holds a list of Lua scripts. They run in order, and a failure does not
                 ' stop the following ones.
-                For Each ScpLUA As CLUA.CScriptLUA In NT.Sistema.IndiceScriptLUA("**" & NomeProgramma & "-" & CDati.TipoScript.PrimaDellaSyncronizzazione)
+                For Each ScpLUA As CLUA.CScriptLUA In NT.Sistema.IndiceScriptLUA("**" & NomeProgramma & "-" & CEditorScript.TipoScript.InizioSincronizzazione)
                     If LUA.Esegui(ScpLUA, errore, True) = False Then
                         FM.VisualizzaErrore(errore.MessaggioErrore)
                         TableLayoutPanel2.Visible = True
@@ -235,16 +235,16 @@ Partial Friend Class FMain
 
                 End If
 
-                If NT.Sistema.IndiceScript.ContainsKey("**" & NomeProgramma & "-" & CDati.TipoScript.DopoSyncronizzazione) = True Then
-                    Dim Scp As Object = NT.Sistema.IndiceScript("**" & NomeProgramma & "-" & CDati.TipoScript.DopoSyncronizzazione)
+                If NT.Sistema.IndiceScript.ContainsKey("**" & NomeProgramma & "-" & CEditorScript.TipoScript.FineSincronizzazione) = True Then
+                    Dim Scp As Object = NT.Sistema.IndiceScript("**" & NomeProgramma & "-" & CEditorScript.TipoScript.FineSincronizzazione)
                     If Scp.Execute(FM, NT, DB, errore) = False Then
                         FM.VisualizzaErrore(errore.MessaggioErrore)
                         TableLayoutPanel2.Visible = True
                         PictureBox1.Visible = False
                     End If
                 End If
-                If NT.Sistema.IndiceScriptLUA.ContainsKey("**" & NomeProgramma & "-" & CDati.TipoScript.DopoSyncronizzazione) = True Then
-                    For Each ScpLUA As CLUA.CScriptLUA In NT.Sistema.IndiceScriptLUA("**" & NomeProgramma & "-" & CDati.TipoScript.DopoSyncronizzazione)
+                If NT.Sistema.IndiceScriptLUA.ContainsKey("**" & NomeProgramma & "-" & CEditorScript.TipoScript.FineSincronizzazione) = True Then
+                    For Each ScpLUA As CLUA.CScriptLUA In NT.Sistema.IndiceScriptLUA("**" & NomeProgramma & "-" & CEditorScript.TipoScript.FineSincronizzazione)
                         If LUA.Esegui(ScpLUA, errore, True) = False Then
                             FM.VisualizzaErrore(errore.MessaggioErrore)
                             TableLayoutPanel2.Visible = True

@@ -93,7 +93,7 @@ Partial Friend Class FMain
                 If mod1.TipoModulo <> CDati.TipoModulo.DLL Then
                     ' Deleted modules, dashboards, custom modules and modules without a table name
                     ' never get an entry.
-                    If mod1.TabellaDB.NomeTabella <> "" And Not mod1.Eliminato And mod1.TipoModulo <> CDati.TipoModulo.DashBoard And mod1.TipoModulo <> CDati.TipoModulo.Personalizzato Then
+                    If mod1.TabellaDB.NomeTabella <> "" And Not mod1.Eliminato And mod1.TipoModulo <> CDati.TipoModulo.DashBoard And mod1.TipoModulo <> CDati.TipoModulo.Benvenuto Then
                         ' The entry needs edit permission on the table. Modules that share a table
                         ' get only one entry, because elettutti is keyed by table name.
                         If Not elettutti.Contains(mod1.TabellaDB.NomeTabella) And NT.NPER(mod1.TabellaDB.Editabile) Then

@@ -92,7 +92,7 @@ Module MMain
     ''' </summary>
     Public Sub ScriviErrorLog(Messaggio As String)
         Try
-            Dim rigalog As String = NT.StringaConSpazi(Now.ToString, 20) & "   " & NT.StringaConSpazi(NT.Sistema.NomeSistema, 10) & "   " & NT.StringaConSpazi(NT.Sistema.NomeUtente, 20) & "   " & Messaggio & CChar(13) & CChar(10)
+            Dim rigalog As String = NT.StringaConSpazi(Now.ToString, 20) & "   " & NT.StringaConSpazi(NT.Sistema.NomeSistema, 10) & "   " & NT.StringaConSpazi(NT.Sistema.NomeUtente, 20) & "   " & Messaggio & ChrW(13) & ChrW(10)
 
             IO.File.AppendAllText(NT.PercorsoProgramma & "error.log", rigalog)
         Catch ex As Exception
