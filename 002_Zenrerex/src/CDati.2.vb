@@ -41,7 +41,7 @@ Partial Friend Class CDati
                         ' set NuovoValore, so it is written only together with a changed title,
                         ' description or dateb.
                         datenotificatione = Riga(nomecampo)
-                        Dim controllouguale As Date = MMain.NT.CalcolaTempoPromemoria(Riga(nomecampo), CType(CInt(row("notificationtype")), CDati.CNotifica.TipiPromemoria))
+                        Dim controllouguale As Date = MMain.NT.CalcolaTempoPromemoria(Riga(nomecampo), CType(CInt(row("remindertype")), CDati.CNotifica.TipiPromemoria))
 
                         If Tabella.ElencoCampi(nomecampo).Stile.ContainsKey("dtype") Then
                             Select Case CStr(Tabella.ElencoCampi(nomecampo).Stile("dtype"))
@@ -170,7 +170,7 @@ Partial Friend Class CDati
                     Dim nomecampo As String = MMain.NT.NPAR(row("fielddate"))
                     If Dettaglio.ElencoCampi.ContainsKey(nomecampo) And Not IsDBNull(Dettaglio.ElencoCampi(nomecampo).ValoreCampo) Then
                         datenotificatione = Dettaglio.ElencoCampi(nomecampo).ValoreCampo
-                        Dim controllouguale As Date = MMain.NT.CalcolaTempoPromemoria(Dettaglio.ElencoCampi(nomecampo).ValoreCampo, CType(CInt(row("notificationtype")), CDati.CNotifica.TipiPromemoria))
+                        Dim controllouguale As Date = MMain.NT.CalcolaTempoPromemoria(Dettaglio.ElencoCampi(nomecampo).ValoreCampo, CType(CInt(row("remindertype")), CDati.CNotifica.TipiPromemoria))
 
                         If Dettaglio.ElencoCampi(nomecampo).Stile.ContainsKey("dtype") Then
                             Select Case CStr(Dettaglio.ElencoCampi(nomecampo).Stile("dtype"))
