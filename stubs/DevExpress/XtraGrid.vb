@@ -29,8 +29,12 @@ Namespace DevExpress.XtraGrid
             Controls.Add(Tabella)
             Controls.Add(Filtri)
             Controls.Add(Piede)
-            MainView = New GridView
+            _Predefinita = New GridView
+            MainView = _Predefinita
         End Sub
+
+        ''' <summary>The view made with the control; it leaves the collection when code sets another.</summary>
+        Private _Predefinita As BaseView
 
         Public ReadOnly Property ViewCollection As New ViewCollection(Me)
 
@@ -41,6 +45,7 @@ Namespace DevExpress.XtraGrid
             Set(value As BaseView)
                 If value Is _MainView Then Return
                 If _MainView IsNot Nothing Then _MainView.Scollega()
+                If _MainView Is _Predefinita AndAlso _Predefinita IsNot Nothing Then ViewCollection.Remove(_Predefinita) : _Predefinita = Nothing
                 _MainView = value
                 If value IsNot Nothing Then
                     If Not ViewCollection.Contains(value) Then ViewCollection.Add(value)

@@ -193,6 +193,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 AddHandler g.CellMouseClick, AddressOf ClickCella
                 AddHandler g.CellMouseDoubleClick, AddressOf DoppioClickCella
                 AddHandler g.MouseDown, AddressOf GrigliaMouseDown
+                AddHandler g.Click, AddressOf GrigliaClick
                 AddHandler g.MouseUp, AddressOf GrigliaMouseUp
                 AddHandler g.MouseMove, AddressOf GrigliaMouseMove
                 AddHandler g.MouseLeave, AddressOf GrigliaMouseLeave
@@ -211,6 +212,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 RemoveHandler g.CellMouseClick, AddressOf ClickCella
                 RemoveHandler g.CellMouseDoubleClick, AddressOf DoppioClickCella
                 RemoveHandler g.MouseDown, AddressOf GrigliaMouseDown
+                RemoveHandler g.Click, AddressOf GrigliaClick
                 RemoveHandler g.MouseUp, AddressOf GrigliaMouseUp
                 RemoveHandler g.MouseMove, AddressOf GrigliaMouseMove
                 RemoveHandler g.MouseLeave, AddressOf GrigliaMouseLeave
@@ -954,6 +956,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private Sub GrigliaMouseDown(sender As Object, e As MouseEventArgs)
             Dim p = NellaVista(e.Location)
             AlzaMouseDown(New MouseEventArgs(e.Button, e.Clicks, p.X, p.Y, e.Delta))
+        End Sub
+
+        Private Sub GrigliaClick(sender As Object, e As EventArgs)
             AlzaClick(e)
         End Sub
 
