@@ -15,7 +15,7 @@ Namespace DevExpress.XtraGrid
         Implements ISupportInitialize
 
         Public Const InvalidRowHandle As Integer = Integer.MinValue
-        Public Const AutoFilterRowHandle As Integer = -999997
+        Public Const AutoFilterRowHandle As Integer = Integer.MinValue + 2
         Public Const NewItemRowHandle As Integer = Integer.MinValue + 1
 
         Friend ReadOnly Tabella As New DataGridView

@@ -116,7 +116,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private ReadOnly _FiltriUtente As New Dictionary(Of String, String)
         Private _Focus As Integer
         Private ReadOnly _Selezione As New HashSet(Of Integer)
-        Private _Sincronizzo As Boolean
+        Private _Sincronizzo As Boolean, _Legando As Boolean
         Private _ColonneDaRifare As Boolean
         Private _Editor As Control, _EditorRiga As Integer, _EditorColonna As GridColumn, _EditorIniziale As Object
 
@@ -160,11 +160,12 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 Next
             End If
             _Selezione.Clear()
-            _Focus = 0
-            ApplicaFiltroOrdine()
             _ColonneDaRifare = True
             _Sincronizzo = True
             Try
+                ApplicaFiltroOrdine()
+                _Focus = 0
+                _Legando = True
                 _Dgv.DataSource = _Dati
                 RifaiColonne()
             Finally
@@ -206,6 +207,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 AddHandler g.SelectionChanged, AddressOf SelezioneCambiata
                 AddHandler g.DataError, AddressOf ErroreDati
                 AddHandler g.HandleCreated, AddressOf GrigliaCreata
+                AddHandler g.DataBindingComplete, AddressOf LegameFatto
             Else
                 RemoveHandler g.CellFormatting, AddressOf FormattaCella
                 RemoveHandler g.CurrentCellChanged, AddressOf CellaCorrenteCambiata
@@ -225,12 +227,20 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 RemoveHandler g.SelectionChanged, AddressOf SelezioneCambiata
                 RemoveHandler g.DataError, AddressOf ErroreDati
                 RemoveHandler g.HandleCreated, AddressOf GrigliaCreata
+                RemoveHandler g.DataBindingComplete, AddressOf LegameFatto
                 g.DataSource = Nothing
             End If
         End Sub
 
         Private Sub GrigliaCreata(sender As Object, e As EventArgs)
             GridControl?.BeginInvoke(New MethodInvoker(AddressOf SincronizzaFocus))
+        End Sub
+
+        ''' <summary>The grid got its rows: it shows the focus the view kept meanwhile.</summary>
+        Private Sub LegameFatto(sender As Object, e As DataGridViewBindingCompleteEventArgs)
+            If Not _Legando Then Return
+            _Legando = False
+            SincronizzaFocus()
         End Sub
 
         Private Sub DatiCambiati(sender As Object, e As ListChangedEventArgs)
@@ -333,19 +343,34 @@ Namespace DevExpress.XtraGrid.Views.Grid
                     parti.Add("CONVERT([" & f.Key.Replace("]", "\]") & "], 'System.String') LIKE '" & f.Value.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]") & "%'")
                 End If
             Next
+            Dim focusPrima = GetDataRow(FocusedRowHandle)
             Dim filtro = String.Join(" AND ", parti)
             Dim ordine = String.Join(", ", Columns.Cast(Of GridColumn).Where(Function(c) c.SortOrder <> DevExpress.Data.ColumnSortOrder.None AndAlso _Tabella.Columns.Contains(c.FieldName)).OrderBy(Function(c) c.SortIndex).Select(Function(c) "[" & c.FieldName & "]" & If(c.SortOrder = DevExpress.Data.ColumnSortOrder.Descending, " DESC", " ASC")))
             If ordine = "" Then ordine = _OrdineBase
+            Dim primaF = _Sincronizzo
+            _Sincronizzo = True
             Try
                 If _Dati.RowFilter <> filtro Then _Dati.RowFilter = filtro
             Catch ex As Exception
                 _Dati.RowFilter = _FiltroBase
+            Finally
+                _Sincronizzo = primaF
             End Try
+            Dim prima = _Sincronizzo
+            _Sincronizzo = True
             Try
                 If _Dati.Sort <> ordine Then _Dati.Sort = ordine
             Catch ex As Exception
                 _Dati.Sort = ""
+            Finally
+                _Sincronizzo = prima
             End Try
+            ' The focus stays on the same data row when it is still shown.
+            Dim h = If(focusPrima Is Nothing, GridControl.InvalidRowHandle, GetRowHandleOf(focusPrima))
+            _Focus = Math.Max(h, 0)
+            If h < 0 AndAlso focusPrima IsNot Nothing AndAlso RowCount > 0 AndAlso Not _Sincronizzo Then
+                RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(GridControl.InvalidRowHandle, 0))
+            End If
         End Sub
 
         Private Sub ClickIntestazione(sender As Object, e As DataGridViewCellMouseEventArgs)
@@ -576,7 +601,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
 
         Private _ColonnaPrima As GridColumn
         Private Sub CellaCorrenteCambiata(sender As Object, e As EventArgs)
-            If _Sincronizzo OrElse _Dgv.CurrentCell Is Nothing Then Return
+            If _Sincronizzo OrElse _Legando OrElse _Dgv.CurrentCell Is Nothing Then Return
             Dim prima = FocusedRowHandle
             Dim nuova = _Dgv.CurrentCell.RowIndex
             If nuova <> prima Then
@@ -782,13 +807,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
 
 #Region "Editing"
 
-        Public Property Editable As Boolean
+        Public ReadOnly Property Editable As Boolean
             Get
                 Return OptionsBehavior.Editable AndAlso Not OptionsBehavior.ReadOnly
             End Get
-            Set(value As Boolean)
-                OptionsBehavior.Editable = value
-            End Set
         End Property
 
         Private Function Modificabile(c As GridColumn) As Boolean
@@ -1065,7 +1087,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
             ApplicaFiltroOrdine()
             SincronizzaFocus()
             AggiornaPiede()
-            RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(GridControl.InvalidRowHandle, FocusedRowHandle))
         End Sub
 
         Public Sub UpdateSummary()
