@@ -668,8 +668,16 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Sub
 
         Public Sub RefreshRow(rowHandle As Integer)
+            ' An unchanged editor over a cell that the code rewrote would show the old value: it closes.
+            If _Editor IsNot Nothing AndAlso _EditorRiga = rowHandle AndAlso Uguali(ValoreEditor(), _EditorIniziale) AndAlso Not Uguali(GetRowCellValue(rowHandle, _EditorColonna), _EditorIniziale) Then HideEditor()
             If Viva AndAlso IsValidRowHandle(rowHandle) Then _Dgv.InvalidateRow(rowHandle)
         End Sub
+
+        Private Shared Function Uguali(a As Object, b As Object) As Boolean
+            If a Is Nothing Then a = DBNull.Value
+            If b Is Nothing Then b = DBNull.Value
+            Return Object.Equals(a, b)
+        End Function
 
         Public Sub MoveFirst()
             FocusedRowHandle = 0
@@ -906,7 +914,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public Function PostEditor() As Boolean
             If _Editor Is Nothing Then Return True
             Dim v = ValoreEditor()
-            If Object.Equals(v, _EditorIniziale) OrElse (IsDBNull(If(v, DBNull.Value)) AndAlso IsDBNull(If(_EditorIniziale, DBNull.Value))) Then Return True
+            If Uguali(v, _EditorIniziale) Then Return True
             _EditorIniziale = v
             ScriviCella(_EditorRiga, _EditorColonna, v)
             Return True

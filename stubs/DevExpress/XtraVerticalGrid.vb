@@ -558,8 +558,9 @@ Namespace DevExpress.XtraVerticalGrid
                 Next
                 Return
             End If
+            Dim rr = If(_Tabella IsNot Nothing AndAlso r.Properties.FieldName <> "" AndAlso _Tabella.Columns.Contains(r.Properties.FieldName), Records, Nothing)
             For j = 1 To linea.Cells.Count - 1
-                Dim v = GetCellValue(r, j - 1)
+                Dim v = If(rr Is Nothing, GetCellValue(r, j - 1), If(j - 1 < rr.Count, rr(j - 1)(r.Properties.FieldName), Nothing))
                 If ECheck(r, v) Then
                     Dim chk As New DataGridViewCheckBoxCell
                     Dim vero As Object = True
@@ -700,7 +701,7 @@ Namespace DevExpress.XtraVerticalGrid
 
         ''' <summary>Writes the open editor's value into the row when it was changed.</summary>
         Public Function PostEditor() As Boolean
-            If _Editor Is Nothing Then Return True
+            If _Editor Is Nothing OrElse _EditorRiga.Properties.ReadOnly Then Return True
             Dim v = ValoreEditor()
             If Object.Equals(v, _EditorIniziale) Then Return True
             _EditorIniziale = v
