@@ -58,3 +58,68 @@ Namespace DevExpress.Data
         None = 6
     End Enum
 End Namespace
+
+Namespace DevExpress.CodeParser
+    Public Enum TokenCategory
+        Text
+        Keyword
+        [String]
+        Comment
+        Identifier
+        PreprocessorKeyword
+        Number
+        [Operator]
+        Unknown
+        XmlComment
+        CssComment
+        CssKeyword
+        CssPropertyName
+        CssPropertyValue
+        CssSelector
+        CssStringValue
+        HtmlAttributeName
+        HtmlAttributeValue
+        HtmlComment
+        HtmlElementName
+        HtmlEntity
+        HtmlOperator
+        HtmlServerSideScript
+        HtmlString
+        HtmlTagDelimiter
+    End Enum
+
+    Public Class SourcePoint
+        Public Property Line As Integer
+        Public Property Offset As Integer
+    End Class
+
+    Public Class SourceRange
+        Public Property Start As New SourcePoint
+        Public Property [End] As New SourcePoint
+    End Class
+
+    Public Class Token
+        Public Property Range As New SourceRange
+    End Class
+
+    Public Class CategorizedToken
+        Inherits Token
+        Public Property Category As TokenCategory
+    End Class
+
+    Public Class TokenCollection
+        Inherits System.Collections.ObjectModel.Collection(Of Token)
+    End Class
+
+    Public Interface ITokenCategoryHelper
+        Function GetTokens(code As String) As TokenCollection
+    End Interface
+
+    Public Class TokenCategoryHelperFactory
+        ''' <summary>The tokenizer for a file extension: the stand-in has none, so it gives Nothing
+        ''' (callers then take no highlighting).</summary>
+        Public Shared Function CreateHelperForFileExtensions(extension As String) As ITokenCategoryHelper
+            Return Nothing
+        End Function
+    End Class
+End Namespace

@@ -97,6 +97,11 @@ Namespace DevExpress.Utils
             If Not _ForeColor.IsEmpty Then c.ForeColor = _ForeColor
             If _Font IsNot Control.DefaultFont AndAlso _Font IsNot Nothing Then c.Font = _Font
         End Sub
+        Friend Sub ApplyTo(c As ToolStripItem)
+            If Not _BackColor.IsEmpty Then c.BackColor = _BackColor
+            If Not _ForeColor.IsEmpty Then c.ForeColor = _ForeColor
+            If _Font IsNot Control.DefaultFont AndAlso _Font IsNot Nothing Then c.Font = _Font
+        End Sub
     End Class
 
     ''' <summary>The appearances of an element in its states.</summary>

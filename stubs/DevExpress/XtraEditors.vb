@@ -281,15 +281,23 @@ Namespace DevExpress.XtraEditors
                 EditValue = value
             End Set
         End Property
-        Public Sub SelectAll()
-            Box.SelectAll()
-        End Sub
+        Public Property SelectionStart As Integer
+            Get
+                Return Box.SelectionStart
+            End Get
+            Set(value As Integer)
+                Box.SelectionStart = value
+            End Set
+        End Property
     End Class
 
     Public Class MemoEdit
         Inherits TextEdit
         Public Sub New()
             Box.Multiline = True : Box.AcceptsReturn = True : Box.ScrollBars = ScrollBars.Vertical
+        End Sub
+        Public Sub ScrollToCaret()
+            Box.ScrollToCaret()
         End Sub
         Protected Overrides Function CreateProperties() As RepositoryItem
             Return New RepositoryItemMemoEdit
