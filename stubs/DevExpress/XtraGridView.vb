@@ -526,7 +526,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Function
 
         ''' <summary>The handle of the shown row that holds this data row, or InvalidRowHandle.</summary>
-        Public Function GetRowHandleOf(riga As DataRow) As Integer
+        Friend Function GetRowHandleOf(riga As DataRow) As Integer
             If _Dati IsNot Nothing Then
                 For i = 0 To _Dati.Count - 1
                     If _Dati(i).Row Is riga Then Return i
