@@ -320,6 +320,7 @@ Namespace DevExpress.XtraBars
     Public Class PopupMenuBase
         Inherits Component
         Private ReadOnly Links As New List(Of BarItem)
+        Private Shown As ContextMenuStrip
         Public Sub New()
         End Sub
         Public Sub New(container As IContainer)
@@ -350,7 +351,8 @@ Namespace DevExpress.XtraBars
                                                 End Sub
                                         AddHandler Application.Idle, later
                                     End Sub
-            menu.Show(screenPoint)
+            If Shown IsNot Nothing AndAlso Not Shown.IsDisposed Then Shown.Close()
+            Shown = menu : menu.Show(screenPoint)
         End Sub
     End Class
 

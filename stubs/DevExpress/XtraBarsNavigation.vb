@@ -189,8 +189,13 @@ Namespace DevExpress.XtraBars.Navigation
             MyBase.New()
             Buttons = New NavButtonCollection(Me)
             ViewInfo = New TileNavPaneViewInfo(Me)
-            GripStyle = ToolStripGripStyle.Hidden : Dock = DockStyle.None : ImageScalingSize = New Size(24, 24)
-            AddHandler Appearance.Changed, Sub() Appearance.ApplyTo(Me)
+            GripStyle = ToolStripGripStyle.Hidden : Dock = DockStyle.None : ImageScalingSize = New Size(24, 24) : Renderer = New Painter
+            ' set through ToolStrip's own properties: Mono's ToolStrip keeps its colours apart from Control's
+            AddHandler Appearance.Changed, Sub()
+                                               If Not Appearance.BackColor.IsEmpty Then BackColor = Appearance.BackColor
+                                               If Not Appearance.ForeColor.IsEmpty Then ForeColor = Appearance.ForeColor
+                                               If Appearance.Font IsNot Control.DefaultFont Then Font = Appearance.Font
+                                           End Sub
         End Sub
         Public ReadOnly Property Buttons As NavButtonCollection
         Public ReadOnly Property ViewInfo As TileNavPaneViewInfo
@@ -199,6 +204,17 @@ Namespace DevExpress.XtraBars.Navigation
         Public ReadOnly Property OptionsPrimaryDropDown As New TileNavDropDownOptions
         Public ReadOnly Property OptionsSecondaryDropDown As New TileNavDropDownOptions
         Public Property ButtonPadding As Padding
+        ''' <summary>Paints the pane in its BackColor (the status colours of the caller).</summary>
+        Private Class Painter
+            Inherits ToolStripProfessionalRenderer
+            Protected Overrides Sub OnRenderToolStripBackground(e As ToolStripRenderEventArgs)
+                Using b As New SolidBrush(e.ToolStrip.BackColor)
+                    e.Graphics.FillRectangle(b, e.AffectedBounds)
+                End Using
+            End Sub
+            Protected Overrides Sub OnRenderToolStripBorder(e As ToolStripRenderEventArgs)
+            End Sub
+        End Class
         Public Sub BeginUpdate()
             SuspendLayout()
         End Sub
@@ -334,7 +350,7 @@ Namespace DevExpress.XtraBars.Navigation
     ''' <summary>A scrolling list of the elements: a group row toggles its entries, an entry row raises its Click.</summary>
     Public Class AccordionControl
         Inherits Panel
-        Private UpdateCount As Integer, _Selected As AccordionControlElement
+        Private UpdateCount As Integer, _Selected As AccordionControlElement, Pending As Boolean
         Public Event ContextButtonClick As ContextItemClickEventHandler
         Public Sub New()
             Elements = New AccordionElementCollection With {.Control = Me}
@@ -370,9 +386,17 @@ Namespace DevExpress.XtraBars.Navigation
             Next
             Return hi
         End Function
-        ''' <summary>Lays out one row per shown element (entries of expanded groups indented).</summary>
+        ''' <summary>Lays out one row per shown element (entries of expanded groups indented), once the current
+        ''' event is over (a row may be the one being clicked).</summary>
         Friend Sub Rebuild()
-            If UpdateCount > 0 Then Return
+            If UpdateCount > 0 OrElse Pending Then Return
+            If Not IsHandleCreated Then DoRebuild() : Return
+            Pending = True
+            BeginInvoke(New MethodInvoker(AddressOf DoRebuild))
+        End Sub
+        Private Sub DoRebuild()
+            Pending = False
+            If IsDisposed Then Return
             SuspendLayout()
             Dim old = Controls.Cast(Of Control).ToList()
             Controls.Clear()

@@ -175,6 +175,10 @@ Namespace DevExpress.XtraEditors
             If Not SameValue(e.NewValue, newValue) Then ShowValue()
             OnEditValueChanged(EventArgs.Empty)
         End Sub
+        ''' <summary>A value the user picked from a list: taken as entered, then shown.</summary>
+        Protected Sub ChooseValue(newValue As Object)
+            ChangeFromUser(newValue) : ShowValue()
+        End Sub
         Protected Overridable Sub OnEditValueChanging(e As ChangingEventArgs)
             RaiseEvent EditValueChanging(Me, e)
             _Properties.RaiseEditValueChanging(Me, e)
@@ -335,7 +339,7 @@ Namespace DevExpress.XtraEditors
             For Each eb In Properties.Buttons
                 If Not eb.Visible Then Continue For
                 Dim b As New Button With {.Image = eb.Image, .Text = If(eb.Image Is Nothing, eb.DisplayText(), ""), .Enabled = eb.Enabled,
-                    .Width = If(eb.Width > 0, eb.Width, 22), .Height = 20, .Margin = Padding.Empty, .FlatStyle = FlatStyle.Flat, .TabStop = False}
+                    .Width = If(eb.Width > 0, eb.Width, 24), .Height = Math.Max(22, Height), .Margin = Padding.Empty, .Padding = Padding.Empty, .TabStop = False}
                 Dim pressed = eb
                 AddHandler b.Click, Sub() PerformButtonClick(pressed)
                 Strip.Controls.Add(b)
@@ -389,7 +393,7 @@ Namespace DevExpress.XtraEditors
             For Each it In list
                 Dim mi As New ToolStripMenuItem(If(it, "").ToString())
                 Dim chosen = it
-                AddHandler mi.Click, Sub() ChangeFromUser(If(TypeOf chosen Is ImageComboBoxItem, DirectCast(chosen, ImageComboBoxItem).Value, chosen))
+                AddHandler mi.Click, Sub() ChooseValue(If(TypeOf chosen Is ImageComboBoxItem, DirectCast(chosen, ImageComboBoxItem).Value, chosen))
                 Popup.Items.Add(mi)
             Next
             Popup.Show(Me, New Point(0, Height))
@@ -413,7 +417,7 @@ Namespace DevExpress.XtraEditors
         Inherits PopupBaseEdit
         Public Sub New()
             AddHandler Popup.Closing, Sub(s, e) e.Cancel = (e.CloseReason = ToolStripDropDownCloseReason.ItemClicked)
-            AddHandler Popup.Closed, Sub() ChangeFromUser(String.Join(", ", Properties.Items.Where(Function(i) i.CheckState = CheckState.Checked).Select(Function(i) i.ToString())))
+            AddHandler Popup.Closed, Sub() ChooseValue(String.Join(", ", Properties.Items.Where(Function(i) i.CheckState = CheckState.Checked).Select(Function(i) i.ToString())))
         End Sub
         Protected Overrides Function CreateProperties() As RepositoryItem
             Return New RepositoryItemCheckedComboBoxEdit
@@ -460,7 +464,7 @@ Namespace DevExpress.XtraEditors
             Dim dd As New ToolStripDropDown
             dd.Items.Add(host)
             AddHandler cal.DateSelected, Sub(s, e)
-                                             ChangeFromUser(e.Start) : dd.Close()
+                                             ChooseValue(e.Start) : dd.Close()
                                          End Sub
             AddHandler dd.Closed, Sub() dd.Dispose()
             dd.Show(Me, New Point(0, Height))
