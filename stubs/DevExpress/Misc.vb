@@ -15,7 +15,6 @@ Namespace DevExpress.LookAndFeel
         Public Property SkinName As String = ""
         Public Property Style As LookAndFeelStyle = LookAndFeelStyle.Skin
         Public Property UseDefaultLookAndFeel As Boolean = True
-        Public Property UseWindowsXPTheme As Boolean
     End Class
 End Namespace
 

@@ -49,7 +49,6 @@ Namespace DevExpress.Utils
         Public Property UseFont As Boolean
         Public Property UseBorderColor As Boolean
         Public Property UseTextOptions As Boolean
-        Public Property UseImage As Boolean
     End Class
 
     Public Class TextOptions
@@ -61,12 +60,10 @@ Namespace DevExpress.Utils
     ''' <summary>Colours and font of a part; Changed lets the owning control apply them.</summary>
     Public Class AppearanceObject
         Private _BackColor As Color = Color.Empty, _ForeColor As Color = Color.Empty, _Font As Font = Control.DefaultFont
-        Public Event Changed As EventHandler
+        Friend Event Changed As EventHandler
         Public ReadOnly Property Options As New AppearanceOptions
         Public ReadOnly Property TextOptions As New TextOptions
         Public Property BorderColor As Color = Color.Empty
-        Public Property BackColor2 As Color = Color.Empty
-        Public Property Image As Image
         Public Property BackColor As Color
             Get
                 Return _BackColor
@@ -119,7 +116,7 @@ Namespace DevExpress.Utils
         Public Property FormatType As FormatType
         Public Property FormatString As String = ""
         Public Property Format As IFormatProvider
-        Public Function GetDisplayText(val As Object) As String
+        Friend Function GetDisplayText(val As Object) As String
             If val Is Nothing OrElse IsDBNull(val) Then Return ""
             If FormatString <> "" AndAlso TypeOf val Is IFormattable Then
                 Dim fs = FormatString
@@ -139,7 +136,6 @@ Namespace DevExpress.Utils
             If container IsNot Nothing Then container.Add(Me)
         End Sub
         Public ReadOnly Property Images As New ImageCollectionImages
-        Public Property ImageSize As New Size(16, 16)
         Public Property ImageStream As ImageCollectionStreamer
         Public Sub AddImage(image As Image)
             Images.Add(image, "")
@@ -159,7 +155,7 @@ Namespace DevExpress.Utils
         Public Sub Add(image As Image, key As String)
             _Images.Add(image) : Keys.Add(If(key, ""))
         End Sub
-        Public Sub Insert(index As Integer, image As Image, key As String)
+        Friend Sub Insert(index As Integer, image As Image, key As String)
             _Images.Insert(index, image) : Keys.Insert(index, If(key, ""))
         End Sub
         ''' <summary>Fills the list with blank images up to index, for keys set on images the designer stream would carry.</summary>
@@ -225,13 +221,12 @@ Namespace DevExpress.Utils
     ''' <summary>A small button shown over a control; the control raises ContextButtonClick with it.</summary>
     Public Class ContextButton
         Private _Visibility As ContextItemVisibility
-        Public Event Changed As EventHandler
+        Friend Event Changed As EventHandler
         Public Property Glyph As Image
         Public Property Id As Guid
         Public Property Name As String = ""
         Public Property Width As Integer
         Public Property Tag As Object
-        Public Property ToolTip As String = ""
         Public Property Visibility As ContextItemVisibility
             Get
                 Return _Visibility
@@ -244,7 +239,7 @@ Namespace DevExpress.Utils
 
     Public Class ContextItemCollection
         Inherits System.Collections.ObjectModel.Collection(Of ContextButton)
-        Public Event CollectionChanged As EventHandler
+        Friend Event CollectionChanged As EventHandler
         Protected Overrides Sub InsertItem(index As Integer, item As ContextButton)
             MyBase.InsertItem(index, item) : RaiseEvent CollectionChanged(Me, EventArgs.Empty)
         End Sub
@@ -262,12 +257,11 @@ Namespace DevExpress.Utils
 
     Public Class ContextItemClickEventArgs
         Inherits EventArgs
-        Public Sub New(item As ContextButton, screenBounds As Rectangle, dataItem As Object)
-            Me.Item = item : Me.ScreenBounds = screenBounds : Me.DataItem = dataItem
+        Public Sub New(item As ContextButton, screenBounds As Rectangle)
+            Me.Item = item : Me.ScreenBounds = screenBounds
         End Sub
         Public ReadOnly Property Item As ContextButton
         Public ReadOnly Property ScreenBounds As Rectangle
-        Public ReadOnly Property DataItem As Object
     End Class
 
     Public Delegate Sub ContextItemClickEventHandler(sender As Object, e As ContextItemClickEventArgs)
@@ -312,7 +306,6 @@ Namespace DevExpress.Utils
     ''' <summary>A panel that pops up over its owner and hides again.</summary>
     Public Class FlyoutPanel
         Inherits Panel
-        Public Property OwnerControl As Control
         Public ReadOnly Property IsPopupOpen As Boolean
             Get
                 Return Visible
@@ -341,6 +334,5 @@ Namespace DevExpress.Utils.VisualEffects
         Public Sub New(container As IContainer)
             If container IsNot Nothing Then container.Add(Me)
         End Sub
-        Public Property Owner As Control
     End Class
 End Namespace

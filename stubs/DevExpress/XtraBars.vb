@@ -101,7 +101,7 @@ Namespace DevExpress.XtraBars
                 _Enabled = value : RaiseEvent Changed(Me, EventArgs.Empty)
             End Set
         End Property
-        Public Sub PerformClick()
+        Friend Sub PerformClick()
             RaiseEvent ItemClick(If(CObj(Manager), Me), New ItemClickEventArgs(Me, Nothing))
         End Sub
         Friend ReadOnly Property IsShown As Boolean
@@ -171,7 +171,7 @@ Namespace DevExpress.XtraBars
             Me.Item = item : Me.BeginGroup = beginGroup
         End Sub
         Public ReadOnly Property Item As BarItem
-        Public ReadOnly Property BeginGroup As Boolean
+        Friend ReadOnly Property BeginGroup As Boolean
     End Class
 
     Public Class LinkPersistInfoCollection
@@ -302,7 +302,7 @@ Namespace DevExpress.XtraBars
         ''' <summary>Shows each bar as a tool strip in the dock control of its side (or on the form).</summary>
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             For Each b In Bars
-                Dim side = CType(b.DockStyle, DockStyle)
+                Dim side = {DockStyle.None, DockStyle.Left, DockStyle.Top, DockStyle.Right, DockStyle.Bottom, DockStyle.None}(b.DockStyle)
                 Dim host As Control = DockControls.FirstOrDefault(Function(d) d.Dock = side)
                 Dim ts = b.CreateStrip()
                 If host Is Nothing Then
@@ -332,7 +332,7 @@ Namespace DevExpress.XtraBars
                 AddItem(i)
             Next
         End Sub
-        Public Sub AddItem(item As BarItem)
+        Private Sub AddItem(item As BarItem)
             If Manager IsNot Nothing AndAlso item.Manager Is Nothing Then Manager.Items.Add(item)
             Links.Add(item)
         End Sub

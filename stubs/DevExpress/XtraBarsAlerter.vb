@@ -17,9 +17,6 @@ Namespace DevExpress.XtraBars.Alerter
     End Class
 
     Public Class AlertButton
-        Public Property Name As String = ""
-        Public Property Hint As String = ""
-        Public Property Image As Image
         Public Property Visible As Boolean = True
     End Class
 

@@ -438,7 +438,7 @@ Namespace DevExpress.XtraBars.Navigation
             End If
             If el.ContextButtons.Count > 0 Then
                 Dim strip As New ContextButtonStrip With {.Dock = DockStyle.Right}
-                strip.Fill(el.ContextButtons, Sub(item, bounds) RaiseEvent ContextButtonClick(Me, New ContextItemClickEventArgs(item, bounds, el)))
+                strip.Fill(el.ContextButtons, Sub(item, bounds) RaiseEvent ContextButtonClick(Me, New ContextItemClickEventArgs(item, bounds)))
                 row.Controls.Add(strip)
             End If
             Return row

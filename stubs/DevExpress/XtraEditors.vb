@@ -44,7 +44,6 @@ Namespace DevExpress.XtraEditors
         Public Sub New()
             AutoScroll = True
         End Sub
-        Public ReadOnly Property LookAndFeel As New LookAndFeel.UserLookAndFeel
     End Class
 
     Public Class PanelControl
@@ -81,7 +80,6 @@ Namespace DevExpress.XtraEditors
             AddHandler Appearance.Changed, Sub() Appearance.ApplyTo(Me)
         End Sub
         Public ReadOnly Property Appearance As New AppearanceObject
-        Public ReadOnly Property LookAndFeel As New LookAndFeel.UserLookAndFeel
         Public Shadows Property AutoSizeMode As LabelAutoSizeMode
         Public Property ToolTip As String
             Get
@@ -168,7 +166,7 @@ Namespace DevExpress.XtraEditors
         ''' <summary>A value the user entered: EditValueChanging may cancel or change it; then it is taken.</summary>
         Protected Sub ChangeFromUser(newValue As Object)
             If SameValue(newValue, _EditValue) Then Return
-            Dim e As New ChangingEventArgs(_EditValue, newValue)
+            Dim e As New ChangingEventArgs(newValue)
             OnEditValueChanging(e)
             If e.Cancel Then ShowValue() : Return
             _EditValue = e.NewValue
@@ -207,15 +205,9 @@ Namespace DevExpress.XtraEditors
                 _Properties.BorderStyle = value
             End Set
         End Property
-        Public Property ToolTip As String = ""
         Public Shadows Function Focus() As Boolean
             Return If(Inner, CType(Me, Control)).Focus()
         End Function
-        Public Shadows ReadOnly Property Focused As Boolean
-            Get
-                Return ContainsFocus
-            End Get
-        End Property
         Public Overrides Property BackColor As Color
             Get
                 Return MyBase.BackColor
@@ -338,15 +330,15 @@ Namespace DevExpress.XtraEditors
             Strip.Controls.Clear()
             For Each eb In Properties.Buttons
                 If Not eb.Visible Then Continue For
-                Dim b As New Button With {.Image = eb.Image, .Text = If(eb.Image Is Nothing, eb.DisplayText(), ""), .Enabled = eb.Enabled,
-                    .Width = If(eb.Width > 0, eb.Width, 24), .Height = Math.Max(22, Height), .Margin = Padding.Empty, .Padding = Padding.Empty, .TabStop = False}
+                Dim b As New Button With {.Image = eb.Image, .Text = If(eb.Image Is Nothing, eb.DisplayText(), ""),
+                    .Width = 24, .Height = Math.Max(22, Height), .Margin = Padding.Empty, .Padding = Padding.Empty, .TabStop = False}
                 Dim pressed = eb
                 AddHandler b.Click, Sub() PerformButtonClick(pressed)
                 Strip.Controls.Add(b)
             Next
         End Sub
         ''' <summary>Presses a button: ButtonPressed, then ButtonClick (the editor's and its Properties').</summary>
-        Public Sub PerformButtonClick(button As EditorButton)
+        Friend Sub PerformButtonClick(button As EditorButton)
             Dim e As New ButtonPressedEventArgs(button)
             RaiseEvent ButtonPressed(Me, e) : Properties.RaiseButtonPressed(Me, e)
             RaiseEvent ButtonClick(Me, e) : Properties.RaiseButtonClick(Me, e)
@@ -448,14 +440,6 @@ Namespace DevExpress.XtraEditors
         Protected Overrides Function CreateProperties() As RepositoryItem
             Return New RepositoryItemDateEdit
         End Function
-        Public Property DateTime As Date
-            Get
-                Return If(TypeOf EditValue Is Date, CDate(EditValue), Date.MinValue)
-            End Get
-            Set(value As Date)
-                EditValue = value
-            End Set
-        End Property
         Public Overrides Sub ShowPopup()
             If MyBase.Properties.ReadOnly Then Return
             Dim cal As New MonthCalendar With {.MaxSelectionCount = 1}
@@ -475,8 +459,6 @@ Namespace DevExpress.XtraEditors
     Public Class CheckEdit
         Inherits BaseEdit
         Private ReadOnly Box As New CheckBox
-        Public Event CheckedChanged As EventHandler
-        Public Event CheckStateChanged As EventHandler
         Public Sub New()
             SetInner(Box)
             AddHandler Box.CheckedChanged, AddressOf BoxChanged
@@ -503,8 +485,7 @@ Namespace DevExpress.XtraEditors
             RaiseChecked()
         End Sub
         Private Sub RaiseChecked()
-            RaiseEvent CheckedChanged(Me, EventArgs.Empty)
-            RaiseEvent CheckStateChanged(Me, EventArgs.Empty) : Properties.RaiseCheckStateChanged(Me, EventArgs.Empty)
+            Properties.RaiseCheckStateChanged(Me, EventArgs.Empty)
         End Sub
         Protected Overrides Sub ShowValue()
             Updating = True
@@ -515,16 +496,8 @@ Namespace DevExpress.XtraEditors
         End Sub
         Protected Overrides Sub OnPropertiesChanged()
             MyBase.OnPropertiesChanged()
-            If Box IsNot Nothing Then Box.AutoCheck = Not Properties.ReadOnly : Box.Text = Properties.Caption
+            If Box IsNot Nothing Then Box.AutoCheck = Not Properties.ReadOnly
         End Sub
-        Public Overrides Property Text As String
-            Get
-                Return Properties.Caption
-            End Get
-            Set(value As String)
-                Properties.Caption = value : Box.Text = value
-            End Set
-        End Property
     End Class
 
     ''' <summary>A picture box; EditValue is the image, or its bytes with PictureStoreMode.ByteArray.
@@ -553,7 +526,7 @@ Namespace DevExpress.XtraEditors
                 RemoveHandler b.Changed, AddressOf ButtonChanged
                 AddHandler b.Changed, AddressOf ButtonChanged
             Next
-            Strip.Fill(Properties.ContextButtons, Sub(item, bounds) RaiseEvent ContextButtonClick(Me, New ContextItemClickEventArgs(item, bounds, Nothing)))
+            Strip.Fill(Properties.ContextButtons, Sub(item, bounds) RaiseEvent ContextButtonClick(Me, New ContextItemClickEventArgs(item, bounds)))
             Strip.Left = Width - Strip.Width : Strip.BringToFront()
         End Sub
         Private Sub ButtonChanged(sender As Object, e As EventArgs)

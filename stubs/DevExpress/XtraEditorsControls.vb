@@ -75,18 +75,14 @@ Namespace DevExpress.XtraEditors.Controls
 
     ''' <summary>A button of a button editor; the editor raises ButtonClick/ButtonPressed with it.</summary>
     Public Class EditorButton
-        Private _Kind As ButtonPredefines = ButtonPredefines.Ellipsis, _Visible As Boolean = True, _Image As Image, _Caption As String = "", _Enabled As Boolean = True
+        Private _Kind As ButtonPredefines = ButtonPredefines.Ellipsis, _Visible As Boolean = True, _Image As Image
         Friend Owner As EditorButtonCollection
-        Public Event Changed As EventHandler
         Public Sub New()
         End Sub
         Public Sub New(kind As ButtonPredefines)
             _Kind = kind
         End Sub
         Public Property Tag As Object
-        Public Property ToolTip As String = ""
-        Public Property Width As Integer = -1
-        Public Property IsLeft As Boolean
         Public ReadOnly Property Index As Integer
             Get
                 Return If(Owner Is Nothing, -1, Owner.IndexOf(Me))
@@ -108,14 +104,6 @@ Namespace DevExpress.XtraEditors.Controls
                 _Visible = value : OnChanged()
             End Set
         End Property
-        Public Property Enabled As Boolean
-            Get
-                Return _Enabled
-            End Get
-            Set(value As Boolean)
-                _Enabled = value : OnChanged()
-            End Set
-        End Property
         Public Property Image As Image
             Get
                 Return _Image
@@ -124,21 +112,11 @@ Namespace DevExpress.XtraEditors.Controls
                 _Image = value : OnChanged()
             End Set
         End Property
-        Public Property Caption As String
-            Get
-                Return _Caption
-            End Get
-            Set(value As String)
-                _Caption = value : OnChanged()
-            End Set
-        End Property
         Private Sub OnChanged()
-            RaiseEvent Changed(Me, EventArgs.Empty)
             If Owner IsNot Nothing Then Owner.OnChanged()
         End Sub
         ''' <summary>The text shown on the button when it has no image.</summary>
         Friend Function DisplayText() As String
-            If _Caption <> "" Then Return _Caption
             Select Case _Kind
                 Case ButtonPredefines.Combo, ButtonPredefines.DropDown : Return "▼"
                 Case ButtonPredefines.Plus : Return "+"
@@ -158,7 +136,7 @@ Namespace DevExpress.XtraEditors.Controls
 
     Public Class EditorButtonCollection
         Inherits Collection(Of EditorButton)
-        Public Event CollectionChanged As EventHandler
+        Friend Event CollectionChanged As EventHandler
         Friend Sub OnChanged()
             RaiseEvent CollectionChanged(Me, EventArgs.Empty)
         End Sub
@@ -196,10 +174,9 @@ Namespace DevExpress.XtraEditors.Controls
 
     Public Class ChangingEventArgs
         Inherits System.ComponentModel.CancelEventArgs
-        Public Sub New(oldValue As Object, newValue As Object)
-            Me.OldValue = oldValue : Me.NewValue = newValue
+        Public Sub New(newValue As Object)
+            Me.NewValue = newValue
         End Sub
-        Public ReadOnly Property OldValue As Object
         Public Property NewValue As Object
     End Class
 
@@ -233,7 +210,7 @@ Namespace DevExpress.XtraEditors.Controls
             Me.Value = value
         End Sub
         Public Property Value As Object
-        Public Property CheckState As CheckState
+        Friend Property CheckState As CheckState
         Public Overrides Function ToString() As String
             Return If(Value, "").ToString()
         End Function

@@ -276,7 +276,6 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property NullStyle As StyleIndeterminate
         Public Property ValueChecked As Object = True
         Public Property ValueUnchecked As Object = False
-        Public Property Caption As String = ""
         Friend Sub RaiseCheckStateChanged(editor As Object, e As EventArgs)
             RaiseEvent CheckStateChanged(editor, e)
         End Sub
