@@ -441,10 +441,9 @@ Partial Class CTabella
 
 #Region "Eventi della griglia e dei bottoni"
 
-    Private Sub BarraBottoni_ItemClicked(sender As Object, e As ToolStripItemClickedEventArgs) Handles BarraBottoni.ItemClicked
-        Dim Verbo As String = If(e.ClickedItem.Tag, "").ToString
+    Private Sub PremutoBottone(sender As Object, e As EventArgs) Handles BottoneAggiungi.Click, BottoneElimina.Click, BottoneSu.Click, BottoneGiu.Click, BottonePromemoria.Click, BottoneGuida.Click
+        Dim Verbo As String = CType(sender, ToolStripItem).Tag
         Select Case Verbo
-            Case ""
             Case "SU"
                 SpostaRiga(-1)
             Case "GIU"
@@ -453,7 +452,7 @@ Partial Class CTabella
                 RaiseEvent PremutoGuida(Me)
             Case Else
                 VistaGriglia.CloseEditor()
-                RaiseEvent EventoBottonePremuto(Me, New DevExpress.XtraBars.Docking2010.ButtonEventArgs(e.ClickedItem), Verbo)
+                RaiseEvent EventoBottonePremuto(Me, New DevExpress.XtraBars.Docking2010.ButtonEventArgs(sender), Verbo)
                 If IsNothing(Dettaglio) Then Exit Sub
                 If Verbo = "AGGIUNGI" Then AggiungiRiga(True)
                 If Verbo = "ELIMINA" Then EliminaRighe()
@@ -654,7 +653,9 @@ Partial Class CTabella
     End Property
 
     Public Sub AggiungiBottone(Caption As String, Verbo As String, Immagine As Image)
-        BarraBottoni.Items.Add(New ToolStripButton(Caption, Immagine) With {.Tag = Verbo, .ToolTipText = If(Caption = "", Verbo, Caption)})
+        Dim B As New ToolStripButton(Caption, Immagine) With {.Tag = Verbo, .ToolTipText = If(Caption = "", Verbo, Caption)}
+        AddHandler B.Click, AddressOf PremutoBottone
+        BarraBottoni.Items.Add(B)
     End Sub
 
     Private _VisualizzaBottoni As Boolean = True
