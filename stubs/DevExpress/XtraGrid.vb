@@ -15,7 +15,7 @@ Namespace DevExpress.XtraGrid
         Implements ISupportInitialize
 
         Public Const InvalidRowHandle As Integer = Integer.MinValue
-        Public Const AutoFilterRowHandle As Integer = -999997
+        Public Const AutoFilterRowHandle As Integer = Integer.MinValue + 2
         Public Const NewItemRowHandle As Integer = Integer.MinValue + 1
 
         Friend ReadOnly Tabella As New DataGridView
@@ -29,8 +29,12 @@ Namespace DevExpress.XtraGrid
             Controls.Add(Tabella)
             Controls.Add(Filtri)
             Controls.Add(Piede)
-            MainView = New GridView
+            _Predefinita = New GridView
+            MainView = _Predefinita
         End Sub
+
+        ''' <summary>The view made with the control; it leaves the collection when code sets another.</summary>
+        Private _Predefinita As BaseView
 
         Public ReadOnly Property ViewCollection As New ViewCollection(Me)
 
@@ -41,6 +45,7 @@ Namespace DevExpress.XtraGrid
             Set(value As BaseView)
                 If value Is _MainView Then Return
                 If _MainView IsNot Nothing Then _MainView.Scollega()
+                If _MainView Is _Predefinita AndAlso _Predefinita IsNot Nothing Then ViewCollection.Remove(_Predefinita) : _Predefinita = Nothing
                 _MainView = value
                 If value IsNot Nothing Then
                     If Not ViewCollection.Contains(value) Then ViewCollection.Add(value)

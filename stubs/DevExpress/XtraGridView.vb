@@ -116,7 +116,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private ReadOnly _FiltriUtente As New Dictionary(Of String, String)
         Private _Focus As Integer
         Private ReadOnly _Selezione As New HashSet(Of Integer)
-        Private _Sincronizzo As Boolean
+        Private _Sincronizzo As Boolean, _Legando As Boolean
         Private _ColonneDaRifare As Boolean
         Private _Editor As Control, _EditorRiga As Integer, _EditorColonna As GridColumn, _EditorIniziale As Object
 
@@ -160,11 +160,12 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 Next
             End If
             _Selezione.Clear()
-            _Focus = 0
-            ApplicaFiltroOrdine()
             _ColonneDaRifare = True
             _Sincronizzo = True
             Try
+                ApplicaFiltroOrdine()
+                _Focus = 0
+                _Legando = True
                 _Dgv.DataSource = _Dati
                 RifaiColonne()
             Finally
@@ -193,6 +194,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 AddHandler g.CellMouseClick, AddressOf ClickCella
                 AddHandler g.CellMouseDoubleClick, AddressOf DoppioClickCella
                 AddHandler g.MouseDown, AddressOf GrigliaMouseDown
+                AddHandler g.Click, AddressOf GrigliaClick
                 AddHandler g.MouseUp, AddressOf GrigliaMouseUp
                 AddHandler g.MouseMove, AddressOf GrigliaMouseMove
                 AddHandler g.MouseLeave, AddressOf GrigliaMouseLeave
@@ -205,12 +207,14 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 AddHandler g.SelectionChanged, AddressOf SelezioneCambiata
                 AddHandler g.DataError, AddressOf ErroreDati
                 AddHandler g.HandleCreated, AddressOf GrigliaCreata
+                AddHandler g.DataBindingComplete, AddressOf LegameFatto
             Else
                 RemoveHandler g.CellFormatting, AddressOf FormattaCella
                 RemoveHandler g.CurrentCellChanged, AddressOf CellaCorrenteCambiata
                 RemoveHandler g.CellMouseClick, AddressOf ClickCella
                 RemoveHandler g.CellMouseDoubleClick, AddressOf DoppioClickCella
                 RemoveHandler g.MouseDown, AddressOf GrigliaMouseDown
+                RemoveHandler g.Click, AddressOf GrigliaClick
                 RemoveHandler g.MouseUp, AddressOf GrigliaMouseUp
                 RemoveHandler g.MouseMove, AddressOf GrigliaMouseMove
                 RemoveHandler g.MouseLeave, AddressOf GrigliaMouseLeave
@@ -223,12 +227,20 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 RemoveHandler g.SelectionChanged, AddressOf SelezioneCambiata
                 RemoveHandler g.DataError, AddressOf ErroreDati
                 RemoveHandler g.HandleCreated, AddressOf GrigliaCreata
+                RemoveHandler g.DataBindingComplete, AddressOf LegameFatto
                 g.DataSource = Nothing
             End If
         End Sub
 
         Private Sub GrigliaCreata(sender As Object, e As EventArgs)
             GridControl?.BeginInvoke(New MethodInvoker(AddressOf SincronizzaFocus))
+        End Sub
+
+        ''' <summary>The grid got its rows: it shows the focus the view kept meanwhile.</summary>
+        Private Sub LegameFatto(sender As Object, e As DataGridViewBindingCompleteEventArgs)
+            If Not _Legando Then Return
+            _Legando = False
+            SincronizzaFocus()
         End Sub
 
         Private Sub DatiCambiati(sender As Object, e As ListChangedEventArgs)
@@ -331,19 +343,34 @@ Namespace DevExpress.XtraGrid.Views.Grid
                     parti.Add("CONVERT([" & f.Key.Replace("]", "\]") & "], 'System.String') LIKE '" & f.Value.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]") & "%'")
                 End If
             Next
+            Dim focusPrima = GetDataRow(FocusedRowHandle)
             Dim filtro = String.Join(" AND ", parti)
             Dim ordine = String.Join(", ", Columns.Cast(Of GridColumn).Where(Function(c) c.SortOrder <> DevExpress.Data.ColumnSortOrder.None AndAlso _Tabella.Columns.Contains(c.FieldName)).OrderBy(Function(c) c.SortIndex).Select(Function(c) "[" & c.FieldName & "]" & If(c.SortOrder = DevExpress.Data.ColumnSortOrder.Descending, " DESC", " ASC")))
             If ordine = "" Then ordine = _OrdineBase
+            Dim primaF = _Sincronizzo
+            _Sincronizzo = True
             Try
                 If _Dati.RowFilter <> filtro Then _Dati.RowFilter = filtro
             Catch ex As Exception
                 _Dati.RowFilter = _FiltroBase
+            Finally
+                _Sincronizzo = primaF
             End Try
+            Dim prima = _Sincronizzo
+            _Sincronizzo = True
             Try
                 If _Dati.Sort <> ordine Then _Dati.Sort = ordine
             Catch ex As Exception
                 _Dati.Sort = ""
+            Finally
+                _Sincronizzo = prima
             End Try
+            ' The focus stays on the same data row when it is still shown.
+            Dim h = If(focusPrima Is Nothing, GridControl.InvalidRowHandle, GetRowHandleOf(focusPrima))
+            _Focus = Math.Max(h, 0)
+            If h < 0 AndAlso focusPrima IsNot Nothing AndAlso RowCount > 0 AndAlso Not _Sincronizzo Then
+                RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(GridControl.InvalidRowHandle, 0))
+            End If
         End Sub
 
         Private Sub ClickIntestazione(sender As Object, e As DataGridViewCellMouseEventArgs)
@@ -574,7 +601,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
 
         Private _ColonnaPrima As GridColumn
         Private Sub CellaCorrenteCambiata(sender As Object, e As EventArgs)
-            If _Sincronizzo OrElse _Dgv.CurrentCell Is Nothing Then Return
+            If _Sincronizzo OrElse _Legando OrElse _Dgv.CurrentCell Is Nothing Then Return
             Dim prima = FocusedRowHandle
             Dim nuova = _Dgv.CurrentCell.RowIndex
             If nuova <> prima Then
@@ -641,8 +668,16 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Sub
 
         Public Sub RefreshRow(rowHandle As Integer)
+            ' An unchanged editor over a cell that the code rewrote would show the old value: it closes.
+            If _Editor IsNot Nothing AndAlso _EditorRiga = rowHandle AndAlso Uguali(ValoreEditor(), _EditorIniziale) AndAlso Not Uguali(GetRowCellValue(rowHandle, _EditorColonna), _EditorIniziale) Then HideEditor()
             If Viva AndAlso IsValidRowHandle(rowHandle) Then _Dgv.InvalidateRow(rowHandle)
         End Sub
+
+        Private Shared Function Uguali(a As Object, b As Object) As Boolean
+            If a Is Nothing Then a = DBNull.Value
+            If b Is Nothing Then b = DBNull.Value
+            Return Object.Equals(a, b)
+        End Function
 
         Public Sub MoveFirst()
             FocusedRowHandle = 0
@@ -780,13 +815,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
 
 #Region "Editing"
 
-        Public Property Editable As Boolean
+        Public ReadOnly Property Editable As Boolean
             Get
                 Return OptionsBehavior.Editable AndAlso Not OptionsBehavior.ReadOnly
             End Get
-            Set(value As Boolean)
-                OptionsBehavior.Editable = value
-            End Set
         End Property
 
         Private Function Modificabile(c As GridColumn) As Boolean
@@ -882,7 +914,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public Function PostEditor() As Boolean
             If _Editor Is Nothing Then Return True
             Dim v = ValoreEditor()
-            If Object.Equals(v, _EditorIniziale) OrElse (IsDBNull(If(v, DBNull.Value)) AndAlso IsDBNull(If(_EditorIniziale, DBNull.Value))) Then Return True
+            If Uguali(v, _EditorIniziale) Then Return True
             _EditorIniziale = v
             ScriviCella(_EditorRiga, _EditorColonna, v)
             Return True
@@ -954,6 +986,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Private Sub GrigliaMouseDown(sender As Object, e As MouseEventArgs)
             Dim p = NellaVista(e.Location)
             AlzaMouseDown(New MouseEventArgs(e.Button, e.Clicks, p.X, p.Y, e.Delta))
+        End Sub
+
+        Private Sub GrigliaClick(sender As Object, e As EventArgs)
             AlzaClick(e)
         End Sub
 
@@ -1060,7 +1095,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
             ApplicaFiltroOrdine()
             SincronizzaFocus()
             AggiornaPiede()
-            RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(GridControl.InvalidRowHandle, FocusedRowHandle))
         End Sub
 
         Public Sub UpdateSummary()
