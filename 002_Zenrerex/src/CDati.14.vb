@@ -697,9 +697,10 @@ Partial Friend Class CDati
 
         Catch ex As Exception
             ' Any exception, including one from File.Copy or Open above, is recorded in errore
-            ' with code E0212 and the exception message.
+            ' with code E0212 and the exception message, and the step fails.
             errore.CodiceErrore = "E0212"
             errore.MessaggioErrore = ex.Message
+            Return False
         End Try
         Return True
 

@@ -18,7 +18,7 @@ Partial Friend Class FMain
 
 
 
-    Public Function SincronizzaMAIN(ByRef errore As CPocketSell.CErrore, Optional NavEtichetta As NavButton = Nothing, Optional BarraEtichetta As TileNavPane = Nothing, Optional Invisibile As Boolean = False, Optional ChiusuraProgramma As Boolean = False) As Boolean
+    Public Function SincronizzaMAIN(ByRef errore As CPocketSell.CErrore, Optional NavEtichetta As NavButton = Nothing, Optional BarraEtichetta As TileNavPane = Nothing, Optional Invisibile As Boolean = False, Optional ChiusuraProgramma As Boolean = False, Optional TIDInizio As Double = -1) As Boolean
 
         errore.Reset()
 
@@ -41,7 +41,7 @@ Partial Friend Class FMain
             TableLayoutPanel2.Visible = False
 
             If Invisibile = False Then
-                Me.AggiornaStatus(NT.TR("SYNC"), NT.TR("SYNCPROGRESS")) = True
+                Me.VisualizzaAttesa(NT.TR("SYNC"), NT.TR("SYNCPROGRESS")) = True
             End If
 
 
@@ -73,8 +73,8 @@ Partial Friend Class FMain
             Dim OpzioniBase As Boolean = NT.Sistema.OpzioniBase
 
             Dim Sin As New CSincro
-            If Sin.Sincronizza(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, errore, -1, NavEtichetta, BarraEtichetta, Invisibile) = False Then
-                Me.AggiornaStatus("", "") = False
+            If Sin.Sincronizza(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, errore, TIDInizio, NavEtichetta, BarraEtichetta, Invisibile) = False Then
+                Me.VisualizzaAttesa("", "") = False
                 ' The dialog only appears for these three codes, only when the sync is not
                 ' invisible, and only for an administrator.
                 If (errore.CodiceErrore = "414" Or errore.CodiceErrore = "413" Or errore.CodiceErrore = "420") And Invisibile = False Then
@@ -190,13 +190,13 @@ Partial Friend Class FMain
                 ' scripts.
                 If Forms = True Then
                     If GeneraMenu(True, errore) = False Then
-                        Me.AggiornaStatus("", "") = False
+                        Me.VisualizzaAttesa("", "") = False
                         TableLayoutPanel2.Visible = True
                         PictureBox1.Visible = False
                         Return False
                     End If
                 Else
-                    Me.AggiornaStatus("", "") = False
+                    Me.VisualizzaAttesa("", "") = False
                     For Each nome As String In ListaAnagraficheDaAggiornare
                         ForzaAggiornaAnagrafica(nome, errore)
                     Next
@@ -256,7 +256,7 @@ Partial Friend Class FMain
             End If
 
 
-            Me.AggiornaStatus("", "") = False
+            Me.VisualizzaAttesa("", "") = False
             TableLayoutPanel2.Visible = True
             PictureBox1.Visible = False
 
