@@ -149,7 +149,7 @@ Partial Friend Class FMain
             If Precedente.CN.State <> ConnectionState.Open Then Precedente.CN.Open()
             Exit Sub
         End If
-        If Not Precedente Is NT.Sistema AndAlso Precedente.CN.State <> ConnectionState.Closed Then Precedente.CN.Close()
+        If Precedente IsNot NT.Sistema AndAlso Precedente.CN.State <> ConnectionState.Closed Then Precedente.CN.Close()
         DB.ElencoTabelleDB.Clear()
         DB.CaricaTabelleBase(NT.Sistema, Errore)
         AggiornaTitoloForm()

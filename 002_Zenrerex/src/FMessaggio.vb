@@ -29,6 +29,9 @@ Friend Class FMessaggio
     Public Sub Imposta(ByVal Messaggio As String, ByVal Pulsanti As TipoPulsanti, ByVal Icona As TipoIcona)
         Text = MMain.NomeProgramma
         LabelControl1.Text = Messaggio
+        ' A long text makes the window taller.
+        LabelControl1.Height = Math.Max(70, LabelControl1.GetPreferredSize(New Size(LabelControl1.Width, 0)).Height)
+        ClientSize = New Size(ClientSize.Width, LabelControl1.Bottom + 12 + FlowLayoutPanel1.Height)
         Select Case Icona
             Case TipoIcona.Domanda : PictureBox1.Image = SystemIcons.Question.ToBitmap
             Case TipoIcona.Critico : PictureBox1.Image = SystemIcons.Warning.ToBitmap

@@ -21,7 +21,7 @@ Friend Class FSplash
         MostraSchermata()
         If SchermateIniziali > 1 Then Timer1.Start()
         AggiungiLink(DescrizioneLinkSito, LinkSito, My.Resources.Resources.razzo32)
-        AggiungiLink(NT.TR("BOOK"), LinkManuale, My.Resources.Resources.book32)
+        AggiungiLink(NT.TR("MANUAL"), LinkManuale, My.Resources.Resources.book32)
         AggiungiLink(NT.TR("ASKFORASSISTANCE"), LinkSupportoOnLine, My.Resources.Resources.help32b)
         AggiungiLink(NT.TR("LICENSE"), LinkLicenza, My.Resources.Resources.diskette32)
         AggiungiLink(NT.TR("FORGOTPASSWORD"), LinkResetPW, My.Resources.Resources.anonymous_1_32)

@@ -40,7 +40,7 @@ Friend Class FStart
         LabelControl5.Text = NT.TR("PASSWORD")
         LabelControl6.Text = NT.TR("REPEATPASSWORD")
         SimpleButton1.Text = NT.TR("OK")
-        For Each c As Control In {LabelControl2, TextEdit1, LabelControl4, TextEdit3, LabelControl5, TextEdit4, LabelControl6, TextEdit5}
+        For Each c As Control In New Control() {LabelControl2, TextEdit1, LabelControl4, TextEdit3, LabelControl5, TextEdit4, LabelControl6, TextEdit5}
             c.Visible = NuovoAccount
         Next
         If Storia = TipoStoria.AggiungiTemplateDAFile Then TextEdit2.Text = NT.SmontaPercorso(FileTemplate).NomeFile
