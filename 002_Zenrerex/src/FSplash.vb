@@ -50,9 +50,9 @@ Friend Class FSplash
     Private Sub MostraSchermata()
         Dim Sfondi() As Color = {SchermataInizialebk1, SchermataInizialebk2, SchermataInizialebk3}
         Dim Testi() As Color = {SchermataInizialefc1, SchermataInizialefc2, SchermataInizialefc3}
-        Schermata = (Schermata + 1) Mod Math.Max(1, Math.Min(SchermateIniziali, Sfondi.Length))
         PanelControl1.BackColor = Sfondi(Schermata)
         LabelControl1.ForeColor = Testi(Schermata)
+        Schermata = (Schermata + 1) Mod Math.Max(1, Math.Min(SchermateIniziali, Sfondi.Length))
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
