@@ -130,6 +130,7 @@ Namespace DevExpress.Utils
     ''' <summary>Images with optional keys, in the order they were added.</summary>
     Public Class ImageCollection
         Inherits Component
+        Implements ISupportInitialize
         Public Sub New()
         End Sub
         Public Sub New(container As IContainer)
@@ -142,6 +143,10 @@ Namespace DevExpress.Utils
         End Sub
         Public Sub AddImage(image As Image, key As String)
             Images.Add(image, key)
+        End Sub
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
         Public Sub InsertGalleryImage(name As String, path As String, image As Image, index As Integer)
             Images.Pad(index) : Images.Insert(index, image, name)

@@ -350,6 +350,7 @@ Namespace DevExpress.XtraBars.Navigation
     ''' <summary>A scrolling list of the elements: a group row toggles its entries, an entry row raises its Click.</summary>
     Public Class AccordionControl
         Inherits Panel
+        Implements ISupportInitialize
         Private UpdateCount As Integer, _Selected As AccordionControlElement, Pending As Boolean
         Public Event ContextButtonClick As ContextItemClickEventHandler
         Public Sub New()
@@ -373,10 +374,10 @@ Namespace DevExpress.XtraBars.Navigation
             Dim g As New AccordionControlElement With {.Style = ElementStyle.Group}
             Elements.Add(g) : Return g
         End Function
-        Public Sub BeginUpdate()
+        Public Sub BeginUpdate() Implements ISupportInitialize.BeginInit
             UpdateCount += 1
         End Sub
-        Public Sub EndUpdate()
+        Public Sub EndUpdate() Implements ISupportInitialize.EndInit
             UpdateCount = Math.Max(0, UpdateCount - 1) : Rebuild()
         End Sub
         Public Function CalcHitInfo(pt As Point) As AccordionControlHitInfo

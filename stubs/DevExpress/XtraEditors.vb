@@ -205,8 +205,10 @@ Namespace DevExpress.XtraEditors
                 _Properties.BorderStyle = value
             End Set
         End Property
+        ''' <summary>Focuses the inner control, or the editor itself where the inner one takes no focus.</summary>
         Public Shadows Function Focus() As Boolean
-            Return If(Inner, CType(Me, Control)).Focus()
+            If Inner IsNot Nothing AndAlso Inner.CanSelect Then Return Inner.Focus()
+            Return MyBase.Focus()
         End Function
         Public Overrides Property BackColor As Color
             Get
@@ -510,6 +512,8 @@ Namespace DevExpress.XtraEditors
         Public Sub New()
             Controls.Add(Strip)
             SetInner(Box)
+            SetStyle(ControlStyles.Selectable, True) : TabStop = True
+            AddHandler Box.MouseDown, Sub() Focus()
             AddHandler Properties.ContextButtons.CollectionChanged, Sub() ShowButtons()
             AddHandler Resize, Sub() Strip.Left = Width - Strip.Width
         End Sub
