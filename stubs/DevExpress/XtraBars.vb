@@ -338,6 +338,7 @@ Namespace DevExpress.XtraBars
         End Sub
         Public Sub ShowPopup(screenPoint As Point)
             If Manager IsNot Nothing Then Links.RemoveAll(Function(i) i.Manager IsNot Manager)
+            If Links.Count = 0 Then Return
             Dim menu As New ContextMenuStrip
             For Each i In Links
                 menu.Items.Add(i.CreateStripItem(True, False))

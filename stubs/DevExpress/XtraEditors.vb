@@ -129,7 +129,6 @@ Namespace DevExpress.XtraEditors
         End Sub
         ''' <summary>Shows the settings of Properties (read-only, buttons...) in the inner control.</summary>
         Protected Overridable Sub OnPropertiesChanged()
-            If Inner IsNot Nothing Then Inner.Enabled = True
         End Sub
         ''' <summary>Places the inner control and forwards its input events as the editor's own.</summary>
         Protected Sub SetInner(c As Control)
@@ -553,7 +552,11 @@ Namespace DevExpress.XtraEditors
         Protected Overrides Sub ShowValue()
             Dim v = EditValue
             If TypeOf v Is Byte() Then
-                Box.Image = Drawing.Image.FromStream(New IO.MemoryStream(DirectCast(v, Byte())))
+                Try
+                    Box.Image = Drawing.Image.FromStream(New IO.MemoryStream(DirectCast(v, Byte())))
+                Catch ex As ArgumentException
+                    Box.Image = Nothing ' bytes that are no image show nothing
+                End Try
             Else
                 Box.Image = TryCast(v, Image)
             End If
