@@ -129,7 +129,6 @@ Namespace DevExpress.XtraEditors
         End Sub
         ''' <summary>Shows the settings of Properties (read-only, buttons...) in the inner control.</summary>
         Protected Overridable Sub OnPropertiesChanged()
-            If Inner IsNot Nothing Then Inner.Enabled = True
         End Sub
         ''' <summary>Places the inner control and forwards its input events as the editor's own.</summary>
         Protected Sub SetInner(c As Control)
@@ -205,8 +204,10 @@ Namespace DevExpress.XtraEditors
                 _Properties.BorderStyle = value
             End Set
         End Property
+        ''' <summary>Focuses the inner control, or the editor itself where the inner one takes no focus.</summary>
         Public Shadows Function Focus() As Boolean
-            Return If(Inner, CType(Me, Control)).Focus()
+            If Inner IsNot Nothing AndAlso Inner.CanSelect Then Return Inner.Focus()
+            Return MyBase.Focus()
         End Function
         Public Overrides Property BackColor As Color
             Get
@@ -510,6 +511,8 @@ Namespace DevExpress.XtraEditors
         Public Sub New()
             Controls.Add(Strip)
             SetInner(Box)
+            SetStyle(ControlStyles.Selectable, True) : TabStop = True
+            AddHandler Box.MouseDown, Sub() Focus()
             AddHandler Properties.ContextButtons.CollectionChanged, Sub() ShowButtons()
             AddHandler Resize, Sub() Strip.Left = Width - Strip.Width
         End Sub
@@ -549,7 +552,11 @@ Namespace DevExpress.XtraEditors
         Protected Overrides Sub ShowValue()
             Dim v = EditValue
             If TypeOf v Is Byte() Then
-                Box.Image = Drawing.Image.FromStream(New IO.MemoryStream(DirectCast(v, Byte())))
+                Try
+                    Box.Image = Drawing.Image.FromStream(New IO.MemoryStream(DirectCast(v, Byte())))
+                Catch ex As ArgumentException
+                    Box.Image = Nothing ' bytes that are no image show nothing
+                End Try
             Else
                 Box.Image = TryCast(v, Image)
             End If
