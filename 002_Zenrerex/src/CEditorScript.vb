@@ -474,16 +474,16 @@ Partial Friend Class CEditorScript
             Case TipoScript.ValoreCambiatoScheda
                 Return My.Resources.Script_FieldCard
             Case TipoScript.PreArchiviazioneScheda
-                Return My.Resources.Script_FieldCard
+                Return My.Resources.Script_Card
             Case TipoScript.PostArchiviazioneScheda
-                Return My.Resources.Script_FieldCard
+                Return My.Resources.Script_Card
 
             Case TipoScript.AggiuntaRigaTabella
                 Return My.Resources.Script_Row
             Case TipoScript.PreSalvataggioRigaTabella
                 Return My.Resources.Script_Row
             Case TipoScript.AcquisizioneContatoreRiga
-                Return My.Resources.Script_Card
+                Return My.Resources.Script_Row
             Case TipoScript.PostSalvataggioRigaTabella
                 Return My.Resources.Script_Row
             Case TipoScript.PreCestinoRitaTabella
