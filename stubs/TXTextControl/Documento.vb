@@ -32,14 +32,9 @@ Namespace TXTextControl
             Return _Carattere
         End Function
 
-        ' Measures in points on a bitmap's graphics; 20 twips make a point.
-        Private Shared ReadOnly Misura As Graphics = CreaMisura()
+        ' Measures in pixels on a bitmap's graphics (libgdiplus measures in pixels whatever the page unit).
+        Private Shared ReadOnly Misura As Graphics = Graphics.FromImage(New Bitmap(1, 1))
         Friend Shared ReadOnly FormatoStringa As StringFormat = CreaFormatoStringa()
-        Private Shared Function CreaMisura() As Graphics
-            Dim G = Graphics.FromImage(New Bitmap(1, 1))
-            G.PageUnit = GraphicsUnit.Point
-            Return G
-        End Function
         Private Shared Function CreaFormatoStringa() As StringFormat
             Dim F = CType(StringFormat.GenericTypographic.Clone(), StringFormat)
             F.FormatFlags = F.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces
@@ -48,13 +43,13 @@ Namespace TXTextControl
 
         Public Function Larghezza(Testo As String) As Single
             SyncLock Misura
-                Return Misura.MeasureString(Testo, Carattere(), PointF.Empty, FormatoStringa).Width * 20
+                Return Misura.MeasureString(Testo, Carattere(), PointF.Empty, FormatoStringa).Width * 1440 / Misura.DpiX
             End SyncLock
         End Function
 
         Public Function Altezza() As Single
             SyncLock Misura
-                Return Carattere().GetHeight(Misura) * 20
+                Return Carattere().GetHeight(Misura) * 1440 / Misura.DpiY
             End SyncLock
         End Function
     End Class
@@ -134,9 +129,10 @@ Namespace TXTextControl
             For Each C As TextField In Campi
                 If C Is Proprio Then
                     C.Lunghezza += D
-                ElseIf C.Inizio >= Pos + Lun AndAlso (Lun > 0 OrElse C.Inizio > Pos OrElse Proprio IsNot Nothing) Then
+                ElseIf C.Inizio >= Pos + Lun Then
                     C.Inizio += D
-                ElseIf C.Inizio <= Pos AndAlso Pos + Lun <= C.Inizio + C.Lunghezza Then
+                ElseIf C.Inizio <= Pos AndAlso Pos + Lun <= C.Inizio + C.Lunghezza AndAlso (Lun > 0 OrElse Pos < C.Inizio + C.Lunghezza) Then
+                    ' an edit inside the field (text put at its edges stays outside)
                     C.Lunghezza += D
                 End If
             Next

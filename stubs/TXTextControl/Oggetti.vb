@@ -70,7 +70,7 @@ Namespace TXTextControl
             End Get
         End Property
 
-        ''' <summary>Puts the field, with its text, at the input position.</summary>
+        ''' <summary>Puts the field, with its text, at the input position, as typed text.</summary>
         Public Function Add(Campo As TextField) As Boolean
             Dim D = Fonte()
             Dim T As String = Campo.Text
@@ -79,7 +79,7 @@ Namespace TXTextControl
             Campo.Doc = D
             D.Campi.Add(Campo)
             D.Ordina()
-            D.Sostituisci(Campo.Inizio, 0, T, Campo)
+            D.Sostituisci(Campo.Inizio, 0, T, Campo, Digitato:=True)
             Return True
         End Function
 

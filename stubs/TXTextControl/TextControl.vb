@@ -440,8 +440,9 @@ Namespace TXTextControl
                 End If
                 If P.Figura IsNot Nothing Then G.DrawImage(P.Figura, R)
                 If P.Testo IsNot Nothing Then
-                    Using B As New SolidBrush(P.Fmt.Colore)
-                        G.DrawString(P.Testo, P.Fmt.Carattere(), B, R.Location, Formato.FormatoStringa)
+                    ' the font sized in G's units, so that the text takes the place the layout gave it
+                    Using B As New SolidBrush(P.Fmt.Colore), Carattere As New Font(P.Fmt.Carattere().FontFamily, P.Fmt.Dimensione * 20 * K, P.Fmt.Carattere().Style, GraphicsUnit.World)
+                        G.DrawString(P.Testo, Carattere, B, R.Location, Formato.FormatoStringa)
                     End Using
                 End If
             Next
