@@ -8,7 +8,6 @@ Imports NCalc
 Imports HDI
 Imports System.Drawing.Drawing2D
 Imports System.Data.OleDb
-Imports TXTextControl
 Imports FastColoredTextBoxNS
 Imports DevExpress.XtraGauges.Core.Model
 Imports DevExpress.XtraGauges.Core.Base
