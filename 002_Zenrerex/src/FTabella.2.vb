@@ -144,7 +144,7 @@ Partial Friend Class FTabella
         End If
     End Sub
 
-    Private Sub RepositoryItemHyperLinkEdit12_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit12_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit12.Click
         Dim F As New FTriggerW
         ' The caption names the table from Riga's "tablename" column.
         F.Text = MMain.NT.TR("WRITETRIGGERFORTABLE") + " " & Riga.Item("tablename")
@@ -173,7 +173,7 @@ Partial Friend Class FTabella
         End If
     End Sub
 
-    Private Sub RepositoryItemHyperLinkEdit5_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit5_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit5.Click
         Dim F As New FTrigger
         F.Text = MMain.NT.TR("READTRIGGERFORTABLE") + " " & Riga.Item("tablename")
         F.NomeTabellaPadre = Text
@@ -198,7 +198,7 @@ Partial Friend Class FTabella
         End If
     End Sub
 
-    Private Sub RepositoryItemHyperLinkEdit4_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit4_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit4.Click
         Dim F As New FEstrazioni
 
         F.Text = MMain.NT.TR("EXTRACTIONSFORTABLE") + " " & Riga.Item("tablename")
@@ -229,7 +229,7 @@ Partial Friend Class FTabella
         ' Removal is tried right after the hand-off, before the editor is shown, so that the extra
         ' entry is not kept with the table's settings.
         If MMain.DB.TipiTabelleTONumero(row1.Properties.Value) = 4 Then
-            TabelleAggiuntive.Remove(CStr(Riga.Item("tablename") & MMain.NT.SuffissoRighe))
+            TabelleAggiuntive.Remove(TabelleAggiuntive.FirstOrDefault(Function(T) LCase(T.ToString) = LCase(Riga.Item("tablename") & MMain.NT.SuffissoRighe)))
         End If
 
         F.Estrazioni = Estrazioni
@@ -254,19 +254,21 @@ Partial Friend Class FTabella
         End If
     End Sub
 
-    Private Sub RepositoryItemHyperLinkEdit3_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit3_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit3.Click
         Dim F As New FEspressioni
 
         F.Text = MMain.NT.TR("EXPRESSIONSFORTABLE") + " " + Text
 
         Dim TipoMod As CDati.TipoModulo = MMain.DB.TipiModuliTONumero(row1.Properties.Value)
-        ' The serialized settings are written into Riga before the editor opens, so the expression
-        ' editor reads the current type and options. The write stays in place even when the editor
-        ' is closed without confirming.
+        ' The serialized settings are written into Riga while the editor is open, so the expression
+        ' editor reads the current type and options; the stored text comes back afterwards, so that
+        ' OK still sees the changes.
+        Dim ParamSalvato As Object = Riga.Item("param")
         Riga.Item("param") = JsonConvert.SerializeObject(PreparaDizionario(TipoMod))
 
         F.RigaTabella = Riga
         F.ShowDialog()
+        Riga.Item("param") = ParamSalvato
 
         If F.EspressioniCorrette Then
             Dim ListaEspr As New List(Of Object)

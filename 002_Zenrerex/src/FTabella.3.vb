@@ -8,7 +8,7 @@ Partial Class FTabella
     ''' every other field of the table follows, unselected. On confirm, FiltriMobile is rebuilt from
     ''' the grid.
     ''' </summary>
-    Private Sub RepositoryItemHyperLinkEdit2_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit2_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit2.Click
         Dim F As New FSceltaSuTabella
 
         F.Text = NT.TR("SELECTFIELDSORDSEARCHM")
@@ -190,7 +190,7 @@ Partial Class FTabella
     ''' Opens the suspended-document settings. DocumentiInSospeso is only cleared and rebuilt when
     ''' F.StatiDocumentiInSospeso is set after the dialog closes.
     ''' </summary>
-    Private Sub RepositoryItemHyperLinkEdit7_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit7_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit7.Click
         Dim F As New FDocumentiSospeso
 
         F.Text = NT.TR("PARAMFORSUSPENDDOCFORTAB") & " " & Riga("tablename")
@@ -234,7 +234,7 @@ Partial Class FTabella
     ''' Opens the picker for attaching other tables. Tables already in TabelleAggiuntive are shown
     ''' preselected, and on confirm the list is rebuilt.
     ''' </summary>
-    Private Sub RepositoryItemHyperLinkEdit1_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit1_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit1.Click
         Dim F As New FSceltaSuTabella
         F.Text = NT.TR("ACDITIONALTABLEFORTAB") & " " & Me.Text
 

@@ -239,7 +239,7 @@ Partial Friend Class FTabella
 
         End Set
     End Property
-    Private Sub SimpleButton4_Click(sender As Object, e As EventArgs)
+    Private Sub SimpleButton4_Click(sender As Object, e As EventArgs) Handles SimpleButton4.Click
         ' Closing and posting the grid editors commits a value that is still being typed, so
         ' Properties.Value below reads it.
         VGridControl1.CloseEditor()
@@ -295,8 +295,8 @@ Partial Friend Class FTabella
         Dim S As String = JsonConvert.SerializeObject(PreparaDizionario(TModulo))
         ' The param text is compared as a whole string, so any difference in key order or
         ' formatting from the stored JSON also counts as a change. eli and CC are written back
-        ' only when the param text differs.
-        If Riga("param") <> S Then
+        ' when the param text or the "eliminated" flag differs.
+        If Riga("param") <> S Or Riga("eli") <> MMain.NT.CONVBO(row12.Properties.Value) Then
             MODATT = True
             Riga("param") = S
             Riga("NN") = True
@@ -444,7 +444,7 @@ Partial Friend Class FTabella
     ''' <summary>
     ''' The editor works on the focused row of VGridControl1, and that row must be an EditorRow.
     ''' </summary>
-    Private Sub RepositoryItemButtonEdit1_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
+    Private Sub RepositoryItemButtonEdit1_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles RepositoryItemButtonEdit1.ButtonClick
         Dim R As DevExpress.XtraVerticalGrid.Rows.EditorRow = VGridControl1.FocusedRow
         Dim F As New FEditorAbbinamento
         F.Text = MMain.NT.TR("SELECTFIELDS")

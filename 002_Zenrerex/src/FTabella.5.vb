@@ -10,7 +10,7 @@ Partial Friend Class FTabella
 #Region "Routine Editor Condizioni"
 
 
-    Private Sub RepositoryItemButtonEdit2_ButtonClick(sender As Object, e As ButtonPressedEventArgs)
+    Private Sub RepositoryItemButtonEdit2_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles RepositoryItemButtonEdit2.ButtonClick
         Dim ROW As EditorRow = VGridControl2.FocusedRow
         Dim Selettore As New FEditorAbbinamento
         Selettore.Text = MMain.NT.TR("SELECTFIELDS")
@@ -33,7 +33,7 @@ Partial Friend Class FTabella
 
 #End Region
 
-    Private Sub RepositoryItemHyperLinkEdit6_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit6_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit6.Click
         Dim Selettore As New FSceltaSuTabella
         Selettore.Text = MMain.NT.TR("TABLESFORDUP") + " " + Me.Text
         Selettore.CTabella1.VisualizzaBottoni = False
@@ -101,7 +101,7 @@ Partial Friend Class FTabella
         End If
     End Sub
 
-    Private Sub RepositoryItemHyperLinkEdit8_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit8_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit8.Click
         Dim tabellaModificatori As New FModificatori
         tabellaModificatori.Text = MMain.NT.TR("MASSIVEMODIFIERFORTAB") & " " & Riga("tablename")
         tabellaModificatori.tablenamePadre = Me.Text
@@ -122,7 +122,7 @@ Partial Friend Class FTabella
         End If
     End Sub
 
-    Private Sub RepositoryItemHyperLinkEdit9_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit9_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit9.Click
         Dim commentidoc As New FCommentiDOC
         commentidoc.Text = MMain.NT.TR("COMMENTSTABLEFORTAB") & " " & Riga("tablename")
         commentidoc.tablenamePadre = Me.Text
@@ -143,7 +143,7 @@ Partial Friend Class FTabella
             Next
         End If
     End Sub
-    Private Sub RepositoryItemHyperLinkEdit11_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit11_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit11.Click
         Dim selettoreregole As New FRegoleFormattazione
         selettoreregole.NomeTabellaPadre = Me.Text
         selettoreregole.RegoleF = Me.RegoleF
@@ -155,7 +155,7 @@ Partial Friend Class FTabella
                 If Rm.RowState = DataRowState.Deleted Then Continue For
                 Dim campo As New Dictionary(Of String, Object)
                 campo.Add("COL1", Rm("colonna1"))
-                campo.Add("COL2", Rm("colonna1"))
+                campo.Add("COL2", Rm("colonna2"))
                 Dim selregola As Integer = 0
                 ' Each rule is matched against its translated label, so the codes follow this
                 ' order: nothing 0, equal 1, not equal 2, less 3, less or equal 4, greater 5,
@@ -210,7 +210,7 @@ Partial Friend Class FTabella
     End Sub
 
 
-    Private Sub RepositoryItemHyperLinkEdit10_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit10_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit10.Click
         Dim selettoreripartitori As New FRipartitori
         selettoreripartitori.NomeTabellaPadre = Me.Text
         selettoreripartitori.Ripartitori = Ripartitori
@@ -229,7 +229,7 @@ Partial Friend Class FTabella
             Next
         End If
     End Sub
-    Private Sub RepositoryItemHyperLinkEdit13_Click(sender As Object, e As EventArgs)
+    Private Sub RepositoryItemHyperLinkEdit13_Click(sender As Object, e As EventArgs) Handles RepositoryItemHyperLinkEdit13.Click
         Dim selettoreripartitori As New FEditorPromemoria
         selettoreripartitori.TemplatePromemoria = Me.TemplatePromemoria
         selettoreripartitori.NomeTabella = Me.Text
