@@ -200,7 +200,9 @@ Friend Class FEditorRegole
         Dim R As DataRow = CTabella1.VistaGriglia.GetFocusedDataRow
         Dim C As CColonna = ColonnaFocalizzata()
         If IsNothing(R) OrElse IsNothing(C) Then Exit Sub
-        CTabella1.VistaGriglia.CloseEditor()
+        ' The editor stays open under the dialog (closing it would dispose the button being pressed);
+        ' the new value, written into the row, closes it.
+        CTabella1.VistaGriglia.PostEditor()
         Dim V As Object = PremutoPulsante(C, R)
         If Not IsNothing(V) Then
             R(C.Nome) = V
