@@ -107,7 +107,7 @@ Friend Class FEditorRegole
         End If
         If Not IsNothing(C.Sottocolonne) Then Return "[]"
         If Not IsNothing(C.Etichette) Then Return C.Etichette(0)
-        If C.SoloElenco Then Return C.Elenco.FirstOrDefault
+        If C.SoloElenco Then Return If(C.Elenco.FirstOrDefault, "")
         Return DB.ValoreDefaultRiga(New DataColumn(C.Nome, C.Tipo))
     End Function
 

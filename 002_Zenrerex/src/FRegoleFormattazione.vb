@@ -38,7 +38,7 @@ Friend Class FRegoleFormattazione
     End Function
 
     Private Sub CTabella1_StileRiga(Tabella As CTabella, e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles CTabella1.StileRiga
-        If Not IsNothing(e.Column) AndAlso e.Column.FieldName.StartsWith("colore") AndAlso TypeOf e.CellValue Is Integer Then
+        If Not IsNothing(e.Column) AndAlso e.Column.FieldName.StartsWith("colore") AndAlso TypeOf e.CellValue Is Integer AndAlso CInt(e.CellValue) <> 0 Then
             e.Appearance.BackColor = Color.FromArgb(255, Color.FromArgb(CInt(e.CellValue)))
         End If
     End Sub

@@ -10,7 +10,7 @@ Imports Newtonsoft.Json
 Friend Class FRipartitori
 
     Public NomeTabellaPadre As String = ""
-    Public Ripartitori As New Linq.JArray
+    Public Ripartitori As New Newtonsoft.Json.Linq.JArray
 
     Public ReadOnly Property RipartitoriCorretti As Boolean
         Get
