@@ -37,6 +37,12 @@ Friend Class CNotifiche
 
     ''' <summary>The reminders already announced in this session.</summary>
     Private ReadOnly Avvisate As New HashSet(Of String)
+    Private FontScaduta As Font
+
+    ''' <summary>FMain's own panel, the one that announces the reminders.</summary>
+    Private Function PannelloPrincipale() As Boolean
+        Return Not IsNothing(FM) AndAlso FM.CNotifiche1 Is Me
+    End Function
 
     Public Sub New()
         InitializeComponent()
@@ -84,12 +90,13 @@ Friend Class CNotifiche
                 If Notifica.Letto Then
                     Voce.ForeColor = Color.Gray
                 ElseIf InScadenza(Notifica) Then
-                    Voce.Font = New Font(ListaNotifiche.Font, FontStyle.Bold)
+                    If IsNothing(FontScaduta) Then FontScaduta = New Font(ListaNotifiche.Font, FontStyle.Bold)
+                    Voce.Font = FontScaduta
                 End If
                 ListaNotifiche.Items.Add(Voce)
             Next
             ListaNotifiche.EndUpdate()
-            If IsNothing(Dettaglio) Then Avvisa()
+            If PannelloPrincipale() Then Avvisa()
         Catch ex As Exception
             errore.CodiceErrore = "E273"
             errore.MessaggioErrore = ex.Message
@@ -166,7 +173,7 @@ Friend Class CNotifiche
         If Not DB.SalvaNotifica(NT.Sistema, Notifica, errore) Then Return False
         Avvisate.Remove(Notifica.GGUID)
         If Not Aggiorna(errore) Then Return False
-        If Not IsNothing(FM) AndAlso FM.CNotifiche1 IsNot Me Then Return FM.CNotifiche1.Aggiorna(errore)
+        If Not IsNothing(FM) AndAlso Not PannelloPrincipale() Then Return FM.CNotifiche1.Aggiorna(errore)
         Return True
     End Function
 
@@ -219,9 +226,9 @@ Friend Class CNotifiche
 
     ''' <summary>Only FMain's panel, once a database is open, looks for reminders whose time has come.</summary>
     Private Sub Orologio_Tick(sender As Object, e As EventArgs) Handles Orologio.Tick
-        If Not IsNothing(Dettaglio) Then
+        If Not IsNothing(FM) AndAlso Not PannelloPrincipale() Then
             Orologio.Stop()
-        ElseIf Not IsNothing(NT.Sistema) AndAlso Not IsNothing(NT.Sistema.CN) AndAlso NT.Sistema.CN.State = ConnectionState.Open AndAlso Not IsNothing(DB) Then
+        ElseIf PannelloPrincipale() AndAlso Not IsNothing(NT.Sistema) AndAlso Not IsNothing(NT.Sistema.CN) AndAlso NT.Sistema.CN.State = ConnectionState.Open AndAlso Not IsNothing(DB) Then
             Dim ErroreOrologio As New CPocketSell.CErrore
             If Not Aggiorna(ErroreOrologio) Then MostraErrore(ErroreOrologio)
         End If
