@@ -29,7 +29,7 @@ Friend Class CNotifiche
         End Set
     End Property
 
-    ''' <summary>The record whose reminders are shown; Nothing for every reminder of the system.</summary>
+    ''' <summary>The record whose reminders are shown (none while it is not saved); Nothing for every reminder of the system.</summary>
     Public Property Dettaglio As IDettaglio
 
     ''' <summary>The reminders shown, in the order of their time.</summary>
@@ -61,7 +61,7 @@ Friend Class CNotifiche
 
     Private Function DaVedere(Notifica As CDati.CNotifica) As Boolean
         If _Visualizzazione = TipoVisualizzazione.Prossime AndAlso Notifica.Letto Then Return False
-        If Not IsNothing(Dettaglio) AndAlso (LCase(Notifica.TabellaPadre) <> LCase(Dettaglio.NomeTabella) OrElse Notifica.GGUIDPadre <> Dettaglio.GGUID) Then Return False
+        If Not IsNothing(Dettaglio) AndAlso (Dettaglio.GGUID = "" OrElse LCase(Notifica.TabellaPadre) <> LCase(Dettaglio.NomeTabella) OrElse Notifica.GGUIDPadre <> Dettaglio.GGUID) Then Return False
         Return Notifica.Uta = "" OrElse NT.Sistema.Amministratore OrElse ("|" & Notifica.Uta & "|").Contains("|" & CStr(NT.Sistema.IDUtente) & "|")
     End Function
 
