@@ -11,6 +11,7 @@ Namespace DevExpress.XtraSpreadsheet
         Inherits Control
 
         Public Property MenuManager As Object
+        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
 
         Public ReadOnly Property Document As New Workbook
 
