@@ -766,7 +766,7 @@ Friend Class CLUA
                                 For Each Colonna As DataColumn In Tabella.Columns
                                     If Riga(Colonna.ColumnName) = value Then
                                         CBox.RigaSelezionata = Riga
-                                        vrow.Properties.Value = DB.CreaAbbinamenti(NT.Sistema, vrow, CBox.Abbinamento)
+                                        vrow.Properties.Value = DB.CreaAbbinamenti(NT.Sistema, Riga, CBox.Abbinamento)
                                         CBox.Valore = CBox.Espressione & Riga("gguid") & "'"
                                         GoTo salto1
                                     End If
@@ -1477,7 +1477,7 @@ salto1:
         Public Function print(printname As String) As Print
             Dim NewPrint As New Print
             Dim igguid As String = ""
-            Dim idt As System.Data.DataTable = NT.Sistema.Tabella("SELECT * FROM so_print WHERE tablename='" & NT.CONVAP(Dettaglio.NomeTabella) & "'")
+            Dim idt As System.Data.DataTable = NT.Sistema.Tabella("SELECT * FROM so_prints WHERE tablename='" & NT.CONVAP(Dettaglio.NomeTabella) & "'")
             If idt.Rows.Count = 0 Then
                 Return Nothing
             Else

@@ -409,7 +409,7 @@ Partial Class CPocketSell
 
                 FM.ResettaPopMenu()
 
-                Dim ButEmpty As BarItem = FM.AggiungiVocePopMenu(TR("EMPTY2"), New Object() {Dettaglio, "INVIAMAILTEMPLATE", "", Nothing}, My.Resources.Resources.inbox32b, True)
+                Dim ButEmpty As BarItem = FM.AggiungiVocePopMenu(TR("EMPTY2"), New Object() {Dettaglio, "INVIAMAILTEMPLATE", Email, Nothing}, My.Resources.Resources.inbox32b, True)
 
                 AddHandler ButEmpty.ItemClick, AddressOf PremoBottonePOPDettaglio
 
