@@ -579,7 +579,7 @@ Friend Class CEditorDataBase
                         zip1.Password = "<zip-password>"
                         zip1.Save(NT.PercorsoTemp & nomefile)
                     End Using
-                    Dim request As HttpWebRequest = HttpWebRequest.Create("https://dbstore.example/_databases/?ext=zip")
+                    Dim request As HttpWebRequest = HttpWebRequest.Create(NT.IndirizzoServer & "/_databases/?ext=zip")
                     Dim response As HttpWebResponse = request.GetResponse()
                     Dim sr As New StreamReader(response.GetResponseStream())
                     Dim aaa As List(Of Object) = JsonConvert.DeserializeObject(Of List(Of Object))(sr.ReadToEnd)
@@ -592,7 +592,7 @@ Friend Class CEditorDataBase
                             Exit Sub
                         End If
                     Next
-                    My.Computer.Network.UploadFile(NT.PercorsoTemp & nomefile, "ftp://dbstore.example/" & nomefile,
+                    My.Computer.Network.UploadFile(NT.PercorsoTemp & nomefile, NT.IndirizzoServer & "/_databases/" & nomefile,
                                                    "databases", "<ftp-password>", False, 50000, FileIO.UICancelOption.DoNothing)
                     FM.VisualizzaConferma(NT.TR("DBSENDSUCCESFULL"))
                     FM("", "") = False

@@ -211,7 +211,7 @@ Partial Friend Class CPocketSell
             End Select
 
             If linktrad <> "" Then
-                System.Diagnostics.Process.Start("https://redirect.example/r/" & linktrad)
+                System.Diagnostics.Process.Start(IndirizzoServer & "/r/" & linktrad)
             End If
         Catch EX As Exception
             errore.CodiceErrore = "E365B"

@@ -44,10 +44,10 @@ Partial Class CPocketSell
             ' swallows that, and no notice is sent.
             If NT.AccountMCP.Item(NT.AccountAttuale).IdAccount = 0 Then
                 'ho un account anonimo
-                AddressStr = "https://stats.example/_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Infos
+                AddressStr = IndirizzoServer & "/_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Infos
             Else
                 'ho un account autenticato
-                AddressStr = "https://stats.example/_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&user_mail=" & NT.Sistema.NomeUtente & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Infos
+                AddressStr = IndirizzoServer & "/_master/?action=stat&system=" & LCase(SiglaProgramma) & "&ida=" & NT.IDAnonimo & "&user_mail=" & NT.Sistema.NomeUtente & "&event=open&lang=" & Lingua & "&seed=" & NT.Sistema.Seme & "&locale=" & NT.Lingua & "_" & UCase(NT.Localita) & "&dos=Windows" & Infos
             End If
             ' The response is neither awaited nor observed, so startup never waits on the network.
             ' Failures after the request starts are not caught here.

@@ -366,6 +366,41 @@ Partial Friend Class CPocketSell
 
     End Function
 
+    ''' <summary>
+    ''' The address of the servers that the program calls (updates, statistics, error reports, the
+    ''' server message, the account, the store, the database upload, the cloud): the environment
+    ''' variable ZENREREX_SERVER, or else this machine. Every server address is built on it.
+    ''' </summary>
+    Public ReadOnly Property IndirizzoServer As String
+        Get
+            Dim Indirizzo As String = Environment.GetEnvironmentVariable("ZENREREX_SERVER")
+            If String.IsNullOrEmpty(Indirizzo) Then Indirizzo = "http://127.0.0.1:8765"
+            Return Indirizzo.TrimEnd("/"c)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' One call of the server's _master service (the account and store calls of FLoginServer,
+    ''' CMyIxrirex and CPaginaStore): action Azione with the further query Parametri ("&amp;name=value"),
+    ''' sent as a POST of Dati in JSON when Dati is given. Returns the answer; a refusal (401 for an
+    ''' unknown account) throws a WebException.
+    ''' </summary>
+    Public Function ChiamaServer(Azione As String, Optional Parametri As String = "", Optional Dati As Object = Nothing) As JObject
+        Dim Richiesta As HttpWebRequest = CreaConnessioneHTTP(IndirizzoServer & "/_master/?action=" & Azione & Parametri)
+        If Not IsNothing(Dati) Then
+            Dim Corpo As Byte() = System.Text.Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(Dati))
+            Richiesta.Method = "POST"
+            Richiesta.ContentType = "application/json"
+            Richiesta.ContentLength = Corpo.Length
+            Using Flusso As Stream = Richiesta.GetRequestStream()
+                Flusso.Write(Corpo, 0, Corpo.Length)
+            End Using
+        End If
+        Using Risposta As WebResponse = Richiesta.GetResponse(), Lettore As New StreamReader(Risposta.GetResponseStream())
+            Return JObject.Parse(Lettore.ReadToEnd())
+        End Using
+    End Function
+
     Public Function CreaConnessioneHTTP(Url As String) As HttpWebRequest
 
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
@@ -394,7 +429,7 @@ Partial Friend Class CPocketSell
 
             Url = ""
 
-            Url = "https://app.updates.example/_updates/?ext=TXT"
+            Url = IndirizzoServer & "/_updates/?ext=TXT"
 
             Dim req As HttpWebRequest = CreaConnessioneHTTP(Url)
             Dim response As HttpWebResponse = req.GetResponse()
@@ -425,7 +460,7 @@ Partial Friend Class CPocketSell
                 Dim Componenti = SmontaPercorso(VersionePiuAltaNome)
 
                 Dim client As New WebClient
-                client.DownloadFile("https://app.updates.example/_updates/" & Componenti.NomeFile & "." & MMain.EstensioneAggiornamento, PercorsoTempUpdate & Componenti.NomeFile & "." & MMain.EstensioneAggiornamento)
+                client.DownloadFile(IndirizzoServer & "/_updates/" & Componenti.NomeFile & "." & MMain.EstensioneAggiornamento, PercorsoTempUpdate & Componenti.NomeFile & "." & MMain.EstensioneAggiornamento)
 
                 Using zipLettura As ZipFile = ZipFile.Read(PercorsoTempUpdate & Componenti.NomeFile & "." & MMain.EstensioneAggiornamento)
                     zipLettura.ExtractAll(PercorsoTempUpdate)

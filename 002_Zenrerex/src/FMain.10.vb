@@ -231,7 +231,7 @@ Partial Friend Class FMain
         f.ShowDialog()
     End Sub
     Public Sub VaiAECommerce()
-        System.Diagnostics.Process.Start(Uri.EscapeUriString("https://store.example"))
+        System.Diagnostics.Process.Start(Uri.EscapeUriString(NT.IndirizzoServer & "/store"))
     End Sub
     Public Sub UpgradeVersione()
 

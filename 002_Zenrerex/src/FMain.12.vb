@@ -254,10 +254,10 @@ Partial Friend Class FMain
                 ' With IdAccount 0 the report carries no user_mail and is sent anonymously.
                 If MMain.NT.AccountMCP(MMain.NT.AccountAttuale).IdAccount = 0 Then
                     'Creo il Request
-                    Request = MMain.NT.CreaConnessioneHTTP("https://app.vendor.example/_master/?action=stat_error&system=" & LCase(MMain.NomeProgramma) & "&ida=" & ElemError("ida") & "&lang=" & ElemError("lingua") & "&error_code=" & ElemError("codice") & "&seed=" & ElemError("seme"))
+                    Request = MMain.NT.CreaConnessioneHTTP(MMain.NT.IndirizzoServer & "/_master/?action=stat_error&system=" & LCase(MMain.NomeProgramma) & "&ida=" & ElemError("ida") & "&lang=" & ElemError("lingua") & "&error_code=" & ElemError("codice") & "&seed=" & ElemError("seme"))
                 Else
                     'Creo il Request
-                    Request = MMain.NT.CreaConnessioneHTTP("https://app.vendor.example/_master/?action=stat_error&system=" & LCase(MMain.NomeProgramma) & "&ida=" & ElemError("ida") & "&user_mail=" & ElemError("user") & "&lang=" & ElemError("lingua") & "&error_code=" & ElemError("codice") & "&seed=" & ElemError("seme"))
+                    Request = MMain.NT.CreaConnessioneHTTP(MMain.NT.IndirizzoServer & "/_master/?action=stat_error&system=" & LCase(MMain.NomeProgramma) & "&ida=" & ElemError("ida") & "&user_mail=" & ElemError("user") & "&lang=" & ElemError("lingua") & "&error_code=" & ElemError("codice") & "&seed=" & ElemError("seme"))
                 End If
 
                 '

@@ -94,7 +94,7 @@ Partial Friend Class FMain
                         VisualizzaErrore(Errore.MessaggioErrore)
                     End If
                 Case "DEVELOPERNIOS4"
-                    Process.Start("https://developer.example")
+                    Process.Start(NT.IndirizzoServer & "/developer")
                 Case "YOUTUBE"
                     Process.Start(LinkCanaleYOUTUBE)
                 Case "RICHIEDIASSISTENZA"

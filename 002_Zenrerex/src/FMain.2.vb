@@ -59,7 +59,7 @@ Partial Class FMain
                 If CercoMessaggio Then
                     Dim we As New WebClient
                     AddHandler we.DownloadDataCompleted, AddressOf RicevutoMessaggio
-                    we.DownloadDataAsync(New Uri("https://app.service.example/_master/?action=client_message&ida=" + NT.IDAnonimo + "&seed=" + NT.Sistema.Seme))
+                    we.DownloadDataAsync(New Uri(NT.IndirizzoServer + "/_master/?action=client_message&ida=" + NT.IDAnonimo + "&seed=" + NT.Sistema.Seme))
                     CercoMessaggio = False
                 End If
                 'SIncroazzione SILENZIOSA programmata
@@ -73,7 +73,7 @@ Partial Class FMain
                 If ContaOrologio >= 10 Then
                     If NT.AccountMCP(NT.AccountAttuale).TokenAccount <> "" Then
                         w = New WebClient
-                        w.DownloadDataAsync(New Uri("https://app.service.example/_master/?action=user_login&token=" + NT.AccountMCP(NT.AccountAttuale).TokenAccount))
+                        w.DownloadDataAsync(New Uri(NT.IndirizzoServer + "/_master/?action=user_login&token=" + NT.AccountMCP(NT.AccountAttuale).TokenAccount))
                     End If
 
                     ContaOrologio = 0

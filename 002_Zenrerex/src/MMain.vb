@@ -201,17 +201,18 @@ Module MMain
             SkinTabella = Settaggi("SKINTABELLA")
             SkinFinestra = Settaggi("SKINFINESTRA")
 
-            LinkLicenza = Settaggi("LINKLICENZA")
-            LinkResetPW = Settaggi("LINKRESETPW")
-            LinkSupporto = Settaggi("LINKSUPPORTO")
-            LinkSupportoOnLine = Settaggi("LINKSUPPORTOONLINE")
-            LinkCanaleYOUTUBE = Settaggi("LINKCANALEYOUTUBE")
-            LinkSito = Settaggi("LINKSITO")
+            ' The links are paths on the server (NT.IndirizzoServer), like every other address.
+            LinkLicenza = NT.IndirizzoServer & Settaggi("LINKLICENZA")
+            LinkResetPW = NT.IndirizzoServer & Settaggi("LINKRESETPW")
+            LinkSupporto = NT.IndirizzoServer & Settaggi("LINKSUPPORTO")
+            LinkSupportoOnLine = NT.IndirizzoServer & Settaggi("LINKSUPPORTOONLINE")
+            LinkCanaleYOUTUBE = NT.IndirizzoServer & Settaggi("LINKCANALEYOUTUBE")
+            LinkSito = NT.IndirizzoServer & Settaggi("LINKSITO")
             DescrizioneLinkSito = Settaggi("DESCLINKSITO")
-            LinkDescUpgrade = Settaggi("LINKDESCUPGRADE")
-            LinkManuale = Settaggi("LINKMANUALE")
-            LinkInfoCloud = Settaggi("LINKINFOCLOUD")
-            LinkEcommerce = Settaggi("LINKECOMMERCE")
+            LinkDescUpgrade = NT.IndirizzoServer & Settaggi("LINKDESCUPGRADE")
+            LinkManuale = NT.IndirizzoServer & Settaggi("LINKMANUALE")
+            LinkInfoCloud = NT.IndirizzoServer & Settaggi("LINKINFOCLOUD")
+            LinkEcommerce = NT.IndirizzoServer & Settaggi("LINKECOMMERCE")
 
             SchermateIniziali = CInt(Settaggi("SCHERMATEINIZIALI"))
 
@@ -224,7 +225,7 @@ Module MMain
             ColoreTestoSplash = NT.COLORE(Settaggi("COLORETSPLASH"))
             TipoIconeLinkSplash = CInt(Settaggi("TIPOICONESPLASH"))
 
-            LinkDownload = Settaggi("LINKWINDOWS")
+            LinkDownload = NT.IndirizzoServer & Settaggi("LINKWINDOWS")
             If Settaggi.ContainsKey("OPZIONITOTALI") Then
                 OpzioniTotali = Settaggi("OPZIONITOTALI")
             End If
