@@ -216,8 +216,9 @@ Module MMain
 
         If NomeEXE <> "" Then
             If File.Exists(PercorsoProgramma & NomeEXE & ".exe") Then
-                ' Does not wait for the program to exit.
-                Shell(PercorsoProgramma & NomeEXE & ".exe", vbNormalFocus, False, -1)
+                ' Does not wait for the program to exit. The path has the system's separators, so that
+                ' the program finds its dlls beside it under Mono.
+                Shell(Replace(PercorsoProgramma & NomeEXE & ".exe", "\", IO.Path.DirectorySeparatorChar), vbNormalFocus, False, -1)
             End If
 
         End If

@@ -235,7 +235,7 @@ Partial Class CPocketSell
         Dim Res(4) As String
         Dim P As Integer = Len(NomeFile)
         While P >= 1
-            If Mid(NomeFile, P, 1) = "\" Then Exit While
+            If Mid(NomeFile, P, 1) = "\" Or Mid(NomeFile, P, 1) = "/" Then Exit While
             P -= 1
         End While
         Res(1) = Mid(NomeFile, P + 1) 'nome file completo

@@ -289,7 +289,8 @@ Module MMain
             ' nothing below runs. The check is skipped under a debugger so a debugging session is
             ' not ended. Both files must sit in the folders created above.
             If (IO.File.Exists(NT.PercorsoTempUpdate & LCase(NomeProgramma) & ".ol1") Or DirectoryFilesUpdate.Count > 0) AndAlso (IO.File.Exists(NT.PercorsoProgramma & "UPOK.exe") And Not DebugMode) Then
-                Shell(NT.PercorsoProgramma & "UPOK.exe", AppWinStyle.NormalFocus)
+                ' With the system's separators, so that the updater finds its dlls beside it under Mono.
+                Shell(Replace(NT.PercorsoProgramma & "UPOK.exe", "\", IO.Path.DirectorySeparatorChar), AppWinStyle.NormalFocus)
                 End
             End If
 
