@@ -17,7 +17,7 @@
 '   cloud_counter     {db, gguid} -> {numero, mask, data}: the counter's next number
 '   cloud_counters    {db, counters: [{gguid, countervalue, countermask, counterlabel}]} sets them
 '   cloud_guest_add   {db, email, categories} -> {gguid, tid_sync, categories, user_grant}; an account
-'                     that does not exist is made, its password recorded in cloud_mail.jsonl
+'                     that does not exist is made, its password recorded in cloud_mail.jsonl (its BCrypt hash in cloud_passwords.json)
 '   cloud_guest_remove {db, gguid}; cloud_rename {db, label}; cloud_tolocal {db} (deletes it)
 '   cloud_geocoding   {address} or {lat, lng} -> {"results": [{formatted, location: {lat, lng}}]}
 '                     from geocoding.json of the data folder: [{"formatted", "lat", "lng"}]
@@ -226,7 +226,7 @@ Module Cloud
     End Function
 
     Private Function Hashes() As JObject
-        Return If(File.Exists(Dato("cloud", "passwords.json")), JObject.Parse(File.ReadAllText(Dato("cloud", "passwords.json"))), New JObject)
+        Return If(File.Exists(Dato("cloud_passwords.json")), JObject.Parse(File.ReadAllText(Dato("cloud_passwords.json"))), New JObject)
     End Function
 
     <Azione("cloud_account")>
@@ -357,7 +357,7 @@ Module Cloud
                               Nuovo = ContoDi("user_mail", Mail)
                               Dim Elenco As JObject = Hashes()
                               Elenco(Mail) = BCrypt.Net.BCrypt.HashPassword(Password)
-                              File.WriteAllText(Dato("cloud", "passwords.json"), Elenco.ToString())
+                              File.WriteAllText(Dato("cloud_passwords.json"), Elenco.ToString())
                               Registra("cloud_mail.jsonl", New JObject From {{"to", Mail}, {"subject", "You are a user of " & D.Value(Of String)("label")}, {"password", Password}})
                           End If
                           If Hash(Nuovo) Is Nothing Then Throw New CRifiuto(409, "409", "the account's password is not known to the cloud")
