@@ -22,6 +22,7 @@
 '   cloud_geocoding   {address} or {lat, lng} -> {"results": [{formatted, location: {lat, lng}}]}
 '                     from geocoding.json of the data folder: [{"formatted", "lat", "lng"}]
 '   cloud_package     {name, seed, system, type, package}: kept in packages\, listed in the account's items
+'                     (user_items) as {type, name, description: the system, date, product_code, seed}
 '   cloud_db_created  {db, label}: recorded in cloud_created.jsonl
 '   admin_cloud       {db, [tier], [space], [users], [expiry]}: the plan of a database
 Imports Newtonsoft.Json
@@ -436,7 +437,7 @@ Module Cloud
                       Dim Elenco As JArray = Conti()
                       Dim Voce As JObject = Elenco.OfType(Of JObject).First(Function(c) c.Value(Of Integer)("id") = Utente.Value(Of Integer)("id"))
                       If Voce("items") Is Nothing Then Voce("items") = New JArray
-                      CType(Voce("items"), JArray).Add(New JObject From {{"product_code", Codice}, {"name", Corpo("name")}, {"seed", Corpo("seed")}, {"system", Corpo("system")}, {"type", Corpo("type")}, {"released", 0}})
+                      CType(Voce("items"), JArray).Add(New JObject From {{"type", Corpo("type")}, {"name", Corpo("name")}, {"description", Corpo("system")}, {"date", DateTime.UtcNow.ToString("yyyy-MM-dd")}, {"product_code", Codice}, {"seed", Corpo("seed")}})
                       File.WriteAllText(Dato("accounts.json"), Elenco.ToString())
                       Return New JObject From {{"product_code", Codice}}
                   End Function)
