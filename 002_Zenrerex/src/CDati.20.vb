@@ -1558,7 +1558,7 @@ Partial Friend Class CDati
                     If RepositoryItemJaggiunto Then Exit Select
                     Dim RepositoryBoxString2 As New DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox
                     RepositoryBoxString2.Tag = "##tipiiconemenu##"
-                    RepositoryBoxString2.TextEditStyle = Controls.TextEditStyles.DisableTextEditor
+                    RepositoryBoxString2.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
 
                     VistaGriglia.GridControl.RepositoryItems.Add(RepositoryBoxString2)
                     ColonnaGrigliaAggiunta.ColumnEdit = RepositoryBoxString2
@@ -1599,7 +1599,7 @@ Partial Friend Class CDati
                     If RepositoryItemJaggiunto Then Exit Select
                     Dim RepositoryBoxString2 As New DevExpress.XtraEditors.Repository.RepositoryItemComboBox
                     RepositoryBoxString2.Tag = "##tipitabelle##"
-                    RepositoryBoxString2.TextEditStyle = Controls.TextEditStyles.DisableTextEditor
+                    RepositoryBoxString2.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
                     If Not IsNothing(ControlloTabella) Then
                         AddHandler RepositoryBoxString2.DoubleClick, AddressOf ControlloTabella.BottoneTipiTabelle
                         AddHandler RepositoryBoxString2.EditValueChanged, AddressOf ControlloTabella.CambioValoreRepository
@@ -1629,7 +1629,7 @@ Partial Friend Class CDati
                     If RepositoryItemJaggiunto Then Exit Select
                     Dim RepositoryBoxString2 As New DevExpress.XtraEditors.Repository.RepositoryItemComboBox
                     RepositoryBoxString2.Tag = "##tipireport##"
-                    RepositoryBoxString2.TextEditStyle = Controls.TextEditStyles.DisableTextEditor
+                    RepositoryBoxString2.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
 
                     If Not IsNothing(ControlloTabella) Then
                         AddHandler RepositoryBoxString2.DoubleClick, AddressOf ControlloTabella.BottoneTipiReport
@@ -1658,7 +1658,7 @@ Partial Friend Class CDati
                     If RepositoryItemJaggiunto Then Exit Select
                     Dim RepositoryBoxString2 As New DevExpress.XtraEditors.Repository.RepositoryItemComboBox
                     RepositoryBoxString2.Tag = "##tipimodulo##"
-                    RepositoryBoxString2.TextEditStyle = Controls.TextEditStyles.DisableTextEditor
+                    RepositoryBoxString2.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
 
                     If Not IsNothing(ControlloTabella) Then
                         AddHandler RepositoryBoxString2.DoubleClick, AddressOf ControlloTabella.BottoneTipiModulo

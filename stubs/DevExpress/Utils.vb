@@ -311,6 +311,7 @@ Namespace DevExpress.Utils
     ''' <summary>A panel that pops up over its owner and hides again.</summary>
     Public Class FlyoutPanel
         Inherits Panel
+        Public Property OwnerControl As Control
         Public ReadOnly Property IsPopupOpen As Boolean
             Get
                 Return Visible
