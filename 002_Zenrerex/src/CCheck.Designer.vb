@@ -13,7 +13,6 @@ Partial Class CCheck
         Me.TextEdit1.Name = "TextEdit1"
         Me.TextEdit1.Size = New System.Drawing.Size(298, 24)
         Me.TextEdit1.TabIndex = 1
-        Me.TextEdit1.Properties.Caption = ""
         '
         'CCheck
         '

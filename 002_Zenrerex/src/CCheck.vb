@@ -21,7 +21,7 @@ Friend Class CCheck
         TextEdit1.EditValue = If(Not IsNothing(Valore) AndAlso Not IsDBNull(Valore) AndAlso Valore.ToString <> "" AndAlso CBool(Valore), 1, 0)
     End Sub
 
-    Private Sub TextEdit1_CheckedChanged(sender As Object, e As EventArgs) Handles TextEdit1.CheckedChanged
+    Private Sub TextEdit1_EditValueChanged(sender As Object, e As EventArgs) Handles TextEdit1.EditValueChanged
         If Mostrando OrElse Not Editabile Then Exit Sub
         ValoreCampo(False) = If(TextEdit1.Checked, 1, 0)
     End Sub
