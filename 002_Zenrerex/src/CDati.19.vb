@@ -472,6 +472,7 @@ Partial Class CDati
                     ' The tag is the field's GGUID plus "G". The tree popup is built once per tag
                     ' and kept in BoxAlbero.
                     albero.Tag = Campo.GGUID & "G"
+                    Campo.Controllo.Chiave = albero.Tag
                     albero.Buttons.Clear()
                     albero.TextEditStyle = Controls.TextEditStyles.DisableTextEditor
                     Dim Bottone = New Controls.EditorButton()
