@@ -389,7 +389,7 @@ Friend Class CDettaglioBase
 
         If _TabellaDB.Parametri.ContainsKey("DIS") AndAlso CType(_TabellaDB.Parametri("DIS"), JArray).Count > 0 Then
             _DocumentiInSospeso = New CDocumentiSospeso(Me, _TabellaDB.Parametri("DIS")) With {.Dock = DockStyle.Fill}
-            NuovaPagina(MMain.NT.TR("SUSPENDEDDOCUMENTS")).Controls.Add(_DocumentiInSospeso)
+            NuovaPagina(MMain.NT.TR("DOCUMENTSOSPEND")).Controls.Add(_DocumentiInSospeso)
         End If
 
         ' The external panels (panel_*.dll) registered for this table.
@@ -630,7 +630,7 @@ Friend Class CDettaglioBase
     Private Sub BottoneSalva_Click(sender As Object, e As EventArgs) Handles BottoneSalva.Click
         Cursor = Cursors.WaitCursor
         Dim Errore As New CPocketSell.CErrore
-        If Salva(Errore) Then VisualizzaConferma(MMain.NT.TR("SAVED")) Else VisualizzaErrore(Errore.MessaggioErrore)
+        If Salva(Errore) Then VisualizzaConferma(MMain.NT.TR("SAVECOMPLETE")) Else VisualizzaErrore(Errore.MessaggioErrore)
         Cursor = Cursors.Default
     End Sub
 

@@ -32,7 +32,7 @@ Friend Class CDocumentiSospeso
     Public Sub New(Dettaglio As IDettaglio, Voci As JArray)
         InitializeComponent()
         Me.Dettaglio = Dettaglio
-        SimpleButton1.Text = MMain.NT.TR("INSERT")
+        SimpleButton1.Text = MMain.NT.TR("ADD")
         CTabella1.VisualizzaBottoni = False
         CTabella1.VistaGriglia.OptionsBehavior.Editable = False
         CTabella1.VistaGriglia.OptionsSelection.MultiSelect = True

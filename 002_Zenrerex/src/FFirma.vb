@@ -25,7 +25,7 @@ Friend Class FFirma
         InitializeComponent()
         Text = MMain.NT.TR("INSERTSIGNATURE")
         SimpleButton1.Text = MMain.NT.TR("OK")
-        SimpleButton2.Text = MMain.NT.TR("CANCEL")
+        SimpleButton2.Text = MMain.NT.TR("CLOSE")
         SimpleButton3.Text = MMain.NT.TR("RESET2")
     End Sub
 

@@ -18,14 +18,14 @@ Friend Class FPromemoria
 
     Public Sub New()
         InitializeComponent()
-        Text = MMain.NT.TR("REMINDER")
+        Text = MMain.NT.TR("NEWREMINDER")
         BackColor = MMain.NT.ColoreSfondoFinestre
         SimpleButton1.Text = MMain.NT.TR("OK")
-        SimpleButton2.Text = MMain.NT.TR("CANCEL")
+        SimpleButton2.Text = MMain.NT.TR("CLOSE")
         LabelControl1.Text = MMain.NT.TR("TITLE")
         LabelControl2.Text = MMain.NT.TR("DESCRIPTION")
         LabelControl3.Text = MMain.NT.TR("DATE")
-        LabelControl4.Text = MMain.NT.TR("REMINDER")
+        LabelControl4.Text = MMain.NT.TR("NEWREMINDER")
         LabelControl5.Text = MMain.NT.TR("REPEAT")
         LabelControl6.Text = MMain.NT.TR("TYPE")
         For Each V In MMain.DB.TipiTempoPromemoria

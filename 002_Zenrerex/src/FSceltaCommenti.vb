@@ -13,7 +13,7 @@ Friend Class FSceltaCommenti
     Public Sub New()
         InitializeComponent()
         SimpleButton1.Text = MMain.NT.TR("OK")
-        SimpleButton2.Text = MMain.NT.TR("CANCEL")
+        SimpleButton2.Text = MMain.NT.TR("CLOSE")
         BackColor = MMain.NT.ColoreSfondoFinestre
         CTabella1.VisualizzaBottoni = False
         CTabella1.VistaGriglia.OptionsBehavior.Editable = False
