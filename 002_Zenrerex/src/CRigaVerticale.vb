@@ -118,7 +118,7 @@ Friend Class CRigaVerticale
         End Get
         Set(value As Color)
             Riga.Appearance.BackColor = value
-            If Not IsNothing(Riga.Grid) Then Riga.Grid.Refresh()
+            If Not IsNothing(Riga.Grid) Then Riga.Grid.RefreshDataSource()
         End Set
     End Property
     Public Property ColoreCampo As Color Implements IControlloCampo.ColoreCampo
