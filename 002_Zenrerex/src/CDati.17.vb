@@ -103,8 +103,8 @@ Partial Friend Class CDati
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     Public Sub BottoneURL(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
-        Dim VG As DevExpress.XtraGrid.Views.Grid.GridView = CType(CType(sender, DevExpress.XtraEditors.ButtonEdit).Parent, DevExpress.XtraGrid.GridControl).MainView
-        Dim URL As String = VG.GetDataRow(VG.FocusedRowHandle).Item(VG.FocusedColumn.FieldName)
+        ' The editor shows the cell's value, in a grid as in a card's vertical grid.
+        Dim URL As String = CType(sender, DevExpress.XtraEditors.ButtonEdit).Text
         Try
             If URL = "" Then Exit Sub
             Dim Indirizzo As Uri = Nothing
@@ -167,6 +167,12 @@ Partial Friend Class CDati
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     Public Sub BottoneInvioMail(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
+        ' In a card's vertical grid the address is a field of the card.
+        Dim RigaCard As CRigaVerticale = TryCast(TryCast(CType(sender, DevExpress.XtraEditors.ButtonEdit).Parent, VGridControl)?.FocusedRow?.Tag, CRigaVerticale)
+        If Not IsNothing(RigaCard) Then
+            If Not NT.InviaEmailBaseDaDettaglio(RigaCard.Dettaglio.NomeTabella, CType(sender, DevExpress.XtraEditors.ButtonEdit).Text, RigaCard.Dettaglio, Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore)
+            Exit Sub
+        End If
         Dim GC As DevExpress.XtraGrid.GridControl = CType(CType(sender, DevExpress.XtraEditors.ButtonEdit).Parent, DevExpress.XtraGrid.GridControl)
         Dim VG As DevExpress.XtraGrid.Views.Grid.GridView = GC.MainView
         Dim R As DataRow = VG.GetDataRow(VG.FocusedRowHandle)
