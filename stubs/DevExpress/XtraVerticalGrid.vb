@@ -565,7 +565,14 @@ Namespace DevExpress.XtraVerticalGrid
                     Dim chk As New DataGridViewCheckBoxCell
                     Dim vero As Object = True
                     If r.Properties.RowEdit IsNot Nothing Then vero = CType(r.Properties.RowEdit, RepositoryItemCheckEdit).ValueChecked
-                    If Not TypeOf linea.Cells(j) Is DataGridViewCheckBoxCell Then linea.Cells(j) = chk
+                    If Not TypeOf linea.Cells(j) Is DataGridViewCheckBoxCell Then
+                        ' Mono's cell setter inserts the new cell before the old one, which stays behind (and current): drop it
+                        Dim corrente = _Dgv.CurrentCell Is linea.Cells(j)
+                        If corrente Then _Dgv.CurrentCell = Nothing
+                        linea.Cells(j) = chk
+                        If linea.Cells.Count > _Dgv.Columns.Count Then linea.Cells.RemoveAt(j + 1)
+                        If corrente Then _Dgv.CurrentCell = chk
+                    End If
                     linea.Cells(j).Value = v IsNot Nothing AndAlso Not IsDBNull(v) AndAlso (Object.Equals(v, vero) OrElse (TypeOf v Is Boolean AndAlso CBool(v)))
                 Else
                     linea.Cells(j).Value = TestoValore(r, v)
