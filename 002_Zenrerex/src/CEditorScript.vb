@@ -367,6 +367,7 @@ Partial Friend Class CEditorScript
                     RigheEliminate.Add(R("gguid"))
                     T.Rows.Remove(R)
                     CTabella1.VistaGriglia.EndDataUpdate()
+                    CTabella1.MODATT = True
                 End If
         End Select
     End Sub
@@ -547,6 +548,7 @@ Partial Friend Class CEditorScript
         R("tedita") = NT.TR("EDIT1")
         R("scriptbody") = NT.CRIPTA(CaricaTemplateScript(Tipo), "")
         R("scriptenable") = 1
+        R("abilitato") = 1
         Dim Ind As Integer = 0
         For Each Rg As DataRow In T.Rows
             If Rg.RowState <> DataRowState.Deleted Then
@@ -732,6 +734,7 @@ Partial Friend Class CEditorScript
                 SQL &= "scriptbody='" & NT.CONVAP(Riga("scriptbody")) & "' WHERE GGUID='" & NT.CONVAP(Riga("gguid")) & "'"
                 If NT.Sistema.EseguiSQL(SQL, errore, "310") = False Then Return False
                 Riga("NN") = False
+                Riga("scriptenable") = Riga("abilitato")
                 If Riga("scriptenable") = 1 Then
                     Dim Trovato As Boolean = False
                     For Each S As Object() In NT.Sistema.ElencoScript

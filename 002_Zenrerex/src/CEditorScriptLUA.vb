@@ -788,6 +788,7 @@ Partial Class CEditorScriptLUA
                     RigheEliminate.Add(Riga("gguid"))
                     tabella.Rows.Remove(Riga)
                     CTabella1.VistaGriglia.EndDataUpdate()
+                    CTabella1.MODATT = True
 
                 End If
         End Select

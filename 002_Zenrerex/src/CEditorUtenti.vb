@@ -210,6 +210,7 @@ Friend Class CEditorUtenti
             Rigau("id") = 0
             Rigau("usercloud") = 0
             Rigau("categories") = 1
+            Rigau("tcategorie") = DB.GeneraStringaCategorieUtenti(NT.Sistema, 1)
 
             Dim idu As Integer = 0
             Dim contati As Boolean = True
