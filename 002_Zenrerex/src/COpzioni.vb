@@ -15,7 +15,7 @@ Partial Friend Class COpzioni
 
     Public Sub New()
         InitializeComponent()
-        PannelliOpzioni.AddRange({CEditorCategorie1, CEditorTabelle1, CElencoStampe1, CEditorUtenti1, CEditorScript1, CEditorScriptLUA1})
+        PannelliOpzioni.AddRange(New IOpzioni() {CEditorCategorie1, CEditorTabelle1, CElencoStampe1, CEditorUtenti1, CEditorScript1, CEditorScriptLUA1})
         Me.BackColor = NT.ColoreSfondo
         XtraTabPage1.Text = NT.TR("INFO")
         XtraTabPage2.Text = NT.TR("TABLES")
