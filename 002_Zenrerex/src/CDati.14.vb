@@ -394,7 +394,7 @@ Partial Friend Class CDati
                         ' quotes in the serialized text are doubled for the SQL literal.
                         Dim Valore As String = Replace(JsonConvert.SerializeObject(DD), "'", "''")
 
-                        Comando = "INSERT INTO so_settings (gguid,tid,ut,[param],eli,arc,uta,exp,gguidp,ind,tap,dsp,dsc,dsq1,dsq2,utc,tidc) VALUES ('" + Guid.NewGuid.ToString + "'," + NT.NTID + ",'" + NT.CONVAP(Sistema.NomeUtente) + "','" + Valore + "',0,0,'0','','',0,'','','',0,0,'admin'," + NT.NTID + ")"
+                        Comando = "INSERT INTO so_settings (gguid,tid,ut,[param],eli,arc,uta,exp,gguidp,ind,tap,dsp,dsc,dsq1,dsq2,utc,tidc) VALUES ('" & Guid.NewGuid.ToString & "'," & NT.NTID & ",'" & NT.CONVAP(Sistema.NomeUtente) & "','" & Valore & "',0,0,'0','','',0,'','','',0,0,'admin'," & NT.NTID & ")"
                         If Sistema.EseguiSQL(Comando, errore, "98", False) = False Then Return False
                     End If
                 End If

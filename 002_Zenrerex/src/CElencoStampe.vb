@@ -275,20 +275,25 @@ Friend Class CElencoStampe
         ''' its place, from the last back (each query of another table is added to stringhesql).</summary>
         Private Function InCorpo(Testo As String, Query As JArray) As String
             Testo = Testo.Replace(vbCrLf, vbLf)
-            Dim Marcatori As New List(Of Object())
-            Dim Semplice As String = Marcatore.Replace(Testo, Function(M)
-                                                                  Marcatori.Add({M.Index - Marcatori.Sum(Function(X) CInt(X(3))), M.Groups(1).Value, M.Groups(2).Value, M.Length})
-                                                                  Return ""
-                                                              End Function)
+            Dim Marcatori As New List(Of System.Text.RegularExpressions.Match), Posizioni As New List(Of Integer)
+            Dim Semplice As New System.Text.StringBuilder, Pos As Integer = 0
+            For Each M As System.Text.RegularExpressions.Match In Marcatore.Matches(Testo)
+                Semplice.Append(Testo, Pos, M.Index - Pos)
+                Posizioni.Add(Semplice.Length)
+                Marcatori.Add(M)
+                Pos = M.Index + M.Length
+            Next
+            Semplice.Append(Testo.Substring(Pos))
             Using T As New TXTextControl.TextControl
-                T.Text = Semplice
+                T.Text = Semplice.ToString
                 For k As Integer = Marcatori.Count - 1 To 0 Step -1
-                    Dim NomeTabella As String = If(Marcatori(k)(1) = "", Riga("tablename").ToString, Marcatori(k)(1))
-                    Dim Campo As CDati.CCampo = DB.CreaCCampo(NT.Sistema, NomeTabella, Marcatori(k)(2))
-                    Dim Attributi As New JObject From {{"ID", IdQuery(Query, NomeTabella)}, {"NC", Marcatori(k)(2)}, {"NT", NomeTabella}, {"IR", -1},
+                    Dim NomeCampo As String = Marcatori(k).Groups(2).Value
+                    Dim NomeTabella As String = If(Marcatori(k).Groups(1).Value = "", Riga("tablename").ToString, Marcatori(k).Groups(1).Value)
+                    Dim Campo As CDati.CCampo = DB.CreaCCampo(NT.Sistema, NomeTabella, NomeCampo)
+                    Dim Attributi As New JObject From {{"ID", IdQuery(Query, NomeTabella)}, {"NC", NomeCampo}, {"NT", NomeTabella}, {"IR", -1},
                         {"TC", CInt(If(IsNothing(Campo), CDati.TipoCampo.Testo, Campo.TipoCampo))}, {"MS", ""}, {"QV", False}}
-                    T.Selection.Start = Marcatori(k)(0)
-                    T.TextFields.Add(New TXTextControl.TextField("[" & Marcatori(k)(2) & "]") With {.Name = Attributi.ToString(Formatting.None)})
+                    T.Selection.Start = Posizioni(k)
+                    T.TextFields.Add(New TXTextControl.TextField("[" & NomeCampo & "]") With {.Name = Attributi.ToString(Formatting.None)})
                 Next
                 Dim Dati As Byte() = Nothing
                 T.Save(Dati, TXTextControl.BinaryStreamType.XMLFormat)
@@ -311,8 +316,9 @@ Friend Class CElencoStampe
             If Not Modificata Then Exit Sub
             Modello("titolo") = Titolo.Text
             Modello("inorizzontale") = Orizzontale.Checked
+            Dim Query As JArray = CType(Modello("stringhesql"), JArray)
             For i As Integer = 0 To 4
-                Modello("blocchi")(i)("corpo") = InCorpo(Testi(i).Text, Modello("stringhesql"))
+                CType(Modello("blocchi")(i), JObject)("corpo") = InCorpo(Testi(i).Text, Query)
             Next
             Riga("printwindows") = Modello.ToString(Formatting.None)
             Riga("NN") = True

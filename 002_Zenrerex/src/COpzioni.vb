@@ -68,7 +68,7 @@ Partial Friend Class COpzioni
     ''' </summary>
     Public Sub ImpostaOpzioni()
         If Not NT.Sistema.OpzioniAdmin Then
-            For Each Pagina In {XtraTabPage1, XtraTabPage2, XtraTabPage3, XtraTabPage4, XtraTabPage6, XtraTabPage7, XtraTabPage8, XtraTabPage10}
+            For Each Pagina As DevExpress.XtraTab.XtraTabPage In {XtraTabPage1, XtraTabPage2, XtraTabPage3, XtraTabPage4, XtraTabPage6, XtraTabPage7, XtraTabPage8, XtraTabPage10}
                 XtraTabControl1.TabPages.Remove(Pagina)
             Next
             PannelliOpzioni.Clear()
@@ -165,7 +165,7 @@ Partial Friend Class COpzioni
                     End If
                 Next
             Next
-            For Each Editor In CT.VistaGriglia.GridControl.RepositoryItems
+            For Each Editor As Object In CT.VistaGriglia.GridControl.RepositoryItems
                 Dim Elenco = TryCast(Editor, DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit)
                 If IsNothing(Elenco) OrElse Elenco.Tag <> "##categorieutenti##" Then Continue For
                 Elenco.Items.Clear()
