@@ -230,6 +230,7 @@ Partial Class FEditorScriptLUA
         'MemoEdit1
         '
         Me.MemoEdit1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.MemoEdit1.Size = New System.Drawing.Size(800, 115)
         Me.MemoEdit1.Margin = New System.Windows.Forms.Padding(0, 5, 0, 0)
         Me.MemoEdit1.Name = "MemoEdit1"
         Me.MemoEdit1.TabIndex = 2
