@@ -1,0 +1,24 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class CDIndicatore
+    Inherits CDWidget
+
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.GaugeControl1 = New DevExpress.XtraGauges.Win.GaugeControl()
+        Me.SuspendLayout()
+        '
+        'GaugeControl1
+        '
+        Me.GaugeControl1.BackColor = System.Drawing.Color.White
+        Me.GaugeControl1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.GaugeControl1.Name = "GaugeControl1"
+        Me.Panel1.Controls.Add(Me.GaugeControl1)
+        '
+        'CDIndicatore
+        '
+        Me.Name = "CDIndicatore"
+        Me.ResumeLayout(False)
+    End Sub
+
+    Friend WithEvents GaugeControl1 As DevExpress.XtraGauges.Win.GaugeControl
+End Class
