@@ -27,7 +27,7 @@ Partial Friend Class CDPromemoria
             If Not Split(R("uta").ToString, "|").Contains(NT.Sistema.IDUtente.ToString) AndAlso R("utc").ToString <> NT.Sistema.NomeUtente Then Continue For
             Elenco.Rows.Add(R("date"), R("notificationtitle"), R("notificationdescription"))
         Next
-        Elenco.DefaultView.Sort = NT.TR("DATE")
+        Elenco.DefaultView.Sort = "[" & NT.TR("DATE") & "]"
         GridView1.Columns.Clear()
         GridControl1.DataSource = Elenco.DefaultView.ToTable
     End Sub

@@ -9,8 +9,8 @@ Namespace DevExpress.XtraCharts
 
     Public Enum ViewType
         Bar = 0
-        Line = 7
-        Pie = 16
+        Line = 1
+        Pie = 2
     End Enum
 
     Public Class SeriesPoint
