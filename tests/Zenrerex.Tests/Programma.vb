@@ -47,7 +47,7 @@ Friend Module Programma
     ''' window is opening or closing); the step for FMain must close
     ''' it, which ends the run. An exception in a step is thrown again here, once Main has returned.
     ''' </summary>
-    Friend Sub Esegui(Passi As Dictionary(Of Type, Action(Of Form)))
+    Friend Sub Esegui(Passi As Dictionary(Of Type, Action(Of Form)), Optional Limite As Integer = 120)
         ' The test host's own command line reaches the program as a package to open (MMain's
         ' PacchettoDaAprire): unless the test answers its messages, each is closed (No).
         If Not Passi.ContainsKey(GetType(FMessaggio)) Then Passi.Add(GetType(FMessaggio), Sub(f) f.Close())
@@ -70,11 +70,20 @@ Friend Module Programma
                         End Try
                     End Sub))
             End Sub
+        ' A window that no step answers would wait forever: after Limite every window is closed.
+        Dim Sveglia As New Threading.Timer(
+            Sub()
+                If Errore Is Nothing Then Errore = New TimeoutException("The run did not end within " & Limite & " s")
+                For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse.ToList
+                    f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
+                Next
+            End Sub, Nothing, Limite * 1000, Threading.Timeout.Infinite)
         AddHandler Application.Idle, Guardia
         Try
             MMain.Main()
         Finally
             RemoveHandler Application.Idle, Guardia
+            Sveglia.Dispose()
         End Try
         If Errore IsNot Nothing Then Throw New Exception(Errore.Message, Errore)
     End Sub
