@@ -163,6 +163,9 @@ Friend Class CAnagrafica
         Dim Modulo As CDati.CModulo = _VoceMenu.Modulo
         CTabella1.NomeTabella = Modulo.NomeTabella
         CTabella1.TabellaDB = Modulo.TabellaDB
+        ' The table's expressions are recalculated on a row of an editable list as on a card's table.
+        CTabella1.Espressioni.Clear()
+        CTabella1.Espressioni.AddRange(Modulo.TabellaDB.Espressioni)
         ' Each field's own edit right decides its column; the list as a whole is editable only when Editabile.
         If Not DB.GeneraGrigliaDati(NT.Sistema, Modulo.NomeTabella, CTabella1.VistaGriglia, True, Errore) Then
             MostraErrore(Errore.MessaggioErrore)

@@ -232,6 +232,8 @@ Partial Class CTabella
         Dim A As DataRow = VistaGriglia.GetDataRow(H), B As DataRow = VistaGriglia.GetDataRow(H + Passo)
         If IsNothing(A) OrElse IsNothing(B) Then Exit Sub
         VistaGriglia.BeginDataUpdate()
+        ' The key (gguid) moves with its row: the unique constraint waits until both rows are swapped.
+        TabellaDati.BeginLoadData()
         For Each C As DataColumn In TabellaDati.Columns
             If C.ColumnName <> "ind" AndAlso Not C.ReadOnly AndAlso C.Expression = "" Then
                 Dim V As Object = A(C)
@@ -239,6 +241,7 @@ Partial Class CTabella
                 B(C) = V
             End If
         Next
+        TabellaDati.EndLoadData()
         A("NN") = True
         B("NN") = True
         VistaGriglia.EndDataUpdate()
