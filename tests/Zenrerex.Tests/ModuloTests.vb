@@ -15,6 +15,7 @@ Public Class ModuloTests
                 fm.SelezioneVoceMenu(Voce)
                 Dim Pagina = CType(fm.ContenitoreTAB.SelectedTabPage.Controls(0), CAnagrafica)
                 Assert.Same(Voce, Pagina.VoceMenu)
+                Assert.Equal(1, fm.ContenitoreTAB.TabPages.Count)
                 ' An administrator of the free version sees the archived rows in the list, not the deleted.
                 Assert.Equal({"Rossi", "Verdi"}, Pagina.Tabella.TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) R("nome").ToString).OrderByDescending(Function(N) N = "Rossi"))
                 ' The archives and the bin need the standard licence (or a super user): no entries for them.

@@ -99,6 +99,12 @@ Public Class TabellaTests
                 Assert.Equal(42, CInt(NT.Sistema.Tabella("SELECT countervalue FROM so_counters WHERE gguid=@p0", Contatore).Rows(0)(0)))
                 ' The list is read again: the saved row keeps its number.
                 Assert.Equal({"42"}, Colonna(T, "numero"))
+                ' A row deleted from the list goes to the bin when saved.
+                T.VistaGriglia.FocusedRowHandle = 0
+                T.BottoneElimina.PerformClick()
+                Bottone(T, "SALVA").PerformClick()
+                Assert.Empty(Colonna(T, "numero"))
+                Assert.Equal(1, CInt(NT.Sistema.Tabella("SELECT eli FROM attivita").Rows(0)(0)))
             End Sub))
     End Sub
 
