@@ -80,6 +80,13 @@ Namespace FastColoredTextBoxNS
 
     Public Class FastColoredTextBox
         Inherits RichTextBox
+        Implements ComponentModel.ISupportInitialize
+
+        ' The designers bracket their set-up with these (FEditorScript): nothing to defer here.
+        Public Sub BeginInit() Implements ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ComponentModel.ISupportInitialize.EndInit
+        End Sub
 
         Public Shadows Event TextChanged As EventHandler(Of TextChangedEventArgs)
         Public Property Language As Language
