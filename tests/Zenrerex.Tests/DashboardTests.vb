@@ -6,9 +6,9 @@ Imports Newtonsoft.Json.Linq
 Public Class DashboardTests
 
     ''' <summary>What the settings dialogs (FSceltaSuVGriglia) are answered with, by row key.</summary>
-    Private Shared ReadOnly Scelte As New Dictionary(Of String, Object)
+    Friend Shared ReadOnly Scelte As New Dictionary(Of String, Object)
 
-    Private Shared Sub Rispondi(f As Form)
+    Friend Shared Sub Rispondi(f As Form)
         Dim F1 = CType(f, FSceltaSuVGriglia)
         For Each R In F1.VGridControl1.Rows
             If Scelte.ContainsKey(R.Tag) Then F1.Valore(R.Tag) = Scelte(R.Tag)
@@ -17,14 +17,14 @@ Public Class DashboardTests
     End Sub
 
     ''' <summary>The first run with the check in FMain, the settings dialogs answered from Scelte.</summary>
-    Private Shared Function PrimaVolta(Verifica As Action(Of FMain)) As Dictionary(Of Type, Action(Of Form))
+    Friend Shared Function PrimaVolta(Verifica As Action(Of FMain)) As Dictionary(Of Type, Action(Of Form))
         Dim P = AvvioTests.PrimaInstallazione(Verifica)
         P.Add(GetType(FSceltaSuVGriglia), AddressOf Rispondi)
         Return P
     End Function
 
     ''' <summary>A later start: mario logs in and the check runs in FMain.</summary>
-    Private Shared Function Riavvio(Verifica As Action(Of FMain)) As Dictionary(Of Type, Action(Of Form))
+    Friend Shared Function Riavvio(Verifica As Action(Of FMain)) As Dictionary(Of Type, Action(Of Form))
         Azzera_Globali()
         Return New Dictionary(Of Type, Action(Of Form)) From {
             {GetType(FSplash), Sub(f)
