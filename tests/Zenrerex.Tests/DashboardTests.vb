@@ -102,7 +102,7 @@ Public Class DashboardTests
         Return String.Join(" ", CType(W, CDGrafico).ChartControl1.Series(0).Points.Cast(Of DevExpress.XtraCharts.SeriesPoint).Select(Function(p) p.Argument & "=" & p.Values(0)))
     End Function
 
-    Private Shared Function Righe(W As IWidget, Griglia As DevExpress.XtraGrid.GridControl) As String
+    Private Shared Function Righe(Griglia As DevExpress.XtraGrid.GridControl) As String
         Return String.Join(" ", CType(Griglia.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) String.Join("/", r.ItemArray.Select(Function(x) If(TypeOf x Is Date, CDate(x).ToString("yyyy-MM-dd"), x.ToString)))))
     End Function
 
@@ -116,9 +116,9 @@ Public Class DashboardTests
                 Case TypeOf W Is CDGrafico : T &= Punti(W)
                 Case TypeOf W Is CDObbiettivoR : T &= CType(W, CDObbiettivoR).LabelControl1.Text
                 Case TypeOf W Is CDIndicatore : T &= CType(W, CDIndicatore).GaugeControl1.Gauges(0).Text
-                Case TypeOf W Is CDTabellaRiassunto : T &= Righe(W, CType(W, CDTabellaRiassunto).GridControl1)
+                Case TypeOf W Is CDTabellaRiassunto : T &= Righe(CType(W, CDTabellaRiassunto).GridControl1)
                 Case TypeOf W Is CDTabella : T &= CType(CType(W, CDTabella).GridControl1.DataSource, DataTable).Rows.Count
-                Case TypeOf W Is CDPromemoria : T &= Righe(W, CType(W, CDPromemoria).GridControl1)
+                Case TypeOf W Is CDPromemoria : T &= Righe(CType(W, CDPromemoria).GridControl1)
             End Select
             L.Add(T)
         Next
