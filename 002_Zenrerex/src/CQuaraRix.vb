@@ -436,9 +436,9 @@ Partial Friend Class CPocketSell
             Dim readStream As New StreamReader(response.GetResponseStream())
             Dim dataReceived = readStream.ReadToEnd
             Dim listaRisppo = JsonConvert.DeserializeObject(Of List(Of Object))(dataReceived)
-            If listaRisppo.Count = 0 Then Exit Sub
             response.Close()
             readStream.Close()
+            If listaRisppo.Count = 0 Then Exit Sub
 
             Dim VersionePiuAlta As Integer = 0
             Dim VersionePiuAltaNome As String = ""
