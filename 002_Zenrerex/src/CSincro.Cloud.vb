@@ -277,7 +277,7 @@ Partial Friend Class CSincro
         Dim Inizio As Double = NT.NTID
         Dim Pacchetto As JObject = Modifiche(Sistema, 0, errore)
         If IsNothing(Pacchetto) Then Return False
-        Dim R As JObject = Chiama("cloud_create", Settaggi, New JObject From {{"db", Sistema.NomeSistema}, {"label", Sistema.Etichetta}, {"seed", Sistema.Seme}, {"package", Pacchetto}}, errore)
+        Dim R As JObject = Chiama("cloud_create", Settaggi, New JObject From {{"label", Sistema.Etichetta}, {"seed", Sistema.Seme}, {"package", Pacchetto}}, errore)
         If IsNothing(R) Then Return False
         If NT.DBDefault = Sistema.NomeSistema Then NT.DBDefault = R("db").ToString
         Sistema.NomeSistema = R("db").ToString

@@ -7,7 +7,7 @@
 ' 404 no such database, file or counter, 413 space used up, 414 users over the plan, 415 no room for
 ' another guest, 420 plan expired.
 '   cloud_account     {} -> {"user", "databases": [{db, label, seed, admin, tier, expiry, users, user}]}
-'   cloud_create      {[db], label, seed, package} -> {db, tier, tids}: a new database on the free
+'   cloud_create      {label, seed, package} -> {db, tier, tids}: a new database (its name the service's) on the free
 '                     plan "0" of the account, holding the package (the caller's rows)
 '   cloud_sync        {db, tids, since, [package]} -> {tids, package, files}: keeps the package's
 '                     items that are not older (by tid) than what it holds and answers what changed
@@ -246,14 +246,9 @@ Module Cloud
     <Azione("cloud_create")>
     Private Sub Crea(R As CRichiesta)
         Esegui(R, Function(Utente, Corpo)
-                      Dim Base As String = New String(If(Corpo.Value(Of String)("db"), "").Where(Function(c) Char.IsLetterOrDigit(c) OrElse c = "_"c).ToArray())
-                      If Base = "" Then Base = "cloud" & Utente("id").ToString
-                      Dim Db As String = Base, N As Integer = 1
+                      ' The service names it: a local database's name (made from its label) may be taken on another installation.
+                      Dim Db As String = "cloud_" & Guid.NewGuid().ToString("N").Substring(0, 12)
                       Directory.CreateDirectory(Dato("cloud"))
-                      While File.Exists(Percorso(Db)) OrElse Directory.Exists(Dato("cloud", Db))
-                          N += 1
-                          Db = Base & "_" & N
-                      End While
                       Dim Piano As Long() = Piani("0")
                       Dim D As New JObject From {{"db", Db}, {"label", Corpo("label")}, {"seed", If(Corpo.Value(Of String)("seed"), "")}, {"owner", Utente("id")},
                                                  {"plan", New JObject From {{"tier", "0"}, {"space", Piano(0)}, {"users", Piano(1)}, {"expiry", 0}}}, {"seq", 0}, {"guests", New JArray},
