@@ -1,0 +1,171 @@
+Imports Newtonsoft.Json.Linq
+
+' Cloud databases (issue 23), through the server stand-in (stubs/Server) run as a child process on a
+' free port of this machine. Two installations of the program: the harness has one program folder, so
+' each installation's Data\ (its accounts in MCP.mdb and its copy of the databases) is set aside and
+' put back in turn; each runs the program through MMain.Main with its own account and files.
+Public Class CloudTests
+
+    Private Shared Server As Process
+    Private Shared Indirizzo, DatiServer As String
+    ''' <summary>What the next sign-in window and value dialog are answered with.</summary>
+    Private Shared Mail, Password As String
+    Private Shared ReadOnly Risposte As New Dictionary(Of String, Object)
+    ''' <summary>The limits that the program showed (FSpaziofinito).</summary>
+    Private Shared ReadOnly Limiti As New List(Of FSpaziofinito.TipoFinito)
+
+    Private Shared Sub AvviaServer()
+        Dim L As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        L.Start()
+        Dim Porta As Integer = CType(L.LocalEndpoint, Net.IPEndPoint).Port
+        L.Stop()
+        DatiServer = Path.Combine(Path.GetTempPath, "zenrerex_server_" & Guid.NewGuid.ToString("N"))
+        Dim Exe As String = Path.GetFullPath(Path.Combine(Cartella, "..", "..", "..", "..", "..", "stubs", "Server", "bin", "Debug", "net48", "Server.exe"))
+        Dim Pronto As New Threading.ManualResetEventSlim
+        Server = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & Exe & """ --port " & Porta & " --data """ & DatiServer & """ --account titolare@example.test:chiave") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
+        AddHandler Server.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing AndAlso e.Data.StartsWith("READY") Then Pronto.Set()
+        Server.Start()
+        Server.BeginOutputReadLine()
+        Assert.True(Pronto.Wait(30000), "the server stand-in did not start")
+        Indirizzo = "http://127.0.0.1:" & Porta
+    End Sub
+
+    Private Shared Sub FermaServer()
+        Try
+            Using W As New Net.WebClient
+                W.DownloadString(Indirizzo & "/_master/?action=admin_stop")
+            End Using
+        Catch
+        End Try
+        If Not Server.WaitForExit(10000) Then Server.Kill()
+        Directory.Delete(DatiServer, True)
+    End Sub
+
+    ''' <summary>The program folder as the installation Nome left it (a new one when it has none yet), with the server's address.</summary>
+    Private Shared Sub Installazione(Nome As String, Optional Riponi As String = "")
+        Dim Dati = Path.Combine(Cartella, "Data")
+        If Riponi <> "" Then
+            Directory.CreateDirectory(Path.Combine(DatiServer, "pc_" & Riponi))
+            For Each F In Directory.GetFiles(Dati, "*.mdb")
+                File.Copy(F, Path.Combine(DatiServer, "pc_" & Riponi, Path.GetFileName(F)), True)
+            Next
+        End If
+        Azzera()
+        If Directory.Exists(Path.Combine(DatiServer, "pc_" & Nome)) Then
+            For Each F In Directory.GetFiles(Path.Combine(DatiServer, "pc_" & Nome))
+                File.Copy(F, Path.Combine(Dati, Path.GetFileName(F)), True)
+            Next
+        End If
+        Environment.SetEnvironmentVariable("ZENREREX_SERVER", Indirizzo)
+    End Sub
+
+    ''' <summary>The sign-in window and the value dialogs answered, every message with Yes/OK.</summary>
+    Private Shared Function Risposta(Passi As Dictionary(Of Type, Action(Of Form))) As Dictionary(Of Type, Action(Of Form))
+        Passi.Add(GetType(FLoginServer), Sub(f)
+                                             Dim L = CType(f, FLoginServer)
+                                             L.TextEdit1.Text = Mail
+                                             L.TextEdit2.Text = Password
+                                             L.SimpleButton1.PerformClick()
+                                         End Sub)
+        Passi.Add(GetType(FSceltaSuVGriglia), Sub(f)
+                                                  Dim S = CType(f, FSceltaSuVGriglia)
+                                                  For Each R In Risposte
+                                                      S.Valore(R.Key) = R.Value
+                                                  Next
+                                                  S.SimpleButton1.PerformClick()
+                                              End Sub)
+        Passi.Add(GetType(FMessaggio), Sub(f) CType(f, FMessaggio).SimpleButton1.PerformClick())
+        Passi.Add(GetType(FSpaziofinito), Sub(f)
+                                              Limiti.Add(CType(f, FSpaziofinito).Tipo)
+                                              f.Close()
+                                          End Sub)
+        Return Passi
+    End Function
+
+    Private Shared Function GGUIDMerce(Nome As String) As String
+        Return NT.Sistema.Tabella("SELECT gguid FROM merci WHERE nome=@p0", Nome).Rows(0)(0).ToString
+    End Function
+
+    <Fact>
+    Public Sub TwoInstallationsSyncThroughTheCloudWithAGuestAndTheDatabaseTurnsLocal()
+        AvviaServer()
+        Try
+            Dim Base As String = Nothing, Allegato As Byte() = {1, 2, 3, 4}
+            ' Installation A, the owner's: its database with the module merci goes to the cloud, gets a guest and an attachment.
+            Installazione("A")
+            Mail = "titolare@example.test"
+            Password = "chiave"
+            Esegui(Risposta(AvvioTests.PrimaInstallazione(
+                Sub(fm)
+                    PacchettiTests.CreaMerci()
+                    Assert.True(fm.GeneraCloudZero(NT.Sistema, True, "", "", Errore), Errore.MessaggioErrore)
+                    Assert.True(NT.Sistema.Cloud)
+                    Base = NT.Sistema.NomeSistema
+                    fm.ApriOpzioni()
+                    Risposte("NOME") = "ospite@example.test"
+                    fm.PaginaOpzioni.CEditorUtenti1.PremoBottonePOP(Nothing, PacchettiTests.Voce("UTENTECLOUD"))
+                    ' With a plan of two users (the owner and that guest) another guest is refused, and the limit shown.
+                    Using W As New Net.WebClient
+                        W.UploadString(Indirizzo & "/_master/?action=admin_cloud", New JObject From {{"db", Base}, {"users", 2}}.ToString)
+                    End Using
+                    Risposte("NOME") = "altro@example.test"
+                    fm.PaginaOpzioni.CEditorUtenti1.PremoBottonePOP(Nothing, PacchettiTests.Voce("UTENTECLOUD"))
+                    Assert.Equal(FSpaziofinito.TipoFinito.Utenti, Limiti.Single())
+                    Assert.True(DB.InserisciFile(NT.Sistema, "merci", GGUIDMerce("viti"), "viti.bin", Allegato, CDati.CTEMPFile.TipoFile.File, Errore), Errore.MessaggioErrore)
+                    Assert.True(fm.SincronizzaMAIN(Errore), Errore.MessaggioErrore)
+                End Sub)))
+            ' The guest's password, as the cloud mailed it (to it alone).
+            Dim Posta = JObject.Parse(File.ReadAllLines(Path.Combine(DatiServer, "cloud_mail.jsonl")).Single)
+            Assert.Equal("ospite@example.test", Posta("to").ToString)
+            ' Installation B, the guest's: signed in, it lists the cloud database and opens it.
+            Installazione("B", "A")
+            Mail = Posta("to").ToString
+            Password = Posta("password").ToString
+            Esegui(Risposta(AvvioTests.PrimaInstallazione(
+                Sub(fm)
+                    Dim L As New FLoginServer
+                    L.ShowDialog()
+                    Assert.True(L.UtenteConfermato)
+                    Assert.True(New CSincro().AggiornaAccount(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, Errore), Errore.MessaggioErrore)
+                    Risposte.Clear()
+                    Risposte("NOME") = Mail
+                    Risposte("PASSWORD") = Password
+                    fm.ApriDatabase(Base, NT.AccountAttuale)
+                    Assert.Equal(Base, NT.Sistema.NomeSistema)
+                    Assert.Equal(Mail, NT.Sistema.NomeUtente)
+                    Assert.Equal({"bulloni", "viti"}, PacchettiTests.Merci())
+                    ' The attachment is taken from the cloud when opened.
+                    Assert.Null(DB.RecuperaFile(NT.Sistema, "merci", GGUIDMerce("viti")))
+                    Assert.Equal(Allegato, New CSincro().ScaricaFile(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, "merci", GGUIDMerce("viti"), False, Errore))
+                    ' A record deleted and one saved here.
+                    Assert.True(DB.EliminaDefinitivamente(NT.Sistema, "merci", GGUIDMerce("bulloni"), Errore), Errore.MessaggioErrore)
+                    Assert.True(COpzioni.InserisciRiga("merci", New Dictionary(Of String, Object) From {{"nome", "dadi"}}, Errore, "C1"), Errore.MessaggioErrore)
+                    Assert.True(fm.SincronizzaMAIN(Errore), Errore.MessaggioErrore)
+                End Sub)))
+            ' Installation A again: after a sync it sees both, and turns the database local.
+            Installazione("A", "B")
+            Esegui(Risposta(New Dictionary(Of Type, Action(Of Form)) From {
+                {GetType(FSplash), Sub(f)
+                                       MMain.PacchettoDaAprire = ""
+                                       Dim S = CType(f, FSplash)
+                                       S.TextEdit1.Text = "mario"
+                                       S.TextEdit2.Text = "segreta"
+                                       Assert.True(S.Accedi())
+                                   End Sub},
+                {GetType(FMain), Sub(f)
+                                     Dim fm = CType(f, FMain)
+                                     Assert.Equal(Base, NT.Sistema.NomeSistema)
+                                     Assert.True(fm.SincronizzaMAIN(Errore), Errore.MessaggioErrore)
+                                     Assert.Equal({"dadi", "viti"}, PacchettiTests.Merci())
+                                     Assert.True(fm.TrasformaInLocale(Errore), Errore.MessaggioErrore)
+                                     Assert.False(NT.Sistema.Cloud)
+                                     Assert.False(File.Exists(Path.Combine(DatiServer, "cloud", Base & ".json")))
+                                     Assert.Equal({"dadi", "viti"}, PacchettiTests.Merci())
+                                     f.Close()
+                                 End Sub}}))
+        Finally
+            FermaServer()
+        End Try
+    End Sub
+
+End Class
