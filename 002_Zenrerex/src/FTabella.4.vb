@@ -90,12 +90,12 @@ Partial Friend Class FTabella
                 row1.Properties.Value = MMain.DB.TipiTabelle(0)(0)
             End If
             If Dic.ContainsKey("TACC") Then
-                row4.Properties.Value = MMain.NT.CONVBO(Dic("TACC"))
+                row4.Properties.Value = MMain.NT.CONVBO(CInt(Dic("TACC")))
             Else
                 row4.Properties.Value = False
             End If
             If Dic.ContainsKey("SEXP") Then
-                row9.Properties.Value = MMain.NT.CONVBO(Dic("SEXP"))
+                row9.Properties.Value = MMain.NT.CONVBO(CInt(Dic("SEXP")))
             Else
                 row9.Properties.Value = False
             End If

@@ -80,6 +80,7 @@ Namespace FastColoredTextBoxNS
 
     Public Class FastColoredTextBox
         Inherits RichTextBox
+        Implements System.ComponentModel.ISupportInitialize
 
         Public Shadows Event TextChanged As EventHandler(Of TextChangedEventArgs)
         Public Property Language As Language
@@ -96,6 +97,11 @@ Namespace FastColoredTextBoxNS
         Public Shadows Property SelectionColor As Color
         Public Property AutoScrollMinSize As Size
         Public Property Zoom As Integer = 100
+        ' The designer's brackets around the settings: nothing waits for them here.
+        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
         Private Colorando As Boolean
 
         Public Sub New()

@@ -1,0 +1,274 @@
+Imports System.Reflection
+
+' The options page (FMain.ApriOpzioni, COpzioni) and the jobs of its panels, as an administrator.
+Public Class OpzioniTests
+
+    ''' <summary>The answers to the dialogs that the steps open, by window type, each taken once in its order; a dialog left without one is closed.</summary>
+    Friend Shared ReadOnly Risposte As Dictionary(Of Type, Queue(Of Action(Of Form))) =
+        {GetType(FInputBox), GetType(FMessaggio), GetType(FSceltaSuVGriglia), GetType(FSceltaSuTabella), GetType(FTabella)}.ToDictionary(Function(T) T, Function(T) New Queue(Of Action(Of Form)))
+
+    ''' <summary>Azzera, and no answer left from an earlier test.</summary>
+    Friend Shared Sub Inizio()
+        Azzera()
+        For Each Coda In Risposte.Values
+            Coda.Clear()
+        Next
+    End Sub
+
+    ''' <summary>The first-run steps (or the login of Utente) with the answers of Risposte for the program's dialogs.</summary>
+    Friend Shared Function Passi(Verifica As Action(Of FMain), Optional Utente As String = Nothing, Optional Password As String = Nothing) As Dictionary(Of Type, Action(Of Form))
+        ' Every answer given has been taken by its dialog when the main window's step ends.
+        Dim P = AvvioTests.PrimaInstallazione(Sub(fm)
+                                                  Verifica(fm)
+                                                  Assert.All(Risposte.Values, Sub(Coda) Assert.Empty(Coda))
+                                              End Sub)
+        If Utente IsNot Nothing Then
+            P.Remove(GetType(FStart))
+            P.Add(GetType(FSplash), Sub(f)
+                                        Dim S = CType(f, FSplash)
+                                        S.TextEdit1.Text = Utente
+                                        S.TextEdit2.Text = Password
+                                        Assert.True(S.Accedi(), S.LabelControl6.Text)
+                                    End Sub)
+        End If
+        For Each T In Risposte.Keys
+            Dim Coda = Risposte(T)
+            P(T) = Sub(f)
+                       If Coda.Count > 0 Then Coda.Dequeue()(f) Else f.Close()
+                   End Sub
+        Next
+        Return P
+    End Function
+
+    Friend Shared Sub Rispondi(T As Type, Risposta As Action(Of Form))
+        Risposte(T).Enqueue(Risposta)
+    End Sub
+
+    ''' <summary>The next input box takes this text and OK.</summary>
+    Friend Shared Sub Scrivi(Testo As String)
+        Rispondi(GetType(FInputBox), Sub(f)
+                                         CType(f, FInputBox).TextEdit1.Text = Testo
+                                         CType(f, FInputBox).SimpleButton1.PerformClick()
+                                     End Sub)
+    End Sub
+
+    ''' <summary>The next message is answered Yes (OK).</summary>
+    Friend Shared Sub Si()
+        Rispondi(GetType(FMessaggio), Sub(f) CType(f, FMessaggio).SimpleButton1.PerformClick())
+    End Sub
+
+    ''' <summary>The next dialog of rows takes these values (key, value, ...) and OK.</summary>
+    Friend Shared Sub Compila(ParamArray Valori As Object())
+        Rispondi(GetType(FSceltaSuVGriglia), Sub(f)
+                                                 Dim G = CType(f, FSceltaSuVGriglia)
+                                                 For i As Integer = 0 To Valori.Length - 1 Step 2
+                                                     G.Valore(Valori(i)) = Valori(i + 1)
+                                                 Next
+                                                 G.SimpleButton1.PerformClick()
+                                             End Sub)
+    End Sub
+
+    ''' <summary>A user's click on a cell of a grid: the cell's editor opens and takes the click.</summary>
+    Friend Shared Sub ClickCella(CT As CTabella, Riga As DataRow, Campo As String)
+        Dim V = CT.VistaGriglia
+        V.FocusedRowHandle = V.GetRowHandle(CT.TabellaDati.Rows.IndexOf(Riga))
+        V.FocusedColumn = V.Columns(Campo)
+        V.ShowEditor()
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(V.ActiveEditor, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>A user's click on an entry of a bar or of a menu the program built.</summary>
+    Friend Shared Sub Clicca(Voce As DevExpress.XtraBars.BarItem)
+        GetType(DevExpress.XtraBars.BarItem).GetMethod("PerformClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Voce, Nothing)
+    End Sub
+
+    ''' <summary>A click on the last entry of the main window's menus whose verb array starts with Tag.</summary>
+    Friend Shared Sub ClickVoce(fm As FMain, ParamArray Tag As Object())
+        Clicca(fm.BM.Items.Last(Function(i) TypeOf i.Tag Is Object() AndAlso CType(i.Tag, Object()).Take(Tag.Length).SequenceEqual(Tag)))
+    End Sub
+
+    Private Shared Function Riga(CT As CTabella, Filtro As String) As DataRow
+        Return CT.TabellaDati.Select(Filtro).FirstOrDefault
+    End Function
+
+    <Fact>
+    Public Sub ATableWithFieldsAndParametersIsCreatedAndReadBackAfterARestart()
+        Inizio()
+        Esegui(Passi(Sub(fm)
+                         fm.ApriOpzioni()
+                         Dim P = fm.PaginaOpzioni
+                         Assert.Same(P.PaginaTAB, fm.ContenitoreTAB.SelectedTabPage)
+                         P.XtraTabControl1.SelectedTabPage = P.XtraTabPage2
+                         Dim E = P.CEditorTabelle1
+                         Scrivi("Articoli")
+                         E.CTabella1.BottoneAggiungi.PerformClick()
+                         Dim T = Riga(E.CTabella1, "tablename='articoli'")
+                         Assert.NotNull(T)
+                         Compila("NOME", "prezzo", "TIPO", NT.TR("CURRENCY"))
+                         E.CTabella2.BottoneAggiungi.PerformClick()
+                         Rispondi(GetType(FTabella), Sub(f)
+                                                         Dim F1 = CType(f, FTabella)
+                                                         F1.row19.Properties.Value = "Aiuto articoli"
+                                                         F1.SimpleButton4.PerformClick()
+                                                     End Sub)
+                         ClickCella(E.CTabella1, T, "tparametri")
+                         Dim C = Riga(E.CTabella2, "fieldname='prezzo'")
+                         E.CTabella2.VistaGriglia.SetRowCellValue(E.CTabella2.VistaGriglia.GetRowHandle(E.CTabella2.TabellaDati.Rows.IndexOf(C)), "fieldlabel", "Prezzo di vendita")
+                         Si()
+                         Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                         Assert.False(E.MODATT)
+                     End Sub))
+        Azzera_Globali()
+        Dim Aiuto As Object = Nothing, Etichetta As Object = Nothing
+        Rispondi(GetType(FTabella), Sub(f)
+                                        Aiuto = CType(f, FTabella).row19.Properties.Value
+                                        f.Close()
+                                    End Sub)
+        Esegui(Passi(Sub(fm)
+                         fm.ApriOpzioni()
+                         Dim E = fm.PaginaOpzioni.CEditorTabelle1
+                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage2
+                         Dim T = Riga(E.CTabella1, "tablename='articoli'")
+                         E.CTabella1.VistaGriglia.FocusedRowHandle = E.CTabella1.VistaGriglia.GetRowHandle(E.CTabella1.TabellaDati.Rows.IndexOf(T))
+                         Etichetta = Riga(E.CTabella2, "fieldname='prezzo'")("fieldlabel")
+                         ClickCella(E.CTabella1, T, "tparametri")
+                     End Sub, "mario", "segreta"))
+        Assert.Equal("Aiuto articoli", Aiuto)
+        Assert.Equal("Prezzo di vendita", Etichetta)
+    End Sub
+
+    <Fact>
+    Public Sub AUserIsAddedAndCanLogIn()
+        Inizio()
+        Esegui(Passi(Sub(fm)
+                         fm.ApriOpzioni()
+                         Dim E = fm.PaginaOpzioni.CEditorUtenti1
+                         Compila("NOME", "luca", "P1", "chiave7", "P2", "chiave7")
+                         E.CTabella1.BottoneAggiungi.PerformClick()
+                         Si()
+                         Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                     End Sub))
+        Azzera_Globali()
+        Dim Utente As String = Nothing
+        Esegui(Passi(Sub(fm) Utente = NT.Sistema.NomeUtente, "luca", "chiave7"))
+        Assert.Equal("luca", Utente)
+    End Sub
+
+    <Fact>
+    Public Sub ATreeIsMadeWithItsNodes()
+        Inizio()
+        Dim Nodi As New List(Of String)
+        Esegui(Passi(Sub(fm)
+                         fm.ApriOpzioni()
+                         Dim E = fm.PaginaOpzioni.CEditorAlberi1
+                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage6
+                         Scrivi("Reparti")
+                         E.CTabella1.BottoneAggiungi.PerformClick()
+                         Dim R = Riga(E.CTabella1, "nodename='Reparti'")
+                         E.CTabella1.VistaGriglia.FocusedRowHandle = E.CTabella1.VistaGriglia.GetRowHandle(E.CTabella1.TabellaDati.Rows.IndexOf(R))
+                         Scrivi("Frutta")
+                         E.CsAlbero1.BottoneAggiungi.PerformClick()
+                         Scrivi("Mele")
+                         E.CsAlbero1.BottoneAggiungi.PerformClick()
+                         ' Loaded again from so_trees.
+                         Assert.True(E.CsAlbero1.CaricaAlbero(R("gguid"), Errore), Errore.MessaggioErrore)
+                         Dim Radice = E.CsAlbero1.Albero.Nodes(0)
+                         Nodi.AddRange({Radice.GetValue(0), Radice.Nodes(0).GetValue(0), Radice.Nodes(0).Nodes(0).GetValue(0)})
+                     End Sub))
+        Assert.Equal({"Reparti", "Frutta", "Mele"}, Nodi)
+    End Sub
+
+    <Fact>
+    Public Sub AVBScriptIsSavedAndRunsOnItsEventInTheSameSession()
+        ' A VB script is loaded at a later start only on a licensed database or for a super user
+        ' (CSistema.CaricaElencoScript): the one saved here runs when this session's main window closes.
+        Inizio()
+        Dim Principale As FMain = Nothing
+        Esegui(Passi(Sub(fm)
+                         Principale = fm
+                         fm.ApriOpzioni()
+                         Dim E = fm.PaginaOpzioni.CEditorScript1
+                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage7
+                         E.CTabella1.BottoneAggiungi.PerformClick()
+                         ClickVoce(fm, "SCRIPTPROGRAMMA", CEditorScript.TipoScript.ChiusuraProgramma)
+                         ClickCella(E.CTabella1, Riga(E.CTabella1, "scripttype=28"), "tedita")
+                         Dim Ed = Application.OpenForms.OfType(Of FEditorScript).Single
+                         Dim Corpo As String = Ed.RC.Text
+                         Dim i As Integer = Corpo.IndexOf("Return True")
+                         Ed.RC.Text = Corpo.Substring(0, i) & "errore.MessaggioErrore = ""Chiuso da "" & NT.Sistema.NomeUtente : Return False" & Corpo.Substring(i + 11)
+                         Ed.SimpleButton2.PerformClick()
+                         Ed.Close()
+                         Assert.False(E.MODATT)
+                         Assert.Equal(1, NT.Sistema.Tabella("SELECT gguid FROM so_scripts WHERE scripttype=28").Rows.Count)
+                     End Sub))
+        Assert.Equal("Chiuso da mario", Principale.NavButton2.Caption)
+    End Sub
+
+    <Fact>
+    Public Sub ALUAScriptIsSavedAndRunsOnTheProgramsOpening()
+        Inizio()
+        Esegui(Passi(Sub(fm)
+                         fm.ApriOpzioni()
+                         ' A LUA script runs for the users of the categories it is enabled for: a new system has none yet.
+                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage4
+                         Scrivi("Cassa")
+                         fm.PaginaOpzioni.CEditorCategorie1.CTabella1.BottoneAggiungi.PerformClick()
+                         Si()
+                         Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                         Dim E = fm.PaginaOpzioni.CEditorScriptLUA1
+                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage8
+                         E.CTabella1.BottoneAggiungi.PerformClick()
+                         ClickVoce(fm, "SCRIPTPROGRAMMA", CEditorScript.TipoScript.AperturaProgramma)
+                         ClickCella(E.CTabella1, Riga(E.CTabella1, "scripttype=27"), "tedita")
+                         Dim Ed = Application.OpenForms.OfType(Of FEditorScriptLUA).Single
+                         Ed.RC.Text = "program.showconfirm('Buongiorno ' .. utility.stringtrim('  da LUA '))"
+                         Ed.SimpleButton2.PerformClick()
+                         Ed.Close()
+                     End Sub))
+        Azzera_Globali()
+        Dim Messaggio As String = Nothing
+        Esegui(Passi(Sub(fm) Messaggio = fm.NavButton2.Caption, "mario", "segreta"))
+        Assert.Equal("Buongiorno da LUA", Messaggio)
+    End Sub
+
+    <Fact>
+    Public Sub ASpreadsheetIsImportedIntoATable()
+        Inizio()
+        Dim Foglio As String = Path.Combine(Cartella, "temp", "prodotti.csv")
+        Directory.CreateDirectory(Path.GetDirectoryName(Foglio))
+        File.WriteAllText(Foglio, "Mele,3" & vbLf & "Pere,4" & vbLf)
+        Dim Dati As DataTable = Nothing
+        Dim P = Passi(Sub(fm)
+                          Assert.True(DB.CreaTabella("Prodotti", NT.Sistema, Errore, False), Errore.MessaggioErrore)
+                          Assert.True(DB.SalvaCampo(New CDati.CCampo(CDati.TipoCampo.Testo, "prodotti", "nome", "nome"), NT.Sistema, Errore), Errore.MessaggioErrore)
+                          Assert.True(DB.SalvaCampo(New CDati.CCampo(CDati.TipoCampo.NumeroIntero, "prodotti", "pezzi", "pezzi"), NT.Sistema, Errore), Errore.MessaggioErrore)
+                          Assert.True(DB.CaricaTabelleBase(NT.Sistema, Errore), Errore.MessaggioErrore)
+                          fm.ApriOpzioni()
+                          Dim I = fm.PaginaOpzioni.CImportatoreDati1
+                          fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage10
+                          Rispondi(GetType(FSceltaSuTabella), Sub(f)
+                                                                  Dim S = CType(f, FSceltaSuTabella)
+                                                                  S.CTabella1.VistaGriglia.FocusedRowHandle = S.CTabella1.VistaGriglia.GetRowHandle(S.CTabella1.TabellaDati.Rows.IndexOf(Riga(S.CTabella1, "tablename='prodotti'")))
+                                                                  S.SimpleButton2.PerformClick()
+                                                              End Sub)
+                          Clicca(I.BarButtonItem1)
+                          Dim Colonne As DataTable = I.VGridControl2.DataSource
+                          Colonne.Rows(0)("nomecampo") = "nome"
+                          Colonne.Rows(1)("nomecampo") = "pezzi"
+                          Si()
+                          Clicca(I.BarButtonItem2)
+                          Dati = NT.Sistema.Tabella("SELECT nome,pezzi FROM prodotti ORDER BY ind")
+                      End Sub)
+        ' The file dialog (Mono's) takes the file's path and Open.
+        P.Add(GetType(Form).Assembly.GetType("System.Windows.Forms.CommonDialog+DialogForm"),
+              Sub(f)
+                  Dim Dialogo As Object = f.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+                  CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), ComboBox).Text = Foglio
+                  CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), Button).PerformClick()
+              End Sub)
+        Esegui(P)
+        Assert.Equal({"Mele", "Pere"}, Dati.Rows.Cast(Of DataRow).Select(Function(r) r("nome").ToString))
+        Assert.Equal({3, 4}, Dati.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("pezzi"))))
+    End Sub
+
+End Class
