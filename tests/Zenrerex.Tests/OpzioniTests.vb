@@ -87,8 +87,15 @@ Public Class OpzioniTests
         Clicca(fm.BM.Items.Last(Function(i) TypeOf i.Tag Is Object() AndAlso CType(i.Tag, Object()).Take(Tag.Length).SequenceEqual(Tag)))
     End Sub
 
-    Private Shared Function Riga(CT As CTabella, Filtro As String) As DataRow
+    Friend Shared Function Riga(CT As CTabella, Filtro As String) As DataRow
         Return CT.TabellaDati.Select(Filtro).FirstOrDefault
+    End Function
+
+    ''' <summary>Focuses the row of a grid (the first that fits Filtro) as a user's click on it does.</summary>
+    Friend Shared Function Fuoco(CT As CTabella, Filtro As String) As DataRow
+        Dim R = Riga(CT, Filtro)
+        CT.VistaGriglia.FocusedRowHandle = CT.VistaGriglia.GetRowHandle(CT.TabellaDati.Rows.IndexOf(R))
+        Return R
     End Function
 
     <Fact>
@@ -128,8 +135,7 @@ Public Class OpzioniTests
                          fm.ApriOpzioni()
                          Dim E = fm.PaginaOpzioni.CEditorTabelle1
                          fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage2
-                         Dim T = Riga(E.CTabella1, "tablename='articoli'")
-                         E.CTabella1.VistaGriglia.FocusedRowHandle = E.CTabella1.VistaGriglia.GetRowHandle(E.CTabella1.TabellaDati.Rows.IndexOf(T))
+                         Dim T = Fuoco(E.CTabella1, "tablename='articoli'")
                          Etichetta = Riga(E.CTabella2, "fieldname='prezzo'")("fieldlabel")
                          ClickCella(E.CTabella1, T, "tparametri")
                      End Sub, "mario", "segreta"))
@@ -138,44 +144,96 @@ Public Class OpzioniTests
     End Sub
 
     <Fact>
-    Public Sub AUserIsAddedAndCanLogIn()
+    Public Sub ForbiddenTableNamesAreRefusedAndAFieldAndATableAreDeleted()
+        Inizio()
+        Esegui(Passi(Sub(fm)
+                         fm.ApriOpzioni()
+                         Dim E = fm.PaginaOpzioni.CEditorTabelle1
+                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage2
+                         For Each Nome In {"1clienti", "so_clienti", "Clienti"}
+                             Scrivi(Nome)
+                             E.CTabella1.BottoneAggiungi.PerformClick()
+                         Next
+                         Assert.Equal({"clienti"}, NT.Sistema.Tabella("SELECT tablename FROM so_tables WHERE tablename LIKE '%clienti'").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+                         For Each Nome In {"citta", "nome"}
+                             Compila("NOME", Nome, "TIPO", NT.TR("TEXT"))
+                             E.CTabella2.BottoneAggiungi.PerformClick()
+                         Next
+                         Fuoco(E.CTabella2, "fieldname='citta'")
+                         Si()
+                         E.CTabella2.BottoneElimina.PerformClick()
+                         Dim Colonne = NT.Sistema.Tabella("SELECT * FROM clienti").Columns
+                         Assert.True(Colonne.Contains("nome") And Not Colonne.Contains("citta"))
+                         Assert.Null(Riga(E.CTabella2, "fieldname='citta'"))
+                         Fuoco(E.CTabella1, "tablename='clienti'")
+                         Si()
+                         E.CTabella1.BottoneElimina.PerformClick()
+                         Assert.False(DB.EsisteTabella("clienti", NT.Sistema))
+                         Assert.Equal(0, NT.Sistema.Tabella("SELECT gguid FROM so_tables WHERE tablename='clienti'").Rows.Count)
+                     End Sub))
+    End Sub
+
+    <Fact>
+    Public Sub AUserIsAddedGetsANewPasswordAndLogsInWithIt()
         Inizio()
         Esegui(Passi(Sub(fm)
                          fm.ApriOpzioni()
                          Dim E = fm.PaginaOpzioni.CEditorUtenti1
-                         Compila("NOME", "luca", "P1", "chiave7", "P2", "chiave7")
+                         Rispondi(GetType(FSceltaSuVGriglia), Sub(f)
+                                                                  Dim G = CType(f, FSceltaSuVGriglia)
+                                                                  ' A name already taken and unequal passwords are refused: the dialog stays.
+                                                                  G.Valore("NOME") = "Mario" : G.Valore("P1") = "chiave7" : G.Valore("P2") = "chiave7"
+                                                                  G.SimpleButton1.PerformClick()
+                                                                  Assert.True(G.ChiusoConX)
+                                                                  G.Valore("NOME") = "luca" : G.Valore("P2") = "chiave8"
+                                                                  G.SimpleButton1.PerformClick()
+                                                                  Assert.True(G.ChiusoConX)
+                                                                  G.Valore("P2") = "chiave7"
+                                                                  G.SimpleButton1.PerformClick()
+                                                              End Sub)
                          E.CTabella1.BottoneAggiungi.PerformClick()
                          Si()
                          Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                         ' The administrator's own password confirms the change.
+                         Fuoco(E.CTabella1, "username='luca'")
+                         Compila("P3", "segreta", "P1", "nuova9", "P2", "nuova9")
+                         E.CTabella1.BarraBottoni.Items.Cast(Of ToolStripItem).First(Function(b) "PASSWORD".Equals(b.Tag)).PerformClick()
                      End Sub))
         Azzera_Globali()
         Dim Utente As String = Nothing
-        Esegui(Passi(Sub(fm) Utente = NT.Sistema.NomeUtente, "luca", "chiave7"))
+        Esegui(Passi(Sub(fm) Utente = NT.Sistema.NomeUtente, "luca", "nuova9"))
         Assert.Equal("luca", Utente)
     End Sub
 
     <Fact>
-    Public Sub ATreeIsMadeWithItsNodes()
+    Public Sub ATreeIsMadeItsNodesOrderedAndDeleted()
         Inizio()
         Dim Nodi As New List(Of String)
         Esegui(Passi(Sub(fm)
                          fm.ApriOpzioni()
                          Dim E = fm.PaginaOpzioni.CEditorAlberi1
+                         Dim A = E.CsAlbero1.Albero
                          fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage6
                          Scrivi("Reparti")
                          E.CTabella1.BottoneAggiungi.PerformClick()
-                         Dim R = Riga(E.CTabella1, "nodename='Reparti'")
-                         E.CTabella1.VistaGriglia.FocusedRowHandle = E.CTabella1.VistaGriglia.GetRowHandle(E.CTabella1.TabellaDati.Rows.IndexOf(R))
-                         Scrivi("Frutta")
-                         E.CsAlbero1.BottoneAggiungi.PerformClick()
-                         Scrivi("Mele")
-                         E.CsAlbero1.BottoneAggiungi.PerformClick()
+                         Dim R = Fuoco(E.CTabella1, "nodename='Reparti'")
+                         ' A node goes under the focused one.
+                         For Each Nome In {"Frutta", "Mele", "Verdura"}
+                             If Nome = "Verdura" Then A.FocusedNode = A.Nodes(0)
+                             Scrivi(Nome)
+                             E.CsAlbero1.BottoneAggiungi.PerformClick()
+                         Next
+                         E.CsAlbero1.BottoneSu.PerformClick()
+                         A.FocusedNode = A.Nodes(0).Nodes(1)
+                         Si()
+                         E.CsAlbero1.BottoneElimina.PerformClick()
                          ' Loaded again from so_trees.
                          Assert.True(E.CsAlbero1.CaricaAlbero(R("gguid"), Errore), Errore.MessaggioErrore)
-                         Dim Radice = E.CsAlbero1.Albero.Nodes(0)
-                         Nodi.AddRange({Radice.GetValue(0), Radice.Nodes(0).GetValue(0), Radice.Nodes(0).Nodes(0).GetValue(0)})
+                         Nodi.AddRange({A.Nodes(0).GetValue(0), A.Nodes(0).Nodes(0).GetValue(0)})
+                         Assert.Equal(1, A.Nodes(0).Nodes.Count)
+                         Assert.Equal(2, NT.Sistema.Tabella("SELECT gguid FROM so_trees WHERE eli=0").Rows.Count)
                      End Sub))
-        Assert.Equal({"Reparti", "Frutta", "Mele"}, Nodi)
+        Assert.Equal({"Reparti", "Verdura"}, Nodi)
     End Sub
 
     <Fact>
@@ -246,17 +304,21 @@ Public Class OpzioniTests
                           fm.ApriOpzioni()
                           Dim I = fm.PaginaOpzioni.CImportatoreDati1
                           fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage10
-                          Rispondi(GetType(FSceltaSuTabella), Sub(f)
-                                                                  Dim S = CType(f, FSceltaSuTabella)
-                                                                  S.CTabella1.VistaGriglia.FocusedRowHandle = S.CTabella1.VistaGriglia.GetRowHandle(S.CTabella1.TabellaDati.Rows.IndexOf(Riga(S.CTabella1, "tablename='prodotti'")))
-                                                                  S.SimpleButton2.PerformClick()
-                                                              End Sub)
-                          Clicca(I.BarButtonItem1)
-                          Dim Colonne As DataTable = I.VGridControl2.DataSource
-                          Colonne.Rows(0)("nomecampo") = "nome"
-                          Colonne.Rows(1)("nomecampo") = "pezzi"
-                          Si()
-                          Clicca(I.BarButtonItem2)
+                          ' The second time the name is the key: a row whose name is in the table updates it.
+                          For Each Chiave In {False, True}
+                              Rispondi(GetType(FSceltaSuTabella), Sub(f)
+                                                                      Fuoco(CType(f, FSceltaSuTabella).CTabella1, "tablename='prodotti'")
+                                                                      CType(f, FSceltaSuTabella).SimpleButton2.PerformClick()
+                                                                  End Sub)
+                              Clicca(I.BarButtonItem1)
+                              Dim Colonne As DataTable = I.VGridControl2.DataSource
+                              Colonne.Rows(0)("nomecampo") = "nome"
+                              Colonne.Rows(0)("chiave") = Chiave
+                              Colonne.Rows(1)("nomecampo") = "pezzi"
+                              Si()
+                              Clicca(I.BarButtonItem2)
+                              File.WriteAllText(Foglio, "Mele,5" & vbLf & "Kiwi,6" & vbLf)
+                          Next
                           Dati = NT.Sistema.Tabella("SELECT nome,pezzi FROM prodotti ORDER BY ind")
                       End Sub)
         ' The file dialog (Mono's) takes the file's path and Open.
@@ -267,8 +329,7 @@ Public Class OpzioniTests
                   CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), Button).PerformClick()
               End Sub)
         Esegui(P)
-        Assert.Equal({"Mele", "Pere"}, Dati.Rows.Cast(Of DataRow).Select(Function(r) r("nome").ToString))
-        Assert.Equal({3, 4}, Dati.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("pezzi"))))
+        Assert.Equal({"Mele=5", "Pere=4", "Kiwi=6"}, Dati.Rows.Cast(Of DataRow).Select(Function(r) r("nome") & "=" & r("pezzi")))
     End Sub
 
 End Class
