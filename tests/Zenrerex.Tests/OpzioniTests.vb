@@ -304,7 +304,7 @@ Public Class OpzioniTests
                           fm.ApriOpzioni()
                           Dim I = fm.PaginaOpzioni.CImportatoreDati1
                           fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage10
-                          ' The second time the name is the key: a row whose name is in the table updates it.
+                          ' The second time the sheet is an .xlsx and the name is the key: a row whose name is in the table updates it.
                           For Each Chiave In {False, True}
                               Rispondi(GetType(FSceltaSuTabella), Sub(f)
                                                                       Fuoco(CType(f, FSceltaSuTabella).CTabella1, "tablename='prodotti'")
@@ -317,7 +317,11 @@ Public Class OpzioniTests
                               Colonne.Rows(1)("nomecampo") = "pezzi"
                               Si()
                               Clicca(I.BarButtonItem2)
-                              File.WriteAllText(Foglio, "Mele,5" & vbLf & "Kiwi,6" & vbLf)
+                              Foglio = Path.ChangeExtension(Foglio, "xlsx")
+                              Dim Righe As New DataTable
+                              Righe.Columns.Add("nome") : Righe.Columns.Add("pezzi", GetType(Integer))
+                              Righe.Rows.Add("Mele", 5) : Righe.Rows.Add("Kiwi", 6)
+                              MiniExcelLibs.MiniExcel.SaveAs(Foglio, Righe, printHeader:=False, overwriteFile:=True)
                           Next
                           Dati = NT.Sistema.Tabella("SELECT nome,pezzi FROM prodotti ORDER BY ind")
                       End Sub)
