@@ -190,14 +190,8 @@ Friend Class CDWidget
                 SQL &= " AND [" & CampoData & "] BETWEEN @p0 AND @p1"
                 Valori.AddRange(DB.RangeData(Now, CInt(Numero("PERIOD", -1))).Cast(Of Object))
             End If
-            ' As in CDati.CreaTabella: named markers for Jet, "?" for SQL Server.
-            If NT.Sistema.TipoDB = CDati.TipoDataBase.SQLServer Then SQL = System.Text.RegularExpressions.Regex.Replace(SQL, "@p\d", "?")
-            Dim Cmd As New OleDbCommand(SQL, NT.Sistema.CN)
-            For i As Integer = 0 To Valori.Count - 1
-                Cmd.Parameters.Add(New OleDbParameter With {.ParameterName = "@p" & i, .Value = Valori(i)})
-            Next
             Dim DT As New DataTable
-            Dim DA As New OleDbDataAdapter(Cmd)
+            Dim DA As New OleDbDataAdapter(NT.Sistema.ComandoSQL(SQL, Valori.ToArray))
             DA.Fill(DT)
             Return DT
         Catch ex As Exception

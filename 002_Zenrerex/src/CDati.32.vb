@@ -1,4 +1,3 @@
-Imports System.Data.OleDb
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
@@ -58,13 +57,7 @@ Partial Class CDati
             ' The so_tables row carries values, so they go in as parameters.
             Comando = "INSERT INTO so_tables (gguid,tid,eli,arc,ut,displayable,eliminable,editable,tablename,syncyes,syncsel,[param],expressions,tablelabel,newlabel,ind,lgroup) VALUES (@p0,@p1,0,0,@p2,@p3,@p4,@p5,@p6,@p7,0,'{}','[]',@p8,'',@p9,'')"
             Dim Valori As Object() = {Guid.NewGuid.ToString, NT.NTID, Sistema.NomeUtente, PermessoTotale, PermessoTotale, PermessoTotale, NomeTabella, PermessoTotale, Etichetta, CInt(RecuperaIND("so_tables", Sistema))}
-            ' As in CSistema.SalvaFile: named markers for Jet, "?" for SQL Server.
-            If Sistema.TipoDB = TipoDataBase.SQLServer Then Comando = System.Text.RegularExpressions.Regex.Replace(Comando, "@p\d", "?")
-            Dim Cmd As New OleDbCommand(Comando, Sistema.CN)
-            For i As Integer = 0 To Valori.Length - 1
-                Cmd.Parameters.Add(New OleDbParameter With {.ParameterName = "@p" & i, .Value = Valori(i)})
-            Next
-            Cmd.ExecuteNonQuery()
+            Sistema.ComandoSQL(Comando, Valori).ExecuteNonQuery()
             DASINCRONIZZARE = True
         Catch ex As Exception
             errore.CodiceErrore = "E017"

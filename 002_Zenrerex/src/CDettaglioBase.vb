@@ -507,11 +507,7 @@ Friend Class CDettaglioBase
             If IsNothing(Valori) Then Valori = New JArray
             If Not Valori.Any(Function(V) V("v").ToString = Valore) Then
                 Valori.Add(New JObject From {{"v", Valore}, {"c", -1}})
-                Dim Cmd As New OleDb.OleDbCommand("UPDATE so_lists SET tid=@p0, ut=@p1, listvalue=@p2 WHERE gguid=@p3", MMain.NT.Sistema.CN)
-                For Each V In {CObj(MMain.NT.NTID), MMain.NT.Sistema.NomeUtente, Newtonsoft.Json.JsonConvert.SerializeObject(Valori), Lista}
-                    Cmd.Parameters.Add(New OleDb.OleDbParameter With {.ParameterName = "@p" & Cmd.Parameters.Count, .Value = V})
-                Next
-                Cmd.ExecuteNonQuery()
+                MMain.NT.Sistema.ComandoSQL("UPDATE so_lists SET tid=@p0, ut=@p1, listvalue=@p2 WHERE gguid=@p3", MMain.NT.NTID, MMain.NT.Sistema.NomeUtente, Newtonsoft.Json.JsonConvert.SerializeObject(Valori), Lista).ExecuteNonQuery()
                 MMain.DB.DASINCRONIZZARE = True
                 If TypeOf Editor.Properties Is DevExpress.XtraEditors.Repository.RepositoryItemComboBox Then CType(Editor.Properties, DevExpress.XtraEditors.Repository.RepositoryItemComboBox).Items.Add(Valore)
                 If TypeOf Editor.Properties Is DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit Then CType(Editor.Properties, DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit).Items.Add(Valore)

@@ -115,7 +115,7 @@ Friend Class CEditorTabelle
     Private Function CaricaCampi(RigaTabella As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean
         If Not SalvaCampi(errore) Then Return False
         NomeTabellaCampi = If(IsNothing(RigaTabella), "", RigaTabella("tablename").ToString)
-        Dim T As DataTable = COpzioni.Tabella("SELECT * FROM so_fields WHERE tablename=@p0 ORDER BY ind", {NomeTabellaCampi})
+        Dim T As DataTable = NT.Sistema.Tabella("SELECT * FROM so_fields WHERE tablename=@p0 ORDER BY ind", {NomeTabellaCampi})
         T.Columns.Add("tipocampo", GetType(String))
         Dim Tipi As Dictionary(Of String, Object()) = DB.ElencoTipoCampi(True)
         For Each R As DataRow In T.Rows
@@ -165,7 +165,7 @@ Friend Class CEditorTabelle
                     FM.VisualizzaErrore(Errore.MessaggioErrore)
                     Exit Sub
                 End If
-                Dim Nuova As DataTable = COpzioni.Tabella("SELECT * FROM so_tables WHERE tablename=@p0", {LCase(Nome)})
+                Dim Nuova As DataTable = NT.Sistema.Tabella("SELECT * FROM so_tables WHERE tablename=@p0", {LCase(Nome)})
                 If Nuova.Rows.Count = 0 Then Exit Sub
                 CTabella1.VistaGriglia.BeginDataUpdate()
                 Dim R As DataRow = CTabella1.TabellaDati.NewRow

@@ -92,7 +92,7 @@ Partial Friend Class COpzioni
     Friend Shared Function EseguiSQL(SQL As String, Valori As Object(), ByRef errore As CPocketSell.CErrore, SottoCodice As String) As Boolean
         errore.Reset()
         Try
-            Using Comando As OleDbCommand = Comando_(SQL, Valori)
+            Using Comando As OleDbCommand = NT.Sistema.ComandoSQL(SQL, Valori)
                 Comando.ExecuteNonQuery()
             End Using
             DB.DASINCRONIZZARE = True
@@ -102,30 +102,6 @@ Partial Friend Class COpzioni
             Return False
         End Try
         Return True
-    End Function
-
-    ''' <summary>The rows of a query whose values are @p0, @p1...; on failure an empty table, as CSistema.Tabella gives.</summary>
-    Friend Shared Function Tabella(SQL As String, Valori As Object()) As DataTable
-        Dim DT As New DataTable
-        Try
-            Using Comando As OleDbCommand = Comando_(SQL, Valori)
-                Dim Adattatore As New OleDbDataAdapter(Comando)
-                Adattatore.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                Adattatore.Fill(DT)
-            End Using
-        Catch ex As Exception
-            If Not IsNothing(FM) Then FM.VisualizzaErrore(ex.Message)
-        End Try
-        Return DT
-    End Function
-
-    Private Shared Function Comando_(SQL As String, Valori As Object()) As OleDbCommand
-        If NT.Sistema.TipoDB = CDati.TipoDataBase.SQLServer Then SQL = System.Text.RegularExpressions.Regex.Replace(SQL, "@p\d+", "?")
-        Dim Comando As New OleDbCommand(SQL, NT.Sistema.CN)
-        For i As Integer = 0 To Valori.Length - 1
-            Comando.Parameters.Add(New OleDbParameter("@p" & i, If(Valori(i), DBNull.Value)))
-        Next
-        Return Comando
     End Function
 
     ''' <summary>

@@ -25,7 +25,7 @@ Friend Class CSAlbero
             GGUIDRadice = GGUIDRoot
             Albero.BeginUpdate()
             Albero.Nodes.Clear()
-            Dim DT As DataTable = COpzioni.Tabella("SELECT gguid,nodename FROM so_trees WHERE gguid=@p0", {GGUIDRoot})
+            Dim DT As DataTable = NT.Sistema.Tabella("SELECT gguid,nodename FROM so_trees WHERE gguid=@p0", {GGUIDRoot})
             If DT.Rows.Count > 0 Then AggiungiFigli(Albero.AppendNode({DT.Rows(0)("nodename")}, Nothing, DT.Rows(0)("gguid")))
             Albero.ExpandAll()
         Catch ex As Exception
@@ -39,7 +39,7 @@ Friend Class CSAlbero
     End Function
 
     Private Sub AggiungiFigli(Padre As TreeListNode)
-        For Each R As DataRow In COpzioni.Tabella("SELECT gguid,nodename FROM so_trees WHERE eli=0 AND gguidp=@p0 ORDER BY ind", {Padre.Tag}).Rows
+        For Each R As DataRow In NT.Sistema.Tabella("SELECT gguid,nodename FROM so_trees WHERE eli=0 AND gguidp=@p0 ORDER BY ind", {Padre.Tag}).Rows
             AggiungiFigli(Albero.AppendNode({R("nodename")}, Padre, R("gguid")))
         Next
     End Sub
@@ -75,7 +75,7 @@ Friend Class CSAlbero
 
     ''' <summary>A renamed node is written at once; an empty name is refused. A renamed root tells CEditorAlberi.</summary>
     Private Sub Albero_CellValueChanged(sender As Object, e As DevExpress.XtraTreeList.CellValueChangedEventArgs) Handles Albero.CellValueChanged
-        Dim Vecchio As DataTable = COpzioni.Tabella("SELECT nodename FROM so_trees WHERE gguid=@p0", {e.Node.Tag})
+        Dim Vecchio As DataTable = NT.Sistema.Tabella("SELECT nodename FROM so_trees WHERE gguid=@p0", {e.Node.Tag})
         Dim ValoreOLD As String = If(Vecchio.Rows.Count > 0, Vecchio.Rows(0)("nodename").ToString, "")
         Dim Nome As String = Trim(If(e.Value, "").ToString)
         If Nome = "" Then
@@ -125,7 +125,7 @@ Friend Class CSAlbero
     Private Sub Sposta(Passo As Integer)
         Dim Nodo As TreeListNode = Albero.FocusedNode
         If IsNothing(Nodo) OrElse IsNothing(Nodo.ParentNode) Then Exit Sub
-        Dim Fratelli As DataTable = COpzioni.Tabella("SELECT gguid,ind FROM so_trees WHERE eli=0 AND gguidp=@p0 ORDER BY ind", {Nodo.ParentNode.Tag})
+        Dim Fratelli As DataTable = NT.Sistema.Tabella("SELECT gguid,ind FROM so_trees WHERE eli=0 AND gguidp=@p0 ORDER BY ind", {Nodo.ParentNode.Tag})
         Dim I As Integer = -1
         For k As Integer = 0 To Fratelli.Rows.Count - 1
             If Fratelli.Rows(k)("gguid") = Nodo.Tag Then I = k

@@ -363,21 +363,9 @@ Partial Friend Class CSincro
         Return Leggi(Sistema, "SELECT * FROM " & Tabella & " WHERE " & Condizione(Dove, Parametri), Parametri)
     End Function
 
-    Private Shared Function CreaComando(Sistema As CSistema, Testo As String, Parametri As List(Of Object)) As OleDbCommand
-        ' As in CSistema.SalvaFile: named markers for Jet, "?" for SQL Server.
-        If Sistema.TipoDB = CDati.TipoDataBase.SQLServer Then Testo = System.Text.RegularExpressions.Regex.Replace(Testo, "@p\d+", "?")
-        Dim Cmd As New OleDbCommand(Testo, Sistema.CN)
-        If Not IsNothing(Parametri) Then
-            For i As Integer = 0 To Parametri.Count - 1
-                Cmd.Parameters.Add(New OleDbParameter With {.ParameterName = "@p" & i, .Value = If(Parametri(i), DBNull.Value)})
-            Next
-        End If
-        Return Cmd
-    End Function
-
     Private Shared Function Leggi(Sistema As CSistema, Testo As String, Optional Parametri As List(Of Object) = Nothing) As DataTable
         Dim DT As New DataTable
-        Using Adattatore As New OleDbDataAdapter(CreaComando(Sistema, Testo, Parametri))
+        Using Adattatore As New OleDbDataAdapter(Sistema.ComandoSQL(Testo, If(Parametri?.ToArray, {})))
             Adattatore.Fill(DT)
         End Using
         Return DT
@@ -385,7 +373,7 @@ Partial Friend Class CSincro
 
     Private Function Esegui(Sistema As CSistema, Testo As String, Parametri As List(Of Object), ByRef errore As CPocketSell.CErrore) As Boolean
         Try
-            CreaComando(Sistema, Testo, Parametri).ExecuteNonQuery()
+            Sistema.ComandoSQL(Testo, If(Parametri?.ToArray, {})).ExecuteNonQuery()
             If Not BloccaSincronia Then DB.DASINCRONIZZARE = True
         Catch ex As Exception
             errore.CodiceErrore = "E495"

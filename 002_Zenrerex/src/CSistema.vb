@@ -129,21 +129,26 @@ Class CSistema
         End Set
     End Property
     ''' <summary>
-    ''' The rows StringaSQL reads; Valori are the values of its @p0, @p1... markers, in order ("?" on
-    ''' SQL Server, as in CSistema.SalvaFile).
+    ''' A command of StringaSQL on CN; Valori are the values of its @p0, @p1... markers, in order
+    ''' ("?" on SQL Server, as in CSistema.SalvaFile), Nothing as NULL.
     ''' </summary>
+    Public Function ComandoSQL(ByVal StringaSQL As String, ParamArray Valori() As Object) As System.Data.OleDb.OleDbCommand
+        If TipoDB = CDati.TipoDataBase.SQLServer And Valori.Length > 0 Then StringaSQL = System.Text.RegularExpressions.Regex.Replace(StringaSQL, "@p\d+", "?")
+        Dim Comando As New System.Data.OleDb.OleDbCommand(StringaSQL, CN)
+        For i As Integer = 0 To Valori.Length - 1
+            Comando.Parameters.Add(New System.Data.OleDb.OleDbParameter With {.ParameterName = "@p" & i, .Value = If(Valori(i), DBNull.Value)})
+        Next
+        Return Comando
+    End Function
+    ''' <summary>The rows StringaSQL reads; Valori are the values of its markers, as in ComandoSQL.</summary>
     Public Function Tabella(ByVal StringaSQL As String, ParamArray Valori() As Object) As DataTable
         ErroreTabella = ""
         MMain.Errore.Reset()
         Dim dt As New DataTable
         Try
-            If TipoDB = CDati.TipoDataBase.SQLServer And Valori.Length > 0 Then StringaSQL = System.Text.RegularExpressions.Regex.Replace(StringaSQL, "@p\d+", "?")
             Dim dbcommand As New System.Data.OleDb.OleDbCommand
-            dbcommand = New System.Data.OleDb.OleDbCommand(StringaSQL, CN)
+            dbcommand = ComandoSQL(StringaSQL, Valori)
             dbcommand.CommandType = CommandType.Text
-            For i As Integer = 0 To Valori.Length - 1
-                dbcommand.Parameters.Add(New System.Data.OleDb.OleDbParameter With {.ParameterName = "@p" & i, .Value = Valori(i)})
-            Next
             Dim dataadapter As New System.Data.OleDb.OleDbDataAdapter(dbcommand)
             dataadapter.MissingSchemaAction = MissingSchemaAction.AddWithKey
             dataadapter.Fill(dt)

@@ -98,12 +98,7 @@ Friend Class FReportScript
                 Comando = "UPDATE so_reports SET tid=@p0,ut=@p1,reportname=@p2,reportgroup=@p3,reportbody=@p4 WHERE gguid=@p5"
                 Valori = {NT.NTID, NT.Sistema.NomeUtente, TextEdit2.Text, TextEdit1.Text, Corpo.ToString, GGUID}
             End If
-            If NT.Sistema.TipoDB = CDati.TipoDataBase.SQLServer Then Comando = System.Text.RegularExpressions.Regex.Replace(Comando, "@p\d+", "?")
-            Dim Cmd As New OleDb.OleDbCommand(Comando, NT.Sistema.CN)
-            For i As Integer = 0 To Valori.Length - 1
-                Cmd.Parameters.Add(New OleDb.OleDbParameter With {.ParameterName = "@p" & i, .Value = Valori(i)})
-            Next
-            Cmd.ExecuteNonQuery()
+            NT.Sistema.ComandoSQL(Comando, Valori).ExecuteNonQuery()
             DB.DASINCRONIZZARE = True
             GGUID = Nuovo
         Catch ex As Exception
