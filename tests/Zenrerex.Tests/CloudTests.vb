@@ -147,10 +147,7 @@ Public Class CloudTests
             Esegui(Risposta(New Dictionary(Of Type, Action(Of Form)) From {
                 {GetType(FSplash), Sub(f)
                                        MMain.PacchettoDaAprire = ""
-                                       Dim S = CType(f, FSplash)
-                                       S.TextEdit1.Text = "mario"
-                                       S.TextEdit2.Text = "segreta"
-                                       Assert.True(S.Accedi())
+                                       Accedi(f)
                                    End Sub},
                 {GetType(FMain), Sub(f)
                                      Dim fm = CType(f, FMain)

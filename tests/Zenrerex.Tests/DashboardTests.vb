@@ -27,12 +27,7 @@ Public Class DashboardTests
     Friend Shared Function Riavvio(Verifica As Action(Of FMain)) As Dictionary(Of Type, Action(Of Form))
         Azzera_Globali()
         Return New Dictionary(Of Type, Action(Of Form)) From {
-            {GetType(FSplash), Sub(f)
-                                   Dim S = CType(f, FSplash)
-                                   S.TextEdit1.Text = "mario"
-                                   S.TextEdit2.Text = "segreta"
-                                   Assert.True(S.Accedi())
-                               End Sub},
+            {GetType(FSplash), AddressOf Accedi},
             {GetType(FMain), Sub(f)
                                  Verifica(CType(f, FMain))
                                  f.Close()

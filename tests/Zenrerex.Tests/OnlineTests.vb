@@ -88,14 +88,6 @@ Public Class OnlineTests
         Attesa.Start()
     End Sub
 
-    ''' <summary>The login of the account made by AvvioTests.PrimaInstallazione.</summary>
-    Private Shared Sub Accedi(f As Form)
-        Dim S = CType(f, FSplash)
-        S.TextEdit1.Text = "mario"
-        S.TextEdit2.Text = "segreta"
-        Assert.True(S.Accedi())
-    End Sub
-
     <Fact>
     Public Sub UpdateIsDownloadedThenInstalledThroughUPOK()
         Azzera()

@@ -90,10 +90,7 @@ Public Class PacchettiTests
         Esegui(New Dictionary(Of Type, Action(Of Form)) From {
             {GetType(FSplash), Sub(f)
                                    MMain.PacchettoDaAprire = """" & Pacchetto & """"
-                                   Dim S = CType(f, FSplash)
-                                   S.TextEdit1.Text = "mario"
-                                   S.TextEdit2.Text = "segreta"
-                                   Assert.True(S.Accedi())
+                                   Accedi(f)
                                End Sub},
             {GetType(FMessaggio), Sub(f) CType(f, FMessaggio).SimpleButton1.PerformClick()},
             {GetType(FMain), Sub(f)

@@ -95,11 +95,7 @@ Public Class ParametriTabellaTests
         Azzera_Globali()
         Dim Param = Function(T As String) JObject.Parse(CStr(NT.Sistema.Tabella("SELECT [param] FROM so_tables WHERE tablename='" & T & "'").Rows(0)(0)))
         Esegui(New Dictionary(Of Type, Action(Of Form)) From {
-            {GetType(FSplash), Sub(f)
-                                   CType(f, FSplash).TextEdit1.Text = "mario"
-                                   CType(f, FSplash).TextEdit2.Text = "segreta"
-                                   Assert.True(CType(f, FSplash).Accedi())
-                               End Sub},
+            {GetType(FSplash), AddressOf Accedi},
             {GetType(FMain), Sub(f)
                                  Dim P As JObject = Param("clienti")
                                  Assert.Equal("[nome]", P("list_layout")("title").ToString)

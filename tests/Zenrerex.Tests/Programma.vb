@@ -41,6 +41,14 @@ Friend Module Programma
         MMain.NuovaPassword = ""
     End Sub
 
+    ''' <summary>The login of the account made by AvvioTests.PrimaInstallazione.</summary>
+    Friend Sub Accedi(f As Form)
+        Dim S = CType(f, FSplash)
+        S.TextEdit1.Text = "mario"
+        S.TextEdit2.Text = "segreta"
+        Assert.True(S.Accedi())
+    End Sub
+
     ''' <summary>
     ''' Runs MMain.Main. The window on top, when its type is in Passi, gets its step once, on the UI
     ''' thread (a window under a modal one waits until that one closes, and none gets its step while a
