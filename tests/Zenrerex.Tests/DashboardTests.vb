@@ -162,14 +162,6 @@ Public Class DashboardTests
         Assert.Equal(Parametri, ParametriDopo)
     End Sub
 
-    ''' <summary>Mono's file dialog: the file name typed and the dialog confirmed.</summary>
-    Private Shared Sub ScegliFile(f As Form, Percorso As String)
-        Dim Campo = Function(o As Object, n As String) o.GetType.BaseType.GetField(n, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(o)
-        Dim Dialogo = f.GetType.GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
-        CType(Campo(Dialogo, "fileNameComboBox"), ComboBox).Text = Percorso
-        CType(Campo(Dialogo, "openSaveButton"), Button).PerformClick()
-    End Sub
-
     <Fact>
     Public Sub NoteTextAndButtonsKeepWhatIsTypedAfterARestart()
         Azzera()
@@ -185,7 +177,7 @@ Public Class DashboardTests
                                Aggiungi(D, 2, "BOTTONI")
                                Menu(D, 3, "NESSUNWIDGET")
                            End Sub)
-        P.Add(GetType(CommonDialog).GetNestedType("DialogForm", Reflection.BindingFlags.NonPublic), Sub(f) ScegliFile(f, Appunti))
+        P.Add(FinestraFile, Sub(f) ScegliFile(f, Appunti))
         P.Add(GetType(FPulsantiWidget), Sub(f)
                                             Dim F1 = CType(f, FPulsantiWidget)
                                             F1.CTabella1.BottoneAggiungi.PerformClick()

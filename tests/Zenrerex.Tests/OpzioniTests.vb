@@ -325,13 +325,7 @@ Public Class OpzioniTests
                           Next
                           Dati = NT.Sistema.Tabella("SELECT nome,pezzi FROM prodotti ORDER BY ind")
                       End Sub)
-        ' The file dialog (Mono's) takes the file's path and Open.
-        P.Add(GetType(Form).Assembly.GetType("System.Windows.Forms.CommonDialog+DialogForm"),
-              Sub(f)
-                  Dim Dialogo As Object = f.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
-                  CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), ComboBox).Text = Foglio
-                  CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), Button).PerformClick()
-              End Sub)
+        P.Add(FinestraFile, Sub(f) ScegliFile(f, Foglio))
         Esegui(P)
         Assert.Equal({"Mele=5", "Pere=4", "Kiwi=6"}, Dati.Rows.Cast(Of DataRow).Select(Function(r) r("nome") & "=" & r("pezzi")))
     End Sub

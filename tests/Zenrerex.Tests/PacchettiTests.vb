@@ -33,13 +33,7 @@ Public Class PacchettiTests
     ''' <summary>The first-run steps, with Mono's file dialogs answered with the package, and every message with Yes.</summary>
     Private Shared Function Passi(Verifica As Action(Of FMain)) As Dictionary(Of Type, Action(Of Form))
         Dim P = AvvioTests.PrimaInstallazione(Verifica)
-        P.Add(GetType(CommonDialog).GetNestedType("DialogForm", Reflection.BindingFlags.NonPublic),
-              Sub(f)
-                  Dim Nascosto = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-                  Dim D = f.GetType.GetField("owner", Nascosto).GetValue(f)
-                  CType(GetType(FileDialog).GetField("fileNameComboBox", Nascosto).GetValue(D), ComboBox).Text = Pacchetto
-                  CType(GetType(FileDialog).GetField("openSaveButton", Nascosto).GetValue(D), Button).PerformClick()
-              End Sub)
+        P.Add(FinestraFile, Sub(f) ScegliFile(f, Pacchetto))
         P.Add(GetType(FMessaggio), Sub(f) CType(f, FMessaggio).SimpleButton1.PerformClick())
         Return P
     End Function

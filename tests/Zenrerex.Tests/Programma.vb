@@ -41,6 +41,17 @@ Friend Module Programma
         MMain.NuovaPassword = ""
     End Sub
 
+    ''' <summary>Mono's file dialog, the window type that ScegliFile answers.</summary>
+    Friend ReadOnly FinestraFile As Type = GetType(CommonDialog).GetNestedType("DialogForm", Reflection.BindingFlags.NonPublic)
+
+    ''' <summary>Answers Mono's file dialog: the file name typed and the dialog confirmed.</summary>
+    Friend Sub ScegliFile(f As Form, Percorso As String)
+        Dim Nascosto = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim Dialogo = f.GetType.GetField("owner", Nascosto).GetValue(f)
+        CType(GetType(FileDialog).GetField("fileNameComboBox", Nascosto).GetValue(Dialogo), ComboBox).Text = Percorso
+        CType(GetType(FileDialog).GetField("openSaveButton", Nascosto).GetValue(Dialogo), Button).PerformClick()
+    End Sub
+
     ''' <summary>The login of the account made by AvvioTests.PrimaInstallazione.</summary>
     Friend Sub Accedi(f As Form)
         Dim S = CType(f, FSplash)

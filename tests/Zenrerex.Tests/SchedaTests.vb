@@ -54,16 +54,6 @@ Public Class SchedaTests
         CType(Ed.Controls.OfType(Of FlowLayoutPanel).First.Controls(i), Button).PerformClick()
     End Sub
 
-    ''' <summary>Answers Mono's file dialog with a file.</summary>
-    Friend Shared Function SceltaFile(Percorso As String) As KeyValuePair(Of Type, Action(Of Form))
-        Return New KeyValuePair(Of Type, Action(Of Form))(GetType(CommonDialog).GetNestedType("DialogForm", Reflection.BindingFlags.NonPublic),
-            Sub(f)
-                Dim Tutti = Controlli(f).ToList
-                Tutti.OfType(Of ComboBox).First(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown).Text = Percorso
-                Tutti.OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = "Open").PerformClick()
-            End Sub)
-    End Function
-
     Private Shared Iterator Function Controlli(C As Control) As IEnumerable(Of Control)
         For Each X As Control In C.Controls
             Yield X
@@ -139,7 +129,7 @@ Public Class SchedaTests
                                            Dim M = CType(f, FMessaggio)
                                            If M.LabelControl1.Text = NT.TR("SAVE?") Then M.SimpleButton1.PerformClick() Else M.Close()
                                        End Sub)
-        Passi.Add(SceltaFile(Foto).Key, SceltaFile(Foto).Value)
+        Passi.Add(FinestraFile, Sub(f) ScegliFile(f, Foto))
         Esegui(Passi)
     End Sub
 
