@@ -1043,50 +1043,55 @@ Friend Class CEditorDataBase
                     FM.VisualizzaErrore(NT.TR("NOFINDDB"))
                     Exit Sub
                 End If
-                '5. Ottengo file su cui salvare
-                Dim SaveFileDialog1 As New SaveFileDialog()
-                SaveFileDialog1.Filter = Replace(NT.TR("FILETYPE2"), "*n*", EstensionePacchetto)
-                SaveFileDialog1.Title = NT.TR("NAMEFILEEXPORT")
-                SaveFileDialog1.CheckPathExists = True
-                SaveFileDialog1.FileName = SDB.NomeSistema
-                Dim result As DialogResult = SaveFileDialog1.ShowDialog
-                If SaveFileDialog1.FileName = "" Or Not result = DialogResult.OK Then Exit Sub
-                Dim percorso As String = SaveFileDialog1.FileName
-                '6. Dissezioniamo il percorso
-                NT.SmontaPercorso(percorso)
-                '7. Salvataggio dati e sistema JSON
-                Dim Sincro As New CSincro
-                Dim pstruttura As Dictionary(Of String, Object)
-                If e.Item.Tag(0) = "ESPORTASTRUTTURAEDATI" Then
-                    pstruttura = Sincro.EstraiDataBase(SDB, True, Errore)
-                Else
-                    pstruttura = Sincro.EstraiDataBase(SDB, False, Errore)
-                End If
-                If IsNothing(pstruttura) Then
-                    FM.VisualizzaErrore(Errore.MessaggioErrore)
-                    Exit Sub
-                End If
-                '8. Se esiste il file lo cancello
-                If File.Exists(percorso) Then File.Delete(percorso)
-                Dim DTTabelle As Dictionary(Of String, List(Of Object())) = Nothing
-                Dim lcampi As New List(Of String)
-                If e.Item.Tag(0) = "ESPORTASTRUTTURA" Then
-                    lcampi.Add("*welcome*")
-                Else
-                    lcampi.Add("*welcome*")
-                    lcampi.Add("*")
-                End If
-                DTTabelle = DB.ElencoCampiFileXEsportazione(NT.Sistema, lcampi)
-                If Not NT.SalvaPacchetto(percorso, pstruttura, Errore, DTTabelle) Then
-                    FM.VisualizzaErrore(Errore.MessaggioErrore)
-                    Exit Sub
-                Else
-                    FM.VisualizzaConferma(NT.TR("EXPORTSUCCESS"))
-                End If
+                EsportaPacchetto(SDB, n = "ESPORTASTRUTTURAEDATI")
             End If
         Catch ex As Exception
             FM.VisualizzaErrore(ex.Message)
         End Try
+    End Sub
+
+    ''' <summary>Exports SDB to a package file that the user picks: its structure, and its data with ConDati.</summary>
+    Friend Shared Sub EsportaPacchetto(SDB As CSistema, ConDati As Boolean)
+        '5. Ottengo file su cui salvare
+        Dim SaveFileDialog1 As New SaveFileDialog()
+        SaveFileDialog1.Filter = Replace(NT.TR("FILETYPE2"), "*n*", EstensionePacchetto)
+        SaveFileDialog1.Title = NT.TR("NAMEFILEEXPORT")
+        SaveFileDialog1.CheckPathExists = True
+        SaveFileDialog1.FileName = SDB.NomeSistema
+        Dim result As DialogResult = SaveFileDialog1.ShowDialog
+        If SaveFileDialog1.FileName = "" Or Not result = DialogResult.OK Then Exit Sub
+        Dim percorso As String = SaveFileDialog1.FileName
+        '6. Dissezioniamo il percorso
+        NT.SmontaPercorso(percorso)
+        '7. Salvataggio dati e sistema JSON
+        Dim Sincro As New CSincro
+        Dim pstruttura As Dictionary(Of String, Object)
+        If ConDati Then
+            pstruttura = Sincro.EstraiDataBase(SDB, True, Errore)
+        Else
+            pstruttura = Sincro.EstraiDataBase(SDB, False, Errore)
+        End If
+        If IsNothing(pstruttura) Then
+            FM.VisualizzaErrore(Errore.MessaggioErrore)
+            Exit Sub
+        End If
+        '8. Se esiste il file lo cancello
+        If File.Exists(percorso) Then File.Delete(percorso)
+        Dim DTTabelle As Dictionary(Of String, List(Of Object())) = Nothing
+        Dim lcampi As New List(Of String)
+        If Not ConDati Then
+            lcampi.Add("*welcome*")
+        Else
+            lcampi.Add("*welcome*")
+            lcampi.Add("*")
+        End If
+        DTTabelle = DB.ElencoCampiFileXEsportazione(NT.Sistema, lcampi)
+        If Not NT.SalvaPacchetto(percorso, pstruttura, Errore, DTTabelle) Then
+            FM.VisualizzaErrore(Errore.MessaggioErrore)
+            Exit Sub
+        Else
+            FM.VisualizzaConferma(NT.TR("EXPORTSUCCESS"))
+        End If
     End Sub
     '************************************************************************
     'Funzione di cambiamento account

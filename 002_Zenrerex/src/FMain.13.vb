@@ -79,20 +79,8 @@ Partial Friend Class FMain
                         VisualizzaConferma(NT.TR("PACKSUCCESFULINSTALL"))
                     End If
                 Case "ESPORTASTRUTTURAEDATI"
-                    ' The current database, structure and data, as CEditorDataBase exports one.
-                    Dim Salva As New SaveFileDialog With {.Filter = Replace(NT.TR("FILETYPE2"), "*n*", EstensionePacchetto), .Title = NT.TR("NAMEFILEEXPORT"), .CheckPathExists = True, .FileName = NT.Sistema.NomeSistema}
-                    If Salva.ShowDialog <> DialogResult.OK OrElse Salva.FileName = "" Then Exit Sub
-                    Dim Pacchetto As Dictionary(Of String, Object) = New CSincro().EstraiDataBase(NT.Sistema, True, Errore)
-                    If IsNothing(Pacchetto) Then
-                        VisualizzaErrore(Errore.MessaggioErrore)
-                        Exit Sub
-                    End If
-                    If IO.File.Exists(Salva.FileName) Then IO.File.Delete(Salva.FileName)
-                    If NT.SalvaPacchetto(Salva.FileName, Pacchetto, Errore, DB.ElencoCampiFileXEsportazione(NT.Sistema, New List(Of String) From {"*welcome*", "*"})) Then
-                        VisualizzaConferma(NT.TR("EXPORTSUCCESS"))
-                    Else
-                        VisualizzaErrore(Errore.MessaggioErrore)
-                    End If
+                    ' The current database, structure and data.
+                    CEditorDataBase.EsportaPacchetto(NT.Sistema, True)
                 Case "DEVELOPERNIOS4"
                     Process.Start(NT.IndirizzoServer & "/developer")
                 Case "YOUTUBE"
