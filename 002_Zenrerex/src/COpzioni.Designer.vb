@@ -33,6 +33,7 @@ Partial Class COpzioni
         Me.XtraTabPage8 = New DevExpress.XtraTab.XtraTabPage()
         Me.XtraTabPage9 = New DevExpress.XtraTab.XtraTabPage()
         Me.XtraTabPage10 = New DevExpress.XtraTab.XtraTabPage()
+        Me.XtraTabPage11 = New DevExpress.XtraTab.XtraTabPage()
         Me.CEditorTabelle1 = New Zenrerex.CEditorTabelle()
         Me.CElencoStampe1 = New Zenrerex.CElencoStampe()
         Me.CEditorCategorie1 = New Zenrerex.CEditorCategorie()
@@ -42,6 +43,7 @@ Partial Class COpzioni
         Me.CEditorScriptLUA1 = New Zenrerex.CEditorScriptLUA()
         Me.CEditorDataBase1 = New Zenrerex.CEditorDataBase()
         Me.CImportatoreDati1 = New Zenrerex.CImportatoreDati()
+        Me.CEditorModuli1 = New Zenrerex.CEditorModuli()
         CType(Me.XtraTabControl1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.XtraTabControl1.SuspendLayout()
         Me.XtraTabPage1.SuspendLayout()
@@ -54,6 +56,7 @@ Partial Class COpzioni
         Me.XtraTabPage8.SuspendLayout()
         Me.XtraTabPage9.SuspendLayout()
         Me.XtraTabPage10.SuspendLayout()
+        Me.XtraTabPage11.SuspendLayout()
         Me.SuspendLayout()
         '
         'XtraTabControl1
@@ -63,7 +66,7 @@ Partial Class COpzioni
         Me.XtraTabControl1.Name = "XtraTabControl1"
         Me.XtraTabControl1.Size = New System.Drawing.Size(900, 560)
         Me.XtraTabControl1.TabIndex = 0
-        Me.XtraTabControl1.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.XtraTabPage1, Me.XtraTabPage2, Me.XtraTabPage3, Me.XtraTabPage4, Me.XtraTabPage5, Me.XtraTabPage6, Me.XtraTabPage7, Me.XtraTabPage8, Me.XtraTabPage9, Me.XtraTabPage10})
+        Me.XtraTabControl1.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.XtraTabPage1, Me.XtraTabPage2, Me.XtraTabPage11, Me.XtraTabPage3, Me.XtraTabPage4, Me.XtraTabPage5, Me.XtraTabPage6, Me.XtraTabPage7, Me.XtraTabPage8, Me.XtraTabPage9, Me.XtraTabPage10})
         '
         'XtraTabPage1
         '
@@ -83,6 +86,20 @@ Partial Class COpzioni
         Me.CEditorTabelle1.Name = "CEditorTabelle1"
         Me.CEditorTabelle1.Size = New System.Drawing.Size(894, 534)
         Me.CEditorTabelle1.TabIndex = 0
+        '
+        'XtraTabPage11
+        '
+        Me.XtraTabPage11.Controls.Add(Me.CEditorModuli1)
+        Me.XtraTabPage11.Name = "XtraTabPage11"
+        Me.XtraTabPage11.Size = New System.Drawing.Size(894, 534)
+        '
+        'CEditorModuli1
+        '
+        Me.CEditorModuli1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.CEditorModuli1.Location = New System.Drawing.Point(0, 0)
+        Me.CEditorModuli1.Name = "CEditorModuli1"
+        Me.CEditorModuli1.Size = New System.Drawing.Size(894, 534)
+        Me.CEditorModuli1.TabIndex = 0
         '
         'XtraTabPage3
         '
@@ -214,6 +231,7 @@ Partial Class COpzioni
         Me.XtraTabPage8.ResumeLayout(False)
         Me.XtraTabPage9.ResumeLayout(False)
         Me.XtraTabPage10.ResumeLayout(False)
+        Me.XtraTabPage11.ResumeLayout(False)
         Me.XtraTabControl1.ResumeLayout(False)
         Me.ResumeLayout(False)
 
@@ -229,6 +247,7 @@ Partial Class COpzioni
     Friend WithEvents XtraTabPage8 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents XtraTabPage9 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents XtraTabPage10 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPage11 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents CEditorTabelle1 As CEditorTabelle
     Friend WithEvents CElencoStampe1 As CElencoStampe
     Friend WithEvents CEditorCategorie1 As CEditorCategorie
@@ -238,4 +257,5 @@ Partial Class COpzioni
     Friend WithEvents CEditorScriptLUA1 As CEditorScriptLUA
     Friend WithEvents CEditorDataBase1 As CEditorDataBase
     Friend WithEvents CImportatoreDati1 As CImportatoreDati
+    Friend WithEvents CEditorModuli1 As CEditorModuli
 End Class

@@ -15,7 +15,7 @@ Partial Friend Class COpzioni
 
     Public Sub New()
         InitializeComponent()
-        PannelliOpzioni.AddRange(New IOpzioni() {CEditorCategorie1, CEditorTabelle1, CElencoStampe1, CEditorUtenti1, CEditorScript1, CEditorScriptLUA1})
+        PannelliOpzioni.AddRange(New IOpzioni() {CEditorCategorie1, CEditorTabelle1, CElencoStampe1, CEditorUtenti1, CEditorScript1, CEditorScriptLUA1, CEditorModuli1})
         Me.BackColor = NT.ColoreSfondo
         XtraTabPage1.Text = NT.TR("INFO")
         XtraTabPage2.Text = NT.TR("TABLES")
@@ -27,6 +27,7 @@ Partial Friend Class COpzioni
         XtraTabPage8.Text = NT.TR("SCRIPTLUA")
         XtraTabPage9.Text = NT.TR("DATABASES")
         XtraTabPage10.Text = NT.TR("IMPORT")
+        XtraTabPage11.Text = NT.TR("FORMS")
     End Sub
 
     ''' <summary>
@@ -54,6 +55,7 @@ Partial Friend Class COpzioni
             If Not CEditorAlberi1.CaricaAlberi(errore) Then Return False
             If Not CEditorScript1.CaricaScript(errore) Then Return False
             If Not CEditorScriptLUA1.CaricaScript(errore) Then Return False
+            If Not CEditorModuli1.CaricaModuli(errore) Then Return False
         Catch ex As Exception
             errore.CodiceErrore = "E186"
             errore.MessaggioErrore = ex.Message
@@ -68,7 +70,7 @@ Partial Friend Class COpzioni
     ''' </summary>
     Public Sub ImpostaOpzioni()
         If Not NT.Sistema.OpzioniAdmin Then
-            For Each Pagina As DevExpress.XtraTab.XtraTabPage In {XtraTabPage1, XtraTabPage2, XtraTabPage3, XtraTabPage4, XtraTabPage6, XtraTabPage7, XtraTabPage8, XtraTabPage10}
+            For Each Pagina As DevExpress.XtraTab.XtraTabPage In {XtraTabPage1, XtraTabPage2, XtraTabPage3, XtraTabPage4, XtraTabPage6, XtraTabPage7, XtraTabPage8, XtraTabPage10, XtraTabPage11}
                 XtraTabControl1.TabPages.Remove(Pagina)
             Next
             PannelliOpzioni.Clear()
@@ -83,6 +85,7 @@ Partial Friend Class COpzioni
         If Not CEditorScriptLUA1.AggiornaCategorieUtenti(Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore)
         If Not CEditorTabelle1.AggiornaCategorieUtenti(Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore)
         If Not CElencoStampe1.AggiornaCategorieUtenti(Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore)
+        If Not CEditorModuli1.AggiornaCategorieUtenti(Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore)
     End Sub
 
     ''' <summary>
