@@ -1,7 +1,7 @@
 ''' <summary>
 ''' What an administrator sees in a database with tables but no module to show: the way to where
-''' modules are made, the options (FMain.ApriOpzioni), and to installing a package that brings them
-''' (FMain's INSTALLAPACCHETTO verb), whose install rebuilds the menu.
+''' modules are made, the options (FMain.ApriOpzioni) on their modules' page, and to installing a
+''' package that brings them (FMain's INSTALLAPACCHETTO verb), whose install rebuilds the menu.
 ''' </summary>
 Friend Class CDBVuoto
 
@@ -15,6 +15,7 @@ Friend Class CDBVuoto
 
     Private Sub PulsanteOpzioni_Click(sender As Object, e As EventArgs) Handles PulsanteOpzioni.Click
         FM.ApriOpzioni()
+        If Not IsNothing(FM.PaginaOpzioni) AndAlso NT.Sistema.OpzioniAdmin Then FM.PaginaOpzioni.XtraTabControl1.SelectedTabPage = FM.PaginaOpzioni.XtraTabPage11
     End Sub
 
     Private Sub PulsantePacchetto_Click(sender As Object, e As EventArgs) Handles PulsantePacchetto.Click
