@@ -30,6 +30,32 @@ Public Class ModuloTests
             End Sub))
     End Sub
 
+    <Fact>
+    Public Sub AModuleMadeInTheOptionsIsRefusedWithoutATableThenOpensFromTheMenu()
+        OpzioniTests.Inizio()
+        Esegui(OpzioniTests.Passi(
+            Sub(fm)
+                fm.ApriOpzioni()
+                Dim P = fm.PaginaOpzioni, CT = P.CEditorModuli1.CTabella1
+                ' A table made after the options opened is offered when the modules' page is shown.
+                Assert.True(DB.CreaTabella("attivita", NT.Sistema, Errore, False), Errore.MessaggioErrore)
+                Assert.True(DB.SalvaCampo(ModuloDiProva.Campo(CDati.TipoCampo.Testo, "nome"), NT.Sistema, Errore), Errore.MessaggioErrore)
+                P.XtraTabControl1.SelectedTabPage = P.XtraTabPage11
+                Assert.True(CType(CT.VistaGriglia.Columns("tablename").ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemComboBox).Items.Contains("attivita"))
+                CT.BottoneAggiungi.PerformClick()
+                CT.VistaGriglia.SetRowCellValue(0, "formlabel", "Attività")
+                OpzioniTests.Si()
+                Assert.False(fm.SalvaPagineSpeciali(Errore))
+                Assert.Equal(NT.TR("SELECTTABLE") & " (Attività)", fm.NavButton2.Caption)
+                CT.VistaGriglia.SetRowCellValue(0, "tablename", "attivita")
+                OpzioniTests.Si()
+                Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                Dim Voce = fm.VociMenu.Single(Function(V) V.Modulo.NomeTabella = "attivita" AndAlso IsNothing(V.Padre))
+                fm.SelezioneVoceMenu(Voce)
+                Assert.Same(Voce, CType(fm.ContenitoreTAB.SelectedTabPage.Controls(0), CAnagrafica).VoceMenu)
+            End Sub))
+    End Sub
+
 End Class
 
 ''' <summary>
