@@ -423,17 +423,21 @@ Partial Friend Class CDati
 
     ''' <summary>
     ''' Builds the permission masks from the t* selection columns and writes them into the row
-    ''' before the UPDATE. The row keeps the new masks even when the SQL fails.
+    ''' before the UPDATE. The row keeps the new masks even when the SQL fails. With no user
+    ''' categories (a new database) the names are none and would give 0 (seen by no one): the row's
+    ''' masks are kept.
     ''' </summary>
     Public Function SalvaRigaTabella(Sistema As CSistema, RigaTabella As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
             RigaTabella("tid") = MMain.NT.NTID
-            RigaTabella("displayable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tvisualizzabile"))
-            RigaTabella("editable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("teditabile"))
-            RigaTabella("eliminable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("teliminabile"))
-            RigaTabella("syncyes") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tscaricabile_si"))
-            RigaTabella("syncsel") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tscaricabile_sel"))
+            If Sistema.CategorieUtenti.Count > 0 Then
+                RigaTabella("displayable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tvisualizzabile"))
+                RigaTabella("editable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("teditabile"))
+                RigaTabella("eliminable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("teliminabile"))
+                RigaTabella("syncyes") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tscaricabile_si"))
+                RigaTabella("syncsel") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tscaricabile_sel"))
+            End If
             Dim Sql_Command As String
 
             Sql_Command = "UPDATE so_tables SET tid=" & RigaTabella("tid") & ","

@@ -47,6 +47,24 @@ Public Class ParametriTabellaTests
     End Sub
 
     <Fact>
+    Public Sub SavedParametersKeepTheTablesViewRightWithNoCategories()
+        Azzera()
+        Dim Passi = AvvioTests.PrimaInstallazione(
+            Sub(fm)
+                ModuloDiProva.Crea(CDati.TipoModulo.Anagrafica)
+                fm.ApriOpzioni()
+                ApriParametri(fm, "attivita")
+                Dim R As DataRow = NT.Sistema.Tabella("SELECT displayable,[param] FROM so_tables WHERE tablename='attivita'").Rows(0)
+                Assert.Equal(DB.PermessoTotale, CDbl(R("displayable")))
+                Assert.Contains("list_layout", R("param").ToString)
+                Assert.True(fm.GeneraMenu(True, Errore), Errore.MessaggioErrore)
+                Assert.Contains(fm.VociMenu, Function(V) V.Modulo.NomeTabella = "attivita")
+            End Sub)
+        Passi.Add(GetType(FTabella), Sub(f) CType(f, FTabella).SimpleButton4.PerformClick())
+        Esegui(Passi)
+    End Sub
+
+    <Fact>
     Public Sub EachDialogChangesItsPartWhichHoldsAfterARestartAndActsOnACard()
         Azzera()
         Dim Tabella As String = ""
