@@ -212,8 +212,8 @@ Friend Class CEditorTabelle
                 If F.ChiusoConX Then Exit Sub
                 Dim Nome As String = LCase(Trim(F.Valore("NOME")))
                 Dim Campo As New CDati.CCampo(CType(Tipi(F.Valore("TIPO"))(0), CDati.TipoCampo), NomeTabellaCampi, Nome, Nome)
-                If Not SalvaCampi(Errore) OrElse Not DB.SalvaCampo(Campo, NT.Sistema, Errore) Then
-                    FM.VisualizzaErrore(Errore.MessaggioErrore)
+                If Not SalvaCampi(Errore) OrElse Not ParametriNuovoCampo(Campo, Errore) OrElse Not DB.SalvaCampo(Campo, NT.Sistema, Errore) Then
+                    If Errore.MessaggioErrore <> "" Then FM.VisualizzaErrore(Errore.MessaggioErrore)
                     Exit Sub
                 End If
                 NomeTabellaCampi = ""
@@ -231,6 +231,47 @@ Friend Class CEditorTabelle
                 CTabella2.VistaGriglia.EndDataUpdate()
         End Select
     End Sub
+
+    ''' <summary>
+    ''' What a new field's type reads from its parameters: a tree's root (TREE) or a sub-table's table
+    ''' (ntab), picked in a dialog (False, with no message, when it is closed with X); a new list
+    ''' (glist); a new row of so_counters (gcounter) that starts from 0 with no mask.
+    ''' </summary>
+    Private Function ParametriNuovoCampo(Campo As CDati.CCampo, ByRef errore As CPocketSell.CErrore) As Boolean
+        errore.Reset()
+        Select Case Campo.TipoCampo
+            Case CDati.TipoCampo.Albero, CDati.TipoCampo.SottoTabella
+                Dim Albero As Boolean = Campo.TipoCampo = CDati.TipoCampo.Albero
+                Dim Scelte As New SortedDictionary(Of String, String)
+                If Albero Then
+                    For Each R As DataRow In NT.Sistema.Tabella("SELECT gguid,nodename FROM so_trees WHERE eli=0 AND root=1").Rows
+                        Scelte(R("nodename").ToString) = R("gguid").ToString
+                    Next
+                Else
+                    For Each N As String In NT.Sistema.ListaTabelle
+                        If N <> Campo.NomeTabella AndAlso (NT.SuperU OrElse Not (LCase(Mid(N, 1, 3)) = "so_" Or LCase(Mid(N, 1, 3)) = "lo_")) Then Scelte(N) = N
+                    Next
+                End If
+                Dim F As New FSceltaSuVGriglia
+                F.Text = NT.TR("FIELD") & " " & Campo.NomeCampo
+                F.AggiungiRigaElenco(NT.TR(If(Albero, "TREE", "TABLE")), "ORIGINE", Scelte.Keys.ToList)
+                AddHandler F.ControllaValori, Sub(S As FSceltaSuVGriglia)
+                                                  S.ValoriControllati = Scelte.ContainsKey(If(S.Valore("ORIGINE"), "").ToString)
+                                                  If Not S.ValoriControllati Then FM.VisualizzaErrore(NT.TR(If(Albero, "SELECTTREE", "SELECTTABLE")))
+                                              End Sub
+                F.ShowDialog()
+                If F.ChiusoConX Then Return False
+                Campo.Parametri(If(Albero, "TREE", "ntab")) = Scelte(F.Valore("ORIGINE").ToString)
+            Case CDati.TipoCampo.Elenco
+                Campo.Parametri("glist") = DB.CreaLista(NT.Sistema, Campo.NomeTabella & "." & Campo.NomeCampo, errore)
+                If Campo.Parametri("glist") = "" Then Return False
+            Case CDati.TipoCampo.ContatoreGlobale
+                Campo.Parametri("gcounter") = Guid.NewGuid.ToString
+                Return COpzioni.InserisciRiga("so_counters", New Dictionary(Of String, Object) From {
+                    {"gguid", Campo.Parametri("gcounter")}, {"countervalue", 0}, {"countermask", ""}, {"counterlabel", Campo.EtichettaCampo}}, errore, "274")
+        End Select
+        Return True
+    End Function
 
     Private Sub ControllaNuovoCampo(F As FSceltaSuVGriglia)
         Dim Nome As String = Trim(If(F.Valore("NOME"), "").ToString)

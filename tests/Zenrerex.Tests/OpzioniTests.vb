@@ -174,6 +174,52 @@ Public Class OpzioniTests
     End Sub
 
     <Fact>
+    Public Sub TreeSubtableListAndCounterFieldsGetWhatTheyReadAndARecordUsesThem()
+        Inizio()
+        Esegui(Passi(Sub(fm)
+                         Dim Radice As String = Guid.NewGuid.ToString, Nodo As String = Guid.NewGuid.ToString, Cliente As String = Guid.NewGuid.ToString
+                         Assert.True(DB.CreaTabella("attivita", NT.Sistema, Errore, False) AndAlso DB.CreaTabella("clienti", NT.Sistema, Errore, False) AndAlso
+                                     COpzioni.InserisciRiga("so_trees", New Dictionary(Of String, Object) From {{"gguid", Radice}, {"nodename", "Reparti"}, {"root", 1}}, Errore, "T5") AndAlso
+                                     COpzioni.InserisciRiga("so_trees", New Dictionary(Of String, Object) From {{"gguid", Nodo}, {"gguidp", Radice}, {"nodename", "Frutta"}}, Errore, "T5") AndAlso
+                                     COpzioni.InserisciRiga("clienti", New Dictionary(Of String, Object) From {{"gguid", Cliente}}, Errore, "T5"), Errore.MessaggioErrore)
+                         fm.ApriOpzioni()
+                         Dim E = fm.PaginaOpzioni.CEditorTabelle1
+                         Fuoco(E.CTabella1, "tablename='attivita'")
+                         ' The tree (and the table) is asked after the type: OK with none is refused with a message.
+                         Compila("NOME", "reparto", "TIPO", NT.TR("TREE"))
+                         Rispondi(GetType(FSceltaSuVGriglia), Sub(f)
+                                                                  Dim G = CType(f, FSceltaSuVGriglia)
+                                                                  G.SimpleButton1.PerformClick()
+                                                                  Assert.True(G.ChiusoConX)
+                                                                  Assert.Equal(NT.TR("SELECTTREE"), fm.NavButton2.Caption)
+                                                                  G.Valore("ORIGINE") = "Reparti"
+                                                                  G.SimpleButton1.PerformClick()
+                                                              End Sub)
+                         E.CTabella2.BottoneAggiungi.PerformClick()
+                         For Each C In {"cliente SUBTABLE", "stato LIST", "numero GLOBALCOUNTER"}.Select(Function(X) X.Split(" "c))
+                             Compila("NOME", C(0), "TIPO", NT.TR(C(1)))
+                             If C(0) = "cliente" Then Compila("ORIGINE", "clienti")
+                             E.CTabella2.BottoneAggiungi.PerformClick()
+                         Next
+                         ' A record's card: a node of the tree, a record of clienti, a new value of the list (its +), the counter's first number.
+                         Dim D As CDettaglioMobile = FM.AggiungiDettaglio(Nothing, "", New CDati.CModulo With {.NomeTabella = "attivita"}, Nothing, Nothing, Errore)
+                         SchedaTests.Premi(SchedaTests.Riga(D, "reparto").Riga, DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph)
+                         Dim Albero = DB.BoxAlbero(SchedaTests.Riga(D, "reparto").Chiave)
+                         Albero.TreeView1.SelectedNode = Albero.TreeView1.Nodes(0).Nodes(0)
+                         Albero.SimpleButton1.PerformClick()
+                         SchedaTests.Premi(SchedaTests.Riga(D, "cliente").Riga, DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph)
+                         GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(DB.SottoTabelle(SchedaTests.Riga(D, "cliente").Chiave).TextEdit1, {New KeyEventArgs(Keys.Enter)})
+                         Scrivi("aperta")
+                         SchedaTests.Premi(SchedaTests.Riga(D, "stato").Riga, DevExpress.XtraEditors.Controls.ButtonPredefines.Plus)
+                         D.BottoneSalva.PerformClick()
+                         Assert.Equal(NT.TR("SAVECOMPLETE"), D.LabelStato.Text)
+                         D.BottoneChiudi.PerformClick()
+                         Dim R As DataRow = NT.Sistema.Tabella("SELECT * FROM attivita").Rows.Cast(Of DataRow).Single
+                         Assert.Equal({Nodo, Cliente, "aperta", "1"}, {"gguid_reparto", "gguid_cliente", "stato", "numero"}.Select(Function(C) R(C).ToString))
+                     End Sub))
+    End Sub
+
+    <Fact>
     Public Sub AUserIsAddedGetsANewPasswordAndLogsInWithIt()
         Inizio()
         Esegui(Passi(Sub(fm)
