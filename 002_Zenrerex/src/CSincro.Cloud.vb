@@ -196,8 +196,8 @@ Partial Friend Class CSincro
 
     ''' <summary>
     ''' The account and its cloud databases from the service, the caller saving them: one that is
-    ''' new here is added, to be downloaded when it is first opened; one that the account no
-    ''' longer has is dropped unless it was downloaded.
+    ''' new here is added with its file in the Data folder, to be filled when it is first opened;
+    ''' one that the account no longer has is dropped unless it was downloaded.
     ''' </summary>
     Public Function AggiornaAccountVeloce(Settaggi As CPocketSell.CSettaggi, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
@@ -211,6 +211,7 @@ Partial Friend Class CSincro
             Dim S As CSistema = Settaggi.Sistemi.Find(Function(x) x.Cloud AndAlso x.NomeSistema = D("db").ToString)
             If IsNothing(S) Then
                 S = New CSistema With {.NomeSistema = D("db").ToString, .Cloud = True, .Seme = D("seed").ToString, .Amministratore = D.Value(Of Boolean)("admin"), .UtenteDefault = D("user").ToString, .Settaggi = Settaggi, .IDUtente = Settaggi.IdAccount, .TipoDB = CDati.TipoDataBase.Access}
+                If Not DB.CreaDataBaseBase(S, "", "", False, errore, False) Then Return False
                 Settaggi.Sistemi.Add(S)
             End If
             S.Etichetta = D("label").ToString
@@ -219,7 +220,7 @@ Partial Friend Class CSincro
             S.Quota_Utenti = D.Value(Of Integer)("users")
             S.Prezzo_Per_Utenti = LCase(S.TaglioCloud) = "per_user"
         Next
-        Settaggi.Sistemi.RemoveAll(Function(x) x.Cloud AndAlso x.StringaDataBase = "" AndAlso Not Elenco.Any(Function(d) d("db").ToString = x.NomeSistema))
+        Settaggi.Sistemi.RemoveAll(Function(x) x.Cloud AndAlso x.TID = 0 AndAlso Not Elenco.Any(Function(d) d("db").ToString = x.NomeSistema))
         Return True
     End Function
 
@@ -291,7 +292,8 @@ Partial Friend Class CSincro
 
     ''' <summary>
     ''' A new cloud database of the account on the free plan, with the seed given (else the open
-    ''' database's) and the current user as its administrator; it is downloaded when opened.
+    ''' database's) and the current user as its administrator; its file in the Data folder is
+    ''' filled when it is opened.
     ''' </summary>
     Public Function CreaNuovoCloudZero(Settaggi As CPocketSell.CSettaggi, Seme As String, Etichetta As String, ByRef errore As CPocketSell.CErrore) As CSistema
         errore.Reset()
@@ -308,7 +310,9 @@ Partial Friend Class CSincro
         If IsNothing(Righe) Then Return Nothing
         Dim Risposta As JObject = Chiama("cloud_create", Settaggi, New JObject From {{"label", Etichetta}, {"seed", Seme}, {"package", New JObject From {{"sync_box", JArray.FromObject(Righe)}}}}, errore)
         If IsNothing(Risposta) Then Return Nothing
-        Return New CSistema With {.NomeSistema = Risposta("db").ToString, .Etichetta = Etichetta, .Seme = Seme, .Cloud = True, .Amministratore = True, .TaglioCloud = Risposta("tier").ToString, .Settaggi = Settaggi, .IDUtente = Settaggi.IdAccount, .TipoDB = CDati.TipoDataBase.Access, .UtenteDefault = NT.Sistema.NomeUtente}
+        Dim Nuovo As New CSistema With {.NomeSistema = Risposta("db").ToString, .Etichetta = Etichetta, .Seme = Seme, .Cloud = True, .Amministratore = True, .TaglioCloud = Risposta("tier").ToString, .Settaggi = Settaggi, .IDUtente = Settaggi.IdAccount, .TipoDB = CDati.TipoDataBase.Access, .UtenteDefault = NT.Sistema.NomeUtente}
+        If Not DB.CreaDataBaseBase(Nuovo, "", "", False, errore, False) Then Return Nothing
+        Return Nuovo
     End Function
 
     ''' <summary>Keeps the package among the account's items on the service (its My page lists them).</summary>
