@@ -33,12 +33,15 @@ Partial Friend Class CSincro
             If Not Invisibile AndAlso Not IsNothing(NavEtichetta) Then NavEtichetta.Caption = NT.TR("SYNCINPROGRESS")
             Dim Inizio As Double = NT.NTID
             ' A forced sync sends and takes again everything since TIDInizio; a database never
-            ' synchronised here only takes: what its new file holds is the program's own.
+            ' synchronised here only takes: what its new file holds is the program's own, and it
+            ' first gets the system tables that a local database has after CreaDataBaseBase.
             Dim Dati As New JObject From {{"db", Sistema.NomeSistema}, {"tids", Sistema.TIDServer}, {"since", TIDInizio}}
             If TIDInizio >= 0 OrElse Sistema.TID <> 0 OrElse Sistema.TIDServer <> 0 Then
                 Dim Invio As JObject = Modifiche(Sistema, If(TIDInizio >= 0, TIDInizio, Sistema.TID), errore)
                 If IsNothing(Invio) Then Return False
                 Dati("package") = Invio
+            ElseIf Not DB.CreaDataBaseBase(Sistema, "", "", True, errore, True) Then
+                Return False
             End If
             Dim Risposta As JObject = Chiama("cloud_sync", Settaggi, Dati, errore)
             If IsNothing(Risposta) Then Return False
