@@ -259,6 +259,7 @@ Partial Friend Class FMain
             Me.VisualizzaAttesa("", "") = False
             TableLayoutPanel2.Visible = True
             PictureBox1.Visible = False
+            VisualizzaConferma(NT.TR("LASTSYNC") & NT.NumToTid(NT.Sistema.TID).ToLocalTime)
 
         Catch ex As Exception
             errore.CodiceErrore = "E102"
