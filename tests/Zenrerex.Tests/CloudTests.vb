@@ -86,25 +86,45 @@ Public Class CloudTests
         Return NT.Sistema.Tabella("SELECT gguid FROM merci WHERE nome=@p0", Nome).Rows(0)(0).ToString
     End Function
 
+    ''' <summary>The login opens the cloud database Cantina (downloaded the first time) for the user.</summary>
+    Private Shared Sub Entra(f As Form, Utente As String, Chiave As String)
+        Dim S = CType(f, FSplash)
+        MMain.PacchettoDaAprire = ""
+        S.ComboBoxEdit2.EditValue = "Cantina"
+        S.TextEdit1.Text = Utente
+        S.TextEdit2.Text = Chiave
+        Assert.True(S.Accedi(), S.LabelControl6.Text)
+    End Sub
+
+    ''' <summary>The sync menu's Synchronize, whose result the status shows.</summary>
+    Private Shared Sub Sincronizza(fm As FMain)
+        fm.PremoBottonePOP(Nothing, PacchettiTests.Voce("SINCRONIZZA"))
+        Assert.StartsWith(NT.TR("LASTSYNC"), fm.NavButton2.Caption)
+    End Sub
+
     <Fact>
-    Public Sub TwoInstallationsSyncThroughTheCloudWithAGuestAndTheDatabaseTurnsLocal()
+    Public Sub TwoInstallationsSyncANewCloudDatabaseOfTheAccountWithAGuestAndItTurnsLocal()
         AvviaServer()
         Try
             Dim Base As String = Nothing, Allegato As Byte() = {1, 2, 3, 4}
-            ' Installation A, the owner's: its database with the module merci goes to the cloud, gets a guest and an attachment.
+            ' Installation A, the owner's: a new cloud database made by the service, opened at once with its
+            ' system tables; its module merci, a guest (over the plan's users another is refused) and an attachment.
             Installazione("A")
             Mail = "titolare@example.test"
             Password = "chiave"
-            Esegui(Risposta(AvvioTests.PrimaInstallazione(
+            Risposte("NOME") = "mario"
+            Risposte("PASSWORD") = "segreta"
+            Dim Passi = Risposta(AvvioTests.PrimaInstallazione(
                 Sub(fm)
-                    PacchettiTests.CreaMerci()
-                    Assert.True(fm.GeneraCloudZero(NT.Sistema, True, "", "", Errore), Errore.MessaggioErrore)
-                    Assert.True(NT.Sistema.Cloud)
+                    fm.PremoBottonePOP(Nothing, PacchettiTests.Voce("NUOVODATABASECLOUD"))
+                    Assert.True(NT.Sistema.Cloud AndAlso NT.Sistema.Etichetta = "Cantina", NT.Sistema.Etichetta)
+                    Assert.True(DB.EsisteTabella("so_notifications", NT.Sistema))
                     Base = NT.Sistema.NomeSistema
+                    PacchettiTests.CreaMerci()
                     fm.ApriOpzioni()
+                    Risposte.Clear()
                     Risposte("NOME") = "ospite@example.test"
                     fm.PaginaOpzioni.CEditorUtenti1.PremoBottonePOP(Nothing, PacchettiTests.Voce("UTENTECLOUD"))
-                    ' With a plan of two users (the owner and that guest) another guest is refused, and the limit shown.
                     Using W As New Net.WebClient
                         W.UploadString(Indirizzo & "/_master/?action=admin_cloud", New JObject From {{"db", Base}, {"users", 2}}.ToString)
                     End Using
@@ -112,47 +132,48 @@ Public Class CloudTests
                     fm.PaginaOpzioni.CEditorUtenti1.PremoBottonePOP(Nothing, PacchettiTests.Voce("UTENTECLOUD"))
                     Assert.Equal(FSpaziofinito.TipoFinito.Utenti, Limiti.Single())
                     Assert.True(DB.InserisciFile(NT.Sistema, "merci", GGUIDMerce("viti"), "viti.bin", Allegato, CDati.CTEMPFile.TipoFile.File, Errore), Errore.MessaggioErrore)
-                    Assert.True(fm.SincronizzaMAIN(Errore), Errore.MessaggioErrore)
-                End Sub)))
+                    Sincronizza(fm)
+                End Sub))
+            Passi.Add(GetType(FInputBox), Sub(f)
+                                              CType(f, FInputBox).TextEdit1.Text = "Cantina"
+                                              CType(f, FInputBox).SimpleButton1.PerformClick()
+                                          End Sub)
+            Esegui(Passi)
             ' The guest's password, as the cloud mailed it (to it alone).
             Dim Posta = JObject.Parse(File.ReadAllLines(Path.Combine(DatiServer, "cloud_mail.jsonl")).Single)
             Assert.Equal("ospite@example.test", Posta("to").ToString)
-            ' Installation B, the guest's: signed in, it lists the cloud database and opens it.
+            ' Installation B, the guest's: signed in (My page), the options' Update lists the account's cloud database.
             Installazione("B", "A")
             Mail = Posta("to").ToString
             Password = Posta("password").ToString
             Esegui(Risposta(AvvioTests.PrimaInstallazione(
                 Sub(fm)
-                    Dim L As New FLoginServer
-                    L.ShowDialog()
-                    Assert.True(L.UtenteConfermato)
-                    Assert.True(New CSincro().AggiornaAccount(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, Errore), Errore.MessaggioErrore)
-                    Risposte.Clear()
-                    Risposte("NOME") = Mail
-                    Risposte("PASSWORD") = Password
-                    fm.ApriDatabase(Base, NT.AccountAttuale)
-                    Assert.Equal(Base, NT.Sistema.NomeSistema)
-                    Assert.Equal(Mail, NT.Sistema.NomeUtente)
-                    Assert.Equal({"bulloni", "viti"}, PacchettiTests.Merci())
-                    ' The attachment is taken from the cloud when opened.
-                    Assert.Null(DB.RecuperaFile(NT.Sistema, "merci", GGUIDMerce("viti")))
-                    Assert.Equal(Allegato, New CSincro().ScaricaFile(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, "merci", GGUIDMerce("viti"), False, Errore))
-                    ' A record deleted and one saved here.
-                    Assert.True(DB.EliminaDefinitivamente(NT.Sistema, "merci", GGUIDMerce("bulloni"), Errore), Errore.MessaggioErrore)
-                    Assert.True(COpzioni.InserisciRiga("merci", New Dictionary(Of String, Object) From {{"nome", "dadi"}}, Errore, "C1"), Errore.MessaggioErrore)
-                    Assert.True(fm.SincronizzaMAIN(Errore), Errore.MessaggioErrore)
+                    fm.ApriMyIxrirex()
+                    fm.ApriOpzioni()
+                    fm.PaginaOpzioni.CEditorDataBase1.CTabella5.BarraBottoni.Items.Cast(Of ToolStripItem).Single(Function(B) "AGGIORNA".Equals(B.Tag)).PerformClick()
                 End Sub)))
+            ' Started again, its login offers the database and downloads it: A's records and attachment.
+            Azzera_Globali()
+            Esegui(Risposta(New Dictionary(Of Type, Action(Of Form)) From {
+                {GetType(FSplash), Sub(f) Entra(f, Mail, Password)},
+                {GetType(FMain), Sub(f)
+                                     Assert.Equal({Base, Mail}, {NT.Sistema.NomeSistema, NT.Sistema.NomeUtente})
+                                     Assert.Equal({"bulloni", "viti"}, PacchettiTests.Merci())
+                                     Assert.Null(DB.RecuperaFile(NT.Sistema, "merci", GGUIDMerce("viti")))
+                                     Assert.Equal(Allegato, New CSincro().ScaricaFile(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, "merci", GGUIDMerce("viti"), False, Errore))
+                                     ' A record deleted and one saved here.
+                                     Assert.True(DB.EliminaDefinitivamente(NT.Sistema, "merci", GGUIDMerce("bulloni"), Errore), Errore.MessaggioErrore)
+                                     Assert.True(COpzioni.InserisciRiga("merci", New Dictionary(Of String, Object) From {{"nome", "dadi"}}, Errore, "C1"), Errore.MessaggioErrore)
+                                     Sincronizza(CType(f, FMain))
+                                     f.Close()
+                                 End Sub}}))
             ' Installation A again: after a sync it sees both, and turns the database local.
             Installazione("A", "B")
             Esegui(Risposta(New Dictionary(Of Type, Action(Of Form)) From {
-                {GetType(FSplash), Sub(f)
-                                       MMain.PacchettoDaAprire = ""
-                                       Accedi(f)
-                                   End Sub},
+                {GetType(FSplash), Sub(f) Entra(f, "mario", "segreta")},
                 {GetType(FMain), Sub(f)
                                      Dim fm = CType(f, FMain)
-                                     Assert.Equal(Base, NT.Sistema.NomeSistema)
-                                     Assert.True(fm.SincronizzaMAIN(Errore), Errore.MessaggioErrore)
+                                     Sincronizza(fm)
                                      Assert.Equal({"dadi", "viti"}, PacchettiTests.Merci())
                                      Assert.True(fm.TrasformaInLocale(Errore), Errore.MessaggioErrore)
                                      Assert.False(NT.Sistema.Cloud)
