@@ -31,6 +31,7 @@ Friend Class CEditorUtenti
             If Not rowUtente.RowState = DataRowState.Deleted Then
                 If rowUtente("username") = user Then
                     FM.VisualizzaErrore(NT.TR("USERALREADYEX"))
+                    F.ValoriControllati = False
                     Exit Sub
                 End If
             End If

@@ -239,6 +239,7 @@ Partial Friend Class FMain
                 ContenitoreTAB.SelectedTabPage = tb
             Else
                 FM.VisualizzaErrore(Errore.MessaggioErrore)
+                PaginaStore = Nothing
             End If
         End If
     End Sub

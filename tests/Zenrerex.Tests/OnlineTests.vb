@@ -249,15 +249,22 @@ Public Class OnlineTests
     End Sub
 
     <Fact>
-    Public Sub StorePageListsTheServersAddOns()
+    Public Sub StorePageListsTheServersAddOnsAfterAFailedLoad()
         Azzera()
         Using S As New CServer
-            File.WriteAllText(Path.Combine(S.Dati, "store.json"), "{""items"":[{""type"":1,""name"":""Magazzino"",""description"":""scorte"",""price"":""49 EUR""}]}")
-            Dim Righe As DataTable = Nothing
+            ' A store.json that can't be read: the server answers an error (500) once.
+            Dim Negozio As String = Path.Combine(S.Dati, "store.json")
+            File.WriteAllText(Negozio, "{")
+            Dim Righe As DataTable = Nothing, Messaggio As String = Nothing
             Esegui(AvvioTests.PrimaInstallazione(Sub(fm)
-                                                     fm.ApriPaginaStore()
-                                                     Righe = fm.PaginaStore.CTabella1.TabellaDati
+                                                     Dim Pulsante As ToolStripItem = fm.TileNavPane2.Items(fm.TileNavPane2.Buttons.IndexOf(fm.NavButton15))
+                                                     Pulsante.PerformClick()
+                                                     Messaggio = fm.NavButton2.Caption
+                                                     File.WriteAllText(Negozio, "{""items"":[{""type"":1,""name"":""Magazzino"",""description"":""scorte"",""price"":""49 EUR""}]}")
+                                                     Pulsante.PerformClick()
+                                                     Righe = CType(fm.ContenitoreTAB.SelectedTabPage.Controls(0), CPaginaStore).CTabella1.TabellaDati
                                                  End Sub))
+            Assert.Contains("500", Messaggio)
             Assert.Equal({DB.TipiMyIxrirex(1), "Magazzino", "scorte", "49 EUR"}, Righe.Rows.Cast(Of DataRow).Single.ItemArray.Take(4))
         End Using
     End Sub
