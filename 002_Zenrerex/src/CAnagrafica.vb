@@ -255,7 +255,8 @@ Friend Class CAnagrafica
     ''' </summary>
     Private Function Titolo(Riga As DataRow) As String
         Dim TabellaDB As CDati.CTabellaDB = _VoceMenu.Modulo.TabellaDB
-        If TabellaDB.Parametri.ContainsKey("list_layout") OrElse IsNothing(TabellaDB.ListaCampi) Then Return DB.CreaTitolo(NT.Sistema, _VoceMenu.Modulo.NomeTabella, Riga)
+        Dim Testo As String = If(TabellaDB.Parametri.ContainsKey("list_layout") OrElse IsNothing(TabellaDB.ListaCampi), DB.CreaTitolo(NT.Sistema, _VoceMenu.Modulo.NomeTabella, Riga), "")
+        If Testo <> "" OrElse IsNothing(TabellaDB.ListaCampi) Then Return Testo
         For Each Nome As String In TabellaDB.ListaCampi
             If TabellaDB.Campi(Nome).TipoCampo = CDati.TipoCampo.Testo AndAlso Riga.Table.Columns.Contains(Nome) AndAlso Riga(Nome).ToString <> "" Then Return Riga(Nome).ToString
         Next

@@ -272,6 +272,8 @@ Partial Class FMain
 											row("dsq1") = 0
 											row("dsq2") = 0
 											For Each NomeCampo As String In ElencoCampi
+												' A file, picture or signature field's own column holds its file's JSON, beside file_ and thumb_.
+												If {CDati.TipoCampo.File, CDati.TipoCampo.Immagine, CDati.TipoCampo.Firma}.Contains(Dettaglio.ElencoCampi.Item(NomeCampo).TipoCampo) Then row(Dettaglio.ElencoCampi.Item(NomeCampo).NomeCampo) = Dettaglio.ElencoCampi.Item(NomeCampo).ValoreCampo
 												If Dettaglio.ElencoCampi.Item(NomeCampo).TipoCampo = CDati.TipoCampo.File Then
 													Dim dd As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Dettaglio.ElencoCampi.Item(NomeCampo).ValoreCampo)
 													If Not IsNothing(dd) Then

@@ -133,4 +133,22 @@ Public Class SchedaTests
         Esegui(Passi)
     End Sub
 
+    <Fact>
+    Public Sub ANewCardOfATableWithAPictureIsListedAtOnceWhenSaved()
+        Azzera()
+        Esegui(AvvioTests.PrimaInstallazione(
+            Sub(fm)
+                ModuloDiProva.Crea(CDati.TipoModulo.Anagrafica, ModuloDiProva.Campo(CDati.TipoCampo.Testo, "nome"), ModuloDiProva.Campo(CDati.TipoCampo.Immagine, "foto"))
+                Assert.True(fm.GeneraMenu(True, Errore), Errore.MessaggioErrore)
+                Dim Pagina = CType(fm.ContenitoreTAB.SelectedTabPage.Controls(0), CAnagrafica)
+                Pagina.BottoneNuovo.PerformClick()
+                Dim D = CType(MMain.FormAttivi.Single().Controls(0), CDettaglioMobile)
+                Scrivi(D, "nome", "Rossi")
+                D.BottoneSalva.PerformClick()
+                Assert.Equal(NT.TR("SAVECOMPLETE"), D.LabelStato.Text)
+                Assert.Equal({"Rossi"}, Pagina.Tabella.TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) R("nome").ToString))
+                D.FORMD.Close()
+            End Sub))
+    End Sub
+
 End Class
