@@ -446,7 +446,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 For Each c In ColonneVisibili
                     Dim col As DataGridViewColumn
                     If ECheck(c) Then
-                        Dim cb As New DataGridViewCheckBoxColumn
+                        Dim cb As New DataGridViewCheckBoxColumn With {.CellTemplate = New CellaCheck}
                         Dim ri = TryCast(c.ColumnEdit, RepositoryItemCheckEdit)
                         If ri IsNot Nothing Then cb.TrueValue = ri.ValueChecked : cb.FalseValue = ri.ValueUnchecked
                         col = cb
@@ -778,6 +778,17 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If TypeOf v Is Byte() Then Return ""
             Return v.ToString
         End Function
+
+        ''' <summary>Mono's check cell draws a Boolean value alone: this one draws a value equal to the column's TrueValue (the editor's ValueChecked) checked.</summary>
+        Private Class CellaCheck
+            Inherits DataGridViewCheckBoxCell
+            Protected Overrides Sub Paint(g As Graphics, clip As Rectangle, b As Rectangle, riga As Integer, stato As DataGridViewElementStates, valore As Object, formattato As Object, errore As String, stile As DataGridViewCellStyle, bordi As DataGridViewAdvancedBorderStyle, parti As DataGridViewPaintParts)
+                MyBase.Paint(g, clip, b, riga, stato, valore, formattato, errore, stile, bordi, parti And Not DataGridViewPaintParts.ContentForeground)
+                If (parti And DataGridViewPaintParts.ContentForeground) = 0 Then Return
+                Dim Segnato = valore IsNot Nothing AndAlso Not IsDBNull(valore) AndAlso (valore.ToString = If(TrueValue, "").ToString OrElse (TypeOf valore Is Boolean AndAlso CBool(valore)))
+                CheckBoxRenderer.DrawCheckBox(g, New Point(b.X + (b.Width - 13) \ 2, b.Y + (b.Height - 13) \ 2), If(Segnato, VisualStyles.CheckBoxState.CheckedNormal, VisualStyles.CheckBoxState.UncheckedNormal))
+            End Sub
+        End Class
 
         Private Sub FormattaCella(sender As Object, e As DataGridViewCellFormattingEventArgs)
             Dim c = ColonnaDi(e.ColumnIndex)
