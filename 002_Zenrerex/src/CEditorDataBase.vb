@@ -161,6 +161,8 @@ Friend Class CEditorDataBase
             CCX.ColumnName = "scadenza"
             CCX.DataType = Type.GetType("System.String")
             DTDataBase.Columns.Add(CCX)
+            DTDataBase.Columns.Add("cartellabackup", GetType(String))
+            DTDataBase.Columns.Add("tipobackup", GetType(Integer))
             If CTabella5.VistaGriglia.Columns.Count = 0 Then
                 Dim CGX As GridColumn = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella5.VistaGriglia, CTabella5, New CDati.CCampo(CDati.TipoCampo.Testo, "database", NT.TR("DATABASE"), 150, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), False, errore, False)
                 CGX.OptionsColumn.FixedWidth = True
@@ -186,6 +188,11 @@ Friend Class CEditorDataBase
                 CGX5.OptionsColumn.FixedWidth = True
                 CGX5.AppearanceCell.BackColor = Color.White
                 If IsNothing(CGX5) Then Return False
+                ' The backup on closing of a local database: its folder (a link that asks for it) and whether to make it.
+                Dim CGX7 As GridColumn = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella5.VistaGriglia, CTabella5, New CDati.CCampo(CDati.TipoCampo.LinkImpostazioni, "cartellabackup", NT.TR("BACKUPFOLDER"), 200, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)
+                If IsNothing(CGX7) OrElse IsNothing(DB.AggiungiColonnaGriglia(NT.Sistema, CTabella5.VistaGriglia, CTabella5, New CDati.CCampo(CDati.TipoCampo.Check, "tipobackup", NT.TR("ONCLOSEPROG"), 120, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), True, errore, False)) Then Return False
+                AddHandler CType(CGX7.ColumnEdit, DevExpress.XtraEditors.Repository.RepositoryItemHyperLinkEdit).Click, AddressOf CambioBackup
+                AddHandler CTabella5.VistaGriglia.CellValueChanged, AddressOf CambioBackup
                 Dim CGX6 As GridColumn = DB.AggiungiColonnaGriglia(NT.Sistema, CTabella5.VistaGriglia, CTabella5, New CDati.CCampo(CDati.TipoCampo.Testo, "percorso", NT.TR("DBPATH"), 450, NT.ColoreTestoColonna, NT.ColoreSfondoColonna), False, errore, False)
                 CGX6.AppearanceCell.BackColor = Color.White
                 If IsNothing(CGX6) Then Return False
@@ -1129,6 +1136,10 @@ Friend Class CEditorDataBase
                     Else
                         rr("taglia") = "-"
                     End If
+                    If Not Sistema.Cloud Then
+                        rr("cartellabackup") = If(Sistema.CartellaBackup <> "", Sistema.CartellaBackup, NT.TR("IMPOST"))
+                        rr("tipobackup") = Sistema.TipoBackup
+                    End If
                     If Sistema.ScadenzaTid <> 0 Then rr("scadenza") = NT.NumToTid(Sistema.ScadenzaTid).ToShortDateString Else rr("scadenza") = "-"
                     rr("stringadatabase") = Sistema.StringaDataBase
                     If Sistema.Cloud Then
@@ -1169,6 +1180,29 @@ Friend Class CEditorDataBase
             Next
             CTabella5.VistaGriglia.EndDataUpdate()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' A change of the backup on closing of the focused local database (FMain's closing zips it into
+    ''' bk_<name>.zip of its folder): the folder the user chooses, or TipoBackup (1 on closing, else 0);
+    ''' saved in its CSistema and the account store as a rename is.
+    ''' </summary>
+    Private Sub CambioBackup(sender As Object, e As EventArgs)
+        Dim Riga As DataRow = CTabella5.VistaGriglia.GetDataRow(CTabella5.VistaGriglia.FocusedRowHandle)
+        If IsNothing(Riga) Then Exit Sub
+        Dim SDB As CSistema = NT.AccountMCP(Riga("nomeaccount")).Sistemi.Find(Function(S) S.NomeSistema = Riga("matricola"))
+        If IsNothing(SDB) OrElse SDB.Cloud Then Exit Sub
+        If TypeOf e Is DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs Then
+            If CType(e, DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs).Column.FieldName <> "tipobackup" Then Exit Sub
+            SDB.TipoBackup = If(Riga("tipobackup") = 1, 1, 0)
+        Else
+            CTabella5.VistaGriglia.CloseEditor()
+            Dim fd As New FolderBrowserDialog
+            If fd.ShowDialog <> DialogResult.OK OrElse fd.SelectedPath = "" Then Exit Sub
+            SDB.CartellaBackup = fd.SelectedPath
+            Riga("cartellabackup") = fd.SelectedPath
+        End If
+        If Not NT.SalvaSettaggiMCP(NT.AccountMCP, NT.CNMCP, Errore) Then FM.VisualizzaErrore(Errore.MessaggioErrore)
     End Sub
 
     Private Sub CTabella5_StileRiga(Tabella As CTabella, e As RowCellStyleEventArgs) Handles CTabella5.StileRiga

@@ -376,4 +376,36 @@ Public Class OpzioniTests
         Assert.Equal({"Mele=5", "Pere=4", "Kiwi=6"}, Dati.Rows.Cast(Of DataRow).Select(Function(r) r("nome") & "=" & r("pezzi")))
     End Sub
 
+    <Fact>
+    Public Sub TheBackupOnClosingSetInTheDatabasesPanelZipsTheDatabaseWhenTheProgramCloses()
+        Inizio()
+        Dim Copie As String = Path.Combine(Path.GetTempPath, "zbk" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Copie)
+        Dim Database As String = Nothing
+        Dim P = Passi(Sub(fm)
+                          fm.ApriOpzioni()
+                          Dim CT = fm.PaginaOpzioni.CEditorDataBase1.CTabella5
+                          Dim R = Riga(CT, "matricola='" & NT.Sistema.NomeSistema & "'")
+                          ClickCella(CT, R, "cartellabackup")
+                          CT.VistaGriglia.SetRowCellValue(CT.VistaGriglia.FocusedRowHandle, "tipobackup", 1)
+                          Database = NT.Sistema.PercorsoDataBase
+                      End Sub)
+        ' Mono's folder dialog: the folder chosen and OK.
+        P.Add(FinestraFile, Sub(f)
+                                Dim D = CType(f.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), FolderBrowserDialog)
+                                D.SelectedPath = Copie
+                                CType(GetType(FolderBrowserDialog).GetField("okButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(D), Button).PerformClick()
+                            End Sub)
+        Try
+            Esegui(P)
+            Dim Sistema = NT.CaricaSettaggiMCP(NT.CNMCP, Errore)("negozio").Sistemi.Single
+            Assert.Equal({Copie, "1"}, {Sistema.CartellaBackup, Sistema.TipoBackup.ToString})
+            Using Z = Ionic.Zip.ZipFile.Read(Path.Combine(Copie, "bk_" & Sistema.NomeSistema & ".zip"))
+                Assert.Equal(Path.GetFileName(Database), Z.Single(Function(V) V.UncompressedSize > 0).FileName)
+            End Using
+        Finally
+            Directory.Delete(Copie, True)
+        End Try
+    End Sub
+
 End Class
