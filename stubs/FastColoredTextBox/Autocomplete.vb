@@ -86,6 +86,7 @@ Namespace FastColoredTextBoxNS
             AddHandler Editor.LostFocus, Sub() If Not Items.Focused Then Close()
             AddHandler Items.DoubleClick, Sub() Scegli()
             AddHandler Items.SelectedIndexChanged, AddressOf MostraSuggerimento
+            AddHandler Closed, Sub() Suggerimento.Hide(Editor)
         End Sub
 
         Private Sub TastoPremuto(sender As Object, e As KeyEventArgs)
@@ -126,8 +127,13 @@ Namespace FastColoredTextBoxNS
                 Close()
                 Return
             End If
+            ' Shown without ToolStripDropDown.Show, under which Mono sends every key to the drop-down and
+            ' none to the editor.
+            If Not Visible Then
+                Location = Editor.PointToScreen(Editor.GetPositionFromCharIndex(Fine) + New Size(0, Editor.Font.Height + 2))
+                Visible = True
+            End If
             Items.SelectedIndex = 0
-            If Not Visible Then Show(Editor, Editor.GetPositionFromCharIndex(Fine) + New Size(0, Editor.Font.Height + 2))
         End Sub
 
         Private Sub Scegli()
@@ -139,14 +145,16 @@ Namespace FastColoredTextBoxNS
             Editor.Focus()
         End Sub
 
+        ''' <summary>The selected item's tool tip beside the shown list. Mono's ToolTip takes only a control
+        ''' whose top-level window is a form, which the drop-down is not: the tip is placed over the editor.</summary>
         Private Sub MostraSuggerimento(sender As Object, e As EventArgs)
             Dim Voce = TryCast(Items.SelectedItem, AutocompleteItem)
             If Not ShowItemToolTips OrElse Voce Is Nothing OrElse String.IsNullOrEmpty(Voce.ToolTipText) Then
-                Suggerimento.Hide(Items)
+                Suggerimento.Hide(Editor)
                 Return
             End If
             Suggerimento.ToolTipTitle = If(Voce.ToolTipTitle, "")
-            Suggerimento.Show(Voce.ToolTipText, Items, Items.Width + 4, 0, 4000)
+            Suggerimento.Show(Voce.ToolTipText, Editor, Editor.PointToClient(Items.PointToScreen(New Point(Items.Width + 4, 0))), 4000)
         End Sub
     End Class
 End Namespace

@@ -39,6 +39,8 @@ Friend Module Programma
         MMain.TipoNuovo = -1
         MMain.NuovoUsername = ""
         MMain.NuovaPassword = ""
+        ' A menu that a step left open (its entry taken by code, not clicked) holds Mono's keyboard.
+        GetType(Application).GetProperty("KeyboardCapture", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
     ''' <summary>Mono's file dialog, the window type that ScegliFile answers.</summary>

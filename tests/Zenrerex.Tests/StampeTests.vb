@@ -3,7 +3,7 @@ Imports Newtonsoft.Json.Linq
 
 ' Prints, mail and reports: a print made in the options' prints list run from a record's card, its
 ' preview and PDF; a mail with a record's template sent to an SMTP receiver on this machine; a LUA
-' report made and run from the reports page.
+' report typed in its editor and run from the reports page.
 Public Class StampeTests
 
     ''' <summary>An SMTP receiver on 127.0.0.1 that takes one mail and keeps its text.</summary>
@@ -185,12 +185,46 @@ Public Class StampeTests
         Assert.Equal("127.0.0.1:" & Porta, Server)
     End Sub
 
+    ''' <summary>
+    ''' Types Testo into C key by key (vbLf is Enter, vbBack Backspace), off the UI thread: each key's X
+    ''' events go through the program's own message loop and are handled, with the character they post,
+    ''' before the next (Mono's SendKeys aimed at C, as with no window manager Mono has no active window).
+    ''' </summary>
+    Private Shared Sub Digita(C As Control, Testo As String)
+        Dim N = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        Dim Tasti = CType(GetType(SendKeys).GetField("keys", N).GetValue(Nothing), Collections.Queue)
+        Dim Tasto = GetType(SendKeys).GetMethod("AddVKey", N, Nothing, {GetType(Integer), GetType(Boolean)}, Nothing)
+        Dim Invia = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("SendInput", N)
+        Dim Eventi As Object() = Nothing
+        C.Invoke(Sub() Assert.True(C.Focus()))
+        For Each Carattere In Testo
+            ' The key's X symbol (Mono takes the code as one; US layout): ( ) are Shift 9 and 0, ' the key of ", capitals Shift.
+            Dim i = ("()'" & vbLf).IndexOf(Carattere), Maiuscola = i = 0 OrElse i = 1 OrElse Char.IsUpper(Carattere)
+            Dim Codice = If(i >= 0, {57, 48, 34, 13}(i), AscW(Char.ToLower(Carattere)))
+            C.Invoke(Sub()
+                         If Maiuscola Then Tasto.Invoke(Nothing, {16, True})
+                         Tasto.Invoke(Nothing, {Codice, True})
+                         Tasto.Invoke(Nothing, {Codice, False})
+                         If Maiuscola Then Tasto.Invoke(Nothing, {16, False})
+                         Eventi = Tasti.ToArray
+                         Tasti.Clear()
+                     End Sub)
+            For Each E In Eventi
+                C.Invoke(Sub() Invia.Invoke(Nothing, {C.Handle, New Collections.Queue({E})}))
+                C.Invoke(New MethodInvoker(Sub() Return))
+                C.Invoke(New MethodInvoker(Sub() Return))
+            Next
+        Next
+    End Sub
+
     <Fact>
-    Public Sub AReportWrittenInItsEditorRunsFromTheReportsPageWithItsFilter()
+    Public Sub AReportTypedInItsEditorRunsFromTheReportsPageWithItsFilter()
         Azzera()
-        Dim Righe As New List(Of String)
-        Esegui(AvvioTests.PrimaInstallazione(
-            Sub(fm)
+        Dim Righe As New List(Of String), Fallito As Exception = Nothing
+        Dim Passi = AvvioTests.PrimaInstallazione()
+        Passi(GetType(FMain)) =
+            Sub(x)
+                Dim fm = CType(x, FMain)
                 CreaClienti()
                 fm.ApriReport()
                 fm.PaginaReport.CTabella1.BottoneAggiungi.PerformClick()
@@ -198,22 +232,48 @@ Public Class StampeTests
                 F.TextEdit1.Text = "Vendite"
                 F.TextEdit2.Text = "Righe dei clienti"
                 Dim Pagine = F.XtraTabControl1.TabPages.Cast(Of DevExpress.XtraTab.XtraTabPage).Select(Function(p) CType(p.Controls(0), CReportScriptAZ)).ToList
-                Pagine(0).RC.Text = "filtertable.addtextrow('n','Nome')" & vbLf & "filtertable.setvalue('n','Mario')"
-                Pagine(1).RC.Text = "reporttable.addtextcolumn('nome','Nome',100,true)" & vbLf & "reporttable.addtextcolumn('descr','Riga',100,true)" & vbLf &
-                    "local f = filtertable.getvalue('n')" & vbLf &
-                    "local t = database.getsql('SELECT c.nome, r.descr FROM clienti c INNER JOIN righe r ON r.gguidp=c.gguid ORDER BY r.ind')" & vbLf &
-                    "for i,r in ipairs(t.getrows()) do if string.find(r.getvalue('nome'), f, 1, true) == 1 then local n = reporttable.adddatarow(); n.setvalue('nome', r.getvalue('nome')); n.setvalue('descr', r.getvalue('descr')) end end"
-                Assert.True(F.SalvaReport())
-                F.Close()
-                Dim Pagina = fm.PaginaReport
-                Assert.Equal("Righe dei clienti", Pagina.CTabella1.TabellaDati.Rows(0)("reportname"))
-                For Each Nome In {"Mario", "Luigi"}
-                    CType(Pagina.VGridControl1.Rows(0), DevExpress.XtraVerticalGrid.Rows.EditorRow).Properties.Value = Nome
-                    Assert.True(Pagina.EseguiReport(Errore), Errore.MessaggioErrore)
-                    Righe.Add(String.Join("|", CType(Pagina.GridControl1.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r("nome") & "/" & r("descr"))))
-                Next
-                Chiudi(fm)
-            End Sub))
+                ' Typed as a user types, while the program runs: a fragment and Enter take the command from the list.
+                Dim Utente As New Threading.Thread(
+                    Sub()
+                        Try
+                            Digita(Pagine(0).RC, "filtertable.addte" & vbLf & New String(vbBack, 17) & "('n','Nome')" & vbLf & "filtertable.setv" & vbLf & New String(vbBack, 15) & "('n','Mario')")
+                            fm.Invoke(Sub() F.XtraTabControl1.SelectedTabPage = Pagine(1).Pagina)
+                            Digita(Pagine(1).RC, "reporttable.addtextcolumn('nome','Nome',100,true)" & vbLf & "reporttable.addtextcolumn('descr','Riga',100,true)" & vbLf &
+                                "local f = filtertable.getvalue('n')" & vbLf & "local t = database.getsql('select c.nome, r.descr from clienti c inner join righe r on r.gguidp=c.gguid order by r.ind')" & vbLf &
+                                "for i,r in ipairs(t.getrows()) do if string.find(r.getvalue('nome'), f, 1, true) == 1 then local n = reporttable.adddatarow(); n.setvalue('nome', r.getvalue('nome')); n.setvalue('descr', r.getvalue('descr')) end end")
+                            fm.Invoke(
+                                Sub()
+                                    Assert.Equal("filtertable.addtextrow('n','Nome')" & vbLf & "filtertable.setvalue('n','Mario')", Pagine(0).RC.Text)
+                                    Assert.True(F.SalvaReport())
+                                    F.Close()
+                                    Dim Pagina = fm.PaginaReport
+                                    Assert.Equal("Righe dei clienti", Pagina.CTabella1.TabellaDati.Rows(0)("reportname"))
+                                    For Each Nome In {"Mario", "Luigi"}
+                                        CType(Pagina.VGridControl1.Rows(0), DevExpress.XtraVerticalGrid.Rows.EditorRow).Properties.Value = Nome
+                                        Assert.True(Pagina.EseguiReport(Errore), Errore.MessaggioErrore)
+                                        Righe.Add(String.Join("|", CType(Pagina.GridControl1.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r("nome") & "/" & r("descr"))))
+                                    Next
+                                End Sub)
+                        Catch ex As Exception
+                            Fallito = ex
+                        End Try
+                        fm.BeginInvoke(Sub()
+                                           Chiudi(fm)
+                                           fm.Close()
+                                       End Sub)
+                    End Sub)
+                Utente.IsBackground = True
+                Utente.Start()
+            End Sub
+        ' An exception in a key's handler would end the program (Mono's default): here it fails the test.
+        Dim Guasto As Threading.ThreadExceptionEventHandler = Sub(s, e) Fallito = e.Exception
+        AddHandler Application.ThreadException, Guasto
+        Try
+            Esegui(Passi)
+        Finally
+            RemoveHandler Application.ThreadException, Guasto
+        End Try
+        If Fallito IsNot Nothing Then Throw New Exception(Fallito.Message, Fallito)
         Assert.Equal({"Mario Rossi/Prima riga|Mario Rossi/Seconda riga", ""}, Righe)
     End Sub
 
