@@ -99,7 +99,16 @@ Friend Class CElencoStampe
                 F.Text = NT.TR("PRINTER")
                 F.AggiungiRigaElenco(NT.TR("TABLE"), "TABELLA", Tabelle)
                 F.AggiungiRiga(NT.TR("PRINTNAME"), "NOME", FSceltaSuVGriglia.TipoRiga.Testo, "")
-                AddHandler F.ControllaValori, Sub(S As FSceltaSuVGriglia) S.ValoriControllati = Tabelle.Contains(If(S.Valore("TABELLA"), "").ToString) AndAlso Trim(If(S.Valore("NOME"), "").ToString) <> ""
+                AddHandler F.ControllaValori, Sub(S As FSceltaSuVGriglia)
+                                                  S.ValoriControllati = False
+                                                  If Not Tabelle.Contains(If(S.Valore("TABELLA"), "").ToString) Then
+                                                      FM.VisualizzaErrore(NT.TR("SELECTTABLE"))
+                                                  ElseIf Trim(If(S.Valore("NOME"), "").ToString) = "" Then
+                                                      FM.VisualizzaErrore(NT.TR("NAMENOTALLOWED"))
+                                                  Else
+                                                      S.ValoriControllati = True
+                                                  End If
+                                              End Sub
                 F.ShowDialog()
                 If F.ChiusoConX Then Exit Sub
                 Dim Riga As DataRow = CTabella1.AggiungiRiga(False)
@@ -170,8 +179,9 @@ Friend Class CElencoStampe
 
     ''' <summary>
     ''' A print's page: the title, the page turned or not, and the five blocks written as text, where
-    ''' [[field]] is a field of the print's table and [[table.field]] one of its additional tables (a
-    ''' sub-table's rows, printed one by one when they are in the detail block).
+    ''' [[field]] is a field of the print's table and [[table.field]] one of its additional tables. As
+    ''' CStampa prints the detail block once per row of a row query, the field menu offers there the
+    ''' fields of the additional tables (their rows of the record), and in the other blocks the record's.
     ''' </summary>
     Friend Class CPaginaStampa
         Inherits UserControl
@@ -232,7 +242,12 @@ Friend Class CElencoStampe
                 Next
             End If
             Dim Inserisci As New Button With {.Text = NT.TR("INSERTFIELD"), .AutoSize = True}
-            AddHandler Inserisci.Click, Sub() Campi.Show(Inserisci, New Point(0, Inserisci.Height))
+            AddHandler Inserisci.Click, Sub()
+                                            For Each Voce As ToolStripItem In Campi.Items
+                                                Voce.Available = CBool(Voce.Tag) = (Blocchi.SelectedIndex = 2)
+                                            Next
+                                            Campi.Show(Inserisci, New Point(0, Inserisci.Height))
+                                        End Sub
             Dim Chiudi As New Button With {.Text = "X", .AutoSize = True}
             AddHandler Chiudi.Click, Sub()
                                          Scrivi()
@@ -245,7 +260,7 @@ Friend Class CElencoStampe
         End Sub
 
         Private Sub AggiungiCampi(TabellaDB As CDati.CTabellaDB, Prefisso As String)
-            Dim Voce As New ToolStripMenuItem(TabellaDB.NomeTabella)
+            Dim Voce As New ToolStripMenuItem(TabellaDB.NomeTabella) With {.Tag = Prefisso <> ""}
             For Each Nome As String In TabellaDB.Campi.Keys.OrderBy(Function(N) N)
                 Dim Testo As String = "[[" & Prefisso & Nome & "]]"
                 Voce.DropDownItems.Add(Nome, Nothing, Sub()

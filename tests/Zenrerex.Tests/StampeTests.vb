@@ -95,20 +95,29 @@ Public Class StampeTests
     <Fact>
     Public Sub APrintMadeInTheOptionsRunsFromACardAndItsPreviewIsSavedAndMailed()
         Azzera()
-        Dim Anteprima As String = "", Pdf As String = "", Mail As String = "", Pdf1 As String = Path.Combine(Cartella, "temp", "scheda.pdf")
-        Dim P = DashboardTests.PrimaVolta(
+        Dim Anteprima As String = "", Pdf As String = "", Mail As String = "", Rifiuto As String = "", Pdf1 As String = Path.Combine(Cartella, "temp", "scheda.pdf")
+        Dim P = AvvioTests.PrimaInstallazione(
             Sub(fm)
                 CreaClienti()
-                ' The print: made in the options' prints list, blocks written with [[field]] markers.
+                ' The print: made in the options' prints list, each block's label typed and its field taken
+                ' from the block's field menu, which offers only the table it prints there.
                 fm.ApriOpzioni()
+                fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage3
                 Dim Elenco = fm.PaginaOpzioni.CElencoStampe1
-                DashboardTests.Scelte.Clear()
-                DashboardTests.Scelte("TABELLA") = "clienti"
-                DashboardTests.Scelte("NOME") = "Scheda"
                 Elenco.CTabella1.BottoneAggiungi.PerformClick()
-                Dim Blocchi = Elenco.ContenitoreTAB.SelectedTabPage.Controls(0).Controls.OfType(Of TabControl).Single
-                Blocchi.TabPages(0).Controls(0).Text = "Cliente: [[nome]]"
-                Blocchi.TabPages(2).Controls(0).Text = "Riga: [[righe.descr]]"
+                Dim Pagina = Elenco.ContenitoreTAB.SelectedTabPage.Controls(0)
+                Dim Blocchi = Pagina.Controls.OfType(Of TabControl).Single
+                Dim Campi = CType(Pagina.GetType.GetField("Campi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Pagina), ContextMenuStrip)
+                For Each B In {({"0", "Cliente: ", "clienti", "nome"}), ({"2", "Riga: ", "righe", "descr"})}
+                    Blocchi.SelectedIndex = CInt(B(0))
+                    Dim T = CType(Blocchi.SelectedTab.Controls(0), TextBox)
+                    T.Text = B(1)
+                    T.SelectionStart = T.TextLength
+                    Pagina.Controls.OfType(Of FlowLayoutPanel).Single.Controls.OfType(Of Button).Single(Function(x) x.Text = NT.TR("INSERTFIELD")).PerformClick()
+                    Dim Tabella = Campi.Items.Cast(Of ToolStripMenuItem).Single(Function(x) x.Available)
+                    Assert.Equal(B(2), Tabella.Text)
+                    Tabella.DropDownItems.Cast(Of ToolStripItem).Single(Function(x) x.Text = B(3)).PerformClick()
+                Next
                 Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
                 ' The card's STAMPA: the preview shows the record and its rows.
                 Azione(fm, "STAMPA")
@@ -131,9 +140,20 @@ Public Class StampeTests
                                        Dim F1 = CType(f, FMessaggio)
                                        If F1.LabelControl1.Text = NT.TR("SAVEOPTIONMOD") Then F1.SimpleButton1.PerformClick() Else f.Close()
                                    End Sub)
+        ' The new print's table and name: with no name it is refused with a word, and the window stays.
+        P.Add(GetType(FSceltaSuVGriglia), Sub(f)
+                                              Dim S = CType(f, FSceltaSuVGriglia)
+                                              S.Valore("TABELLA") = "clienti"
+                                              S.SimpleButton1.PerformClick()
+                                              Rifiuto = If(S.Visible, FM.NavButton2.Caption, "")
+                                              S.Valore("NOME") = "Scheda"
+                                              S.SimpleButton1.PerformClick()
+                                          End Sub)
         Esegui(P)
+        Assert.Equal(NT.TR("NAMENOTALLOWED"), Rifiuto)
         Assert.Matches("Cliente: Mario Rossi(.|\n)*Riga: Prima riga(.|\n)*Riga: Seconda riga", Anteprima)
         Assert.Matches("Cliente:.*Mario.*Rossi.*Riga:.*Prima.*riga.*Riga:.*Seconda.*riga", Pdf)
+        Assert.Single(Text.RegularExpressions.Regex.Matches(Pdf, "Rossi"))
         Assert.Contains("To: mario@example.test", Mail)
         ' The PDF attached holds the record.
         Dim Allegato = Text.RegularExpressions.Regex.Match(Mail, "content-type: application/pdf;.*?\r?\n\r?\n([A-Za-z0-9+/=\r\n]+)", Text.RegularExpressions.RegexOptions.Singleline Or Text.RegularExpressions.RegexOptions.IgnoreCase)
