@@ -244,8 +244,8 @@ Friend Class CEditorTabelle
                 Dim Albero As Boolean = Campo.TipoCampo = CDati.TipoCampo.Albero
                 Dim Scelte As New SortedDictionary(Of String, String)
                 If Albero Then
-                    For Each R As DataRow In NT.Sistema.Tabella("SELECT gguid,nodename FROM so_trees WHERE eli=0 AND root=1").Rows
-                        Scelte(R("nodename").ToString) = R("gguid").ToString
+                    For Each Radice In DB.ElencoAlberi(NT.Sistema)
+                        Scelte(Radice.Value) = Radice.Key
                     Next
                 Else
                     For Each N As String In NT.Sistema.ListaTabelle
