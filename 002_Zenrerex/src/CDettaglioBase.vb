@@ -509,7 +509,11 @@ Friend Class CDettaglioBase
                 Valori.Add(New JObject From {{"v", Valore}, {"c", -1}})
                 MMain.NT.Sistema.ComandoSQL("UPDATE so_lists SET tid=@p0, ut=@p1, listvalue=@p2 WHERE gguid=@p3", MMain.NT.NTID, MMain.NT.Sistema.NomeUtente, Newtonsoft.Json.JsonConvert.SerializeObject(Valori), Lista).ExecuteNonQuery()
                 MMain.DB.DASINCRONIZZARE = True
-                If TypeOf Editor.Properties Is DevExpress.XtraEditors.Repository.RepositoryItemComboBox Then CType(Editor.Properties, DevExpress.XtraEditors.Repository.RepositoryItemComboBox).Items.Add(Valore)
+                If TypeOf Editor.Properties Is DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox Then
+                    CType(Editor.Properties, DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox).Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem With {.Description = Valore, .Value = Valore})
+                ElseIf TypeOf Editor.Properties Is DevExpress.XtraEditors.Repository.RepositoryItemComboBox Then
+                    CType(Editor.Properties, DevExpress.XtraEditors.Repository.RepositoryItemComboBox).Items.Add(Valore)
+                End If
                 If TypeOf Editor.Properties Is DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit Then CType(Editor.Properties, DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit).Items.Add(Valore)
             End If
             If Not TypeOf Editor.Properties Is DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit Then Editor.EditValue = Valore

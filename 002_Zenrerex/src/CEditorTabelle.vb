@@ -235,7 +235,8 @@ Friend Class CEditorTabelle
     ''' <summary>
     ''' What a new field's type reads from its parameters: a tree's root (TREE) or a sub-table's table
     ''' (ntab), picked in a dialog (False, with no message, when it is closed with X); a new list
-    ''' (glist); a new row of so_counters (gcounter) that starts from 0 with no mask.
+    ''' (glist) of a List, Check list or List of states; a new row of so_counters (gcounter) that
+    ''' starts from 0 with no mask.
     ''' </summary>
     Private Function ParametriNuovoCampo(Campo As CDati.CCampo, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
@@ -262,7 +263,7 @@ Friend Class CEditorTabelle
                 F.ShowDialog()
                 If F.ChiusoConX Then Return False
                 Campo.Parametri(If(Albero, "TREE", "ntab")) = Scelte(F.Valore("ORIGINE").ToString)
-            Case CDati.TipoCampo.Elenco
+            Case CDati.TipoCampo.Elenco, CDati.TipoCampo.ElencoCheck, CDati.TipoCampo.ElencoStati
                 Campo.Parametri("glist") = DB.CreaLista(NT.Sistema, Campo.NomeTabella & "." & Campo.NomeCampo, errore)
                 If Campo.Parametri("glist") = "" Then Return False
             Case CDati.TipoCampo.ContatoreGlobale

@@ -410,7 +410,6 @@ Namespace DevExpress.XtraEditors
         Inherits PopupBaseEdit
         Public Sub New()
             AddHandler Popup.Closing, Sub(s, e) e.Cancel = (e.CloseReason = ToolStripDropDownCloseReason.ItemClicked)
-            AddHandler Popup.Closed, Sub() ChooseValue(String.Join(", ", Properties.Items.Where(Function(i) i.CheckState = CheckState.Checked).Select(Function(i) i.ToString())))
         End Sub
         Protected Overrides Function CreateProperties() As RepositoryItem
             Return New RepositoryItemCheckedComboBoxEdit
@@ -426,9 +425,14 @@ Namespace DevExpress.XtraEditors
             Popup.Items.Clear()
             For Each it In Properties.Items
                 it.CheckState = If(chosen.Contains(it.ToString()), CheckState.Checked, CheckState.Unchecked)
-                Dim mi As New ToolStripMenuItem(it.ToString()) With {.CheckOnClick = True, .Checked = (it.CheckState = CheckState.Checked)}
+                Dim mi As New ToolStripMenuItem(it.ToString()) With {.Checked = (it.CheckState = CheckState.Checked)}
                 Dim item = it
-                AddHandler mi.CheckedChanged, Sub() item.CheckState = If(mi.Checked, CheckState.Checked, CheckState.Unchecked)
+                ' Each click ticks or unticks its entry and sets the value at once (Mono closes the drop-down on an item's click).
+                AddHandler mi.Click, Sub()
+                                         mi.Checked = Not mi.Checked
+                                         item.CheckState = If(mi.Checked, CheckState.Checked, CheckState.Unchecked)
+                                         ChooseValue(String.Join(", ", Properties.Items.Where(Function(i) i.CheckState = CheckState.Checked).Select(Function(i) i.ToString())))
+                                     End Sub
                 Popup.Items.Add(mi)
             Next
             Popup.Show(Me, New Point(0, Height))

@@ -225,6 +225,9 @@ Namespace DevExpress.XtraEditors.Repository
         Friend Overrides Function ListItems() As IList
             Return Items
         End Function
+        Public Overrides Function CreateEditor() As BaseEdit
+            Return Attach(New CheckedComboBoxEdit)
+        End Function
     End Class
 
     Public Class RepositoryItemDateEdit

@@ -252,6 +252,43 @@ Public Class OpzioniTests
     End Sub
 
     <Fact>
+    Public Sub ListCheckListAndListOfStatesFieldsGetTheirListsWhoseValuesACardAddsPicksAndSaves()
+        Inizio()
+        Esegui(Passi(Sub(fm)
+                         Assert.True(DB.CreaTabella("prodotti", NT.Sistema, Errore, False), Errore.MessaggioErrore)
+                         fm.ApriOpzioni()
+                         Dim E = fm.PaginaOpzioni.CEditorTabelle1
+                         Fuoco(E.CTabella1, "tablename='prodotti'")
+                         For Each C In {"colore LIST", "etichette LISTCHECK", "stato LISTSTATES"}.Select(Function(X) X.Split(" "c))
+                             Compila("NOME", C(0), "TIPO", NT.TR(C(1)))
+                             E.CTabella2.BottoneAggiungi.PerformClick()
+                         Next
+                         ' Each field's + adds a value to its list; the list and the list of states pick it, the check list's two are ticked in its drop-down.
+                         Dim Voci = Function(Scheda As CDettaglioMobile, Campo As String) CType(CType(SchedaTests.Riga(Scheda, Campo).Riga.Properties.RowEdit, Object).Items, IEnumerable).Cast(Of Object).Select(Function(X) X.ToString)
+                         Dim D As CDettaglioMobile = FM.AggiungiDettaglio(Nothing, "", New CDati.CModulo With {.NomeTabella = "prodotti"}, Nothing, Nothing, Errore)
+                         For Each V In {"colore Rosso", "etichette Fragile", "etichette Regalo", "stato Aperto"}.Select(Function(X) X.Split(" "c))
+                             Scrivi(V(1))
+                             SchedaTests.Premi(SchedaTests.Riga(D, V(0)).Riga, DevExpress.XtraEditors.Controls.ButtonPredefines.Plus)
+                         Next
+                         Dim Etichette = SchedaTests.Riga(D, "etichette").Riga
+                         For i As Integer = 0 To 1
+                             SchedaTests.Premi(Etichette, DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)
+                             Dim Tendina = CType(GetType(DevExpress.XtraEditors.PopupBaseEdit).GetField("Popup", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Etichette.Grid.ActiveEditor), ContextMenuStrip)
+                             Tendina.Items(i).PerformClick()
+                         Next
+                         Assert.Equal({"Aperto"}, Voci(D, "stato"))
+                         D.BottoneSalva.PerformClick()
+                         Assert.Equal(NT.TR("SAVECOMPLETE"), D.LabelStato.Text)
+                         D.BottoneChiudi.PerformClick()
+                         Dim R As DataRow = NT.Sistema.Tabella("SELECT * FROM prodotti").Rows.Cast(Of DataRow).Single
+                         Assert.Equal({"Rosso", "Fragile, Regalo", "Aperto"}, {"colore", "etichette", "stato"}.Select(Function(C) R(C).ToString))
+                         ' The next card offers the values added.
+                         D = FM.AggiungiDettaglio(Nothing, "", New CDati.CModulo With {.NomeTabella = "prodotti"}, Nothing, Nothing, Errore)
+                         Assert.Equal({"Rosso", "Fragile Regalo", "Aperto"}, {"colore", "etichette", "stato"}.Select(Function(C) String.Join(" ", Voci(D, C))))
+                     End Sub))
+    End Sub
+
+    <Fact>
     Public Sub ATreeIsMadeItsNodesOrderedAndDeleted()
         Inizio()
         Dim Nodi As New List(Of String)
