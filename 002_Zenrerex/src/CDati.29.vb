@@ -423,21 +423,17 @@ Partial Friend Class CDati
 
     ''' <summary>
     ''' Builds the permission masks from the t* selection columns and writes them into the row
-    ''' before the UPDATE. The row keeps the new masks even when the SQL fails. With no user
-    ''' categories (a new database) the names are none and would give 0 (seen by no one): the row's
-    ''' masks are kept.
+    ''' before the UPDATE. The row keeps the new masks even when the SQL fails. A column that still
+    ''' shows the names of the row's mask keeps that mask: the full one stays full, also with no user
+    ''' categories (a new database), whose names are none and would give 0 (seen by no one).
     ''' </summary>
     Public Function SalvaRigaTabella(Sistema As CSistema, RigaTabella As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
             RigaTabella("tid") = MMain.NT.NTID
-            If Sistema.CategorieUtenti.Count > 0 Then
-                RigaTabella("displayable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tvisualizzabile"))
-                RigaTabella("editable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("teditabile"))
-                RigaTabella("eliminable") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("teliminabile"))
-                RigaTabella("syncyes") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tscaricabile_si"))
-                RigaTabella("syncsel") = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella("tscaricabile_sel"))
-            End If
+            For Each Coppia As String() In {({"displayable", "tvisualizzabile"}), ({"editable", "teditabile"}), ({"eliminable", "teliminabile"}), ({"syncyes", "tscaricabile_si"}), ({"syncsel", "tscaricabile_sel"})}
+                If RigaTabella(Coppia(1)).ToString <> MMain.DB.GeneraStringaCategorieUtenti(Sistema, RigaTabella(Coppia(0))) Then RigaTabella(Coppia(0)) = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella(Coppia(1)))
+            Next
             Dim Sql_Command As String
 
             Sql_Command = "UPDATE so_tables SET tid=" & RigaTabella("tid") & ","

@@ -157,7 +157,7 @@ Friend Class CEditorModuli
     End Function
 
     Public Function AggiornaCategorieUtenti(ByRef errore As CPocketSell.CErrore) As Boolean
-        Return COpzioni.AggiornaCategorie(CTabella1, {"tdisplayable"}, errore)
+        Return COpzioni.AggiornaCategorie(CTabella1, {"tdisplayable"}, {"displayable"}, errore)
     End Function
 
 End Class

@@ -329,7 +329,7 @@ Friend Class CEditorTabelle
     End Function
 
     Public Function AggiornaCategorieUtenti(ByRef errore As CPocketSell.CErrore) As Boolean
-        Return COpzioni.AggiornaCategorie(CTabella1, ColonneCategorie, errore)
+        Return COpzioni.AggiornaCategorie(CTabella1, ColonneCategorie, ColonneBit, errore)
     End Function
 
 End Class

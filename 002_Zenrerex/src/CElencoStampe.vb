@@ -174,7 +174,7 @@ Friend Class CElencoStampe
     End Function
 
     Public Function AggiornaCategorieUtenti(ByRef errore As CPocketSell.CErrore) As Boolean
-        Return COpzioni.AggiornaCategorie(CTabella1, {"tdisplayable"}, errore)
+        Return COpzioni.AggiornaCategorie(CTabella1, {"tdisplayable"}, {"displayable"}, errore)
     End Function
 
     ''' <summary>

@@ -122,12 +122,17 @@ Partial Friend Class COpzioni
         Return EseguiSQL("INSERT INTO " & NomeTabella & " ([" & String.Join("],[", Nomi) & "]) VALUES (" & String.Join(",", Nomi.Select(Function(N, I) "@p" & I)) & ")", Campi.Values.ToArray, errore, SottoCodice)
     End Function
 
+    ''' <summary>The categories the panels' names were read under, before CEditorCategorie saved the new list.</summary>
+    Friend Shared CategoriePrecedenti As New List(Of CDati.DatCategoriaBitWise)
+
     ''' <summary>
-    ''' After the categories changed: the names in each column of Colonne are read again against the
-    ''' new list (a deleted category drops out, the row is marked changed) and the grid's category
-    ''' editors offer the new list. The bitwise values follow from the names when the rows are saved.
+    ''' After the categories changed: each column of Colonne is read again against the new list (the
+    ''' row is marked changed). A cell that still shows the names of its column of Maschere (the stored
+    ''' mask) under the previous list shows that mask's names; another keeps those of its names that
+    ''' are still in the list. The grid's category editors offer the new list. The bitwise values
+    ''' follow from changed names when the rows are saved.
     ''' </summary>
-    Friend Shared Function AggiornaCategorie(CT As CTabella, Colonne As String(), ByRef errore As CPocketSell.CErrore) As Boolean
+    Friend Shared Function AggiornaCategorie(CT As CTabella, Colonne As String(), Maschere As String(), ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         If IsNothing(CT.TabellaDati) Then Return True
         Try
@@ -136,8 +141,10 @@ Partial Friend Class COpzioni
             CT.VistaGriglia.BeginDataUpdate()
             For Each R As DataRow In CT.TabellaDati.Rows
                 If R.RowState = DataRowState.Deleted Then Continue For
-                For Each C As String In Colonne
-                    Dim Testo As String = DB.GeneraStringaCategorieUtenti(NT.Sistema, DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R(C).ToString))
+                For i As Integer = 0 To Colonne.Length - 1
+                    Dim C As String = Colonne(i), Maschera As Long = CLng(R(Maschere(i)))
+                    Dim Prima As String = String.Join(",", CategoriePrecedenti.Where(Function(K) (Maschera And CLng(K.Indicebitwise)) <> 0).Select(Function(K) K.NomeCategoria))
+                    Dim Testo As String = DB.GeneraStringaCategorieUtenti(NT.Sistema, If(R(C).ToString = Prima, Maschera, DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R(C).ToString)))
                     If Testo <> R(C).ToString Then
                         R(C) = Testo
                         R("NN") = True

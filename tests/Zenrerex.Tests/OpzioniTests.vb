@@ -124,9 +124,28 @@ Public Class OpzioniTests
                          Si()
                          Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
                          Assert.False(E.MODATT)
+                         ' A list page of articoli, then the first category: the full rights show its name; the one then set
+                         ' to it holds its mask, the table's other rights and the page's keep the full mask.
+                         Dim M = P.CEditorModuli1.CTabella1
+                         P.XtraTabControl1.SelectedTabPage = P.XtraTabPage11
+                         M.BottoneAggiungi.PerformClick()
+                         M.VistaGriglia.SetRowCellValue(0, "formlabel", "Articoli")
+                         M.VistaGriglia.SetRowCellValue(0, "tablename", "articoli")
+                         P.XtraTabControl1.SelectedTabPage = P.XtraTabPage4
+                         Scrivi("staff")
+                         P.CEditorCategorie1.CTabella1.BottoneAggiungi.PerformClick()
+                         Si()
+                         Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                         Assert.Equal({"staff", "staff", "", "staff"}, {T("tvisualizzabile"), T("teliminabile"), T("tscaricabile_sel"), M.TabellaDati.Rows(0)("tdisplayable")})
+                         E.CTabella1.VistaGriglia.SetRowCellValue(E.CTabella1.VistaGriglia.GetRowHandle(E.CTabella1.TabellaDati.Rows.IndexOf(T)), "tscaricabile_sel", "staff")
+                         Si()
+                         Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                         Dim Pieno As Double = DB.PermessoTotale
+                         Assert.Equal({Pieno, Pieno, Pieno, Pieno, 1}, NT.Sistema.Tabella("SELECT displayable,editable,eliminable,syncyes,syncsel FROM so_tables WHERE tablename='articoli'").Rows(0).ItemArray.Select(Function(X) CDbl(X)))
+                         Assert.Equal(Pieno, CDbl(NT.Sistema.Tabella("SELECT displayable FROM so_forms WHERE tablename='articoli'").Rows(0)(0)))
                      End Sub))
         Azzera_Globali()
-        Dim Aiuto As Object = Nothing, Etichetta As Object = Nothing
+        Dim Aiuto As Object = Nothing, Etichetta As Object = Nothing, Diritti As Object() = Nothing
         Rispondi(GetType(FTabella), Sub(f)
                                         Aiuto = CType(f, FTabella).row19.Properties.Value
                                         f.Close()
@@ -137,10 +156,12 @@ Public Class OpzioniTests
                          fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage2
                          Dim T = Fuoco(E.CTabella1, "tablename='articoli'")
                          Etichetta = Riga(E.CTabella2, "fieldname='prezzo'")("fieldlabel")
+                         Diritti = {T("tvisualizzabile"), T("teditabile"), T("teliminabile"), T("tscaricabile_si"), T("tscaricabile_sel")}
                          ClickCella(E.CTabella1, T, "tparametri")
                      End Sub, "mario", "segreta"))
         Assert.Equal("Aiuto articoli", Aiuto)
         Assert.Equal("Prezzo di vendita", Etichetta)
+        Assert.Equal(Enumerable.Repeat(Of Object)("staff", 5), Diritti)
     End Sub
 
     <Fact>
