@@ -191,6 +191,7 @@ Friend Class CElencoStampe
         Private ReadOnly Modello As JObject
         Private ReadOnly Titolo As New TextBox With {.Width = 300}
         Private ReadOnly Orizzontale As New CheckBox With {.AutoSize = True}
+        Private ReadOnly Continuo As New CheckBox With {.AutoSize = True}
         Private ReadOnly Blocchi As New TabControl With {.Dock = DockStyle.Fill}
         Private ReadOnly Testi As New List(Of TextBox)
         Private ReadOnly Campi As New ContextMenuStrip
@@ -220,6 +221,8 @@ Friend Class CElencoStampe
             Titolo.Text = Modello("titolo").ToString
             Orizzontale.Text = NT.TR("LANDSCAPE")
             Orizzontale.Checked = CBool(Modello("inorizzontale"))
+            Continuo.Text = NT.TR("CONTINUOUS")
+            Continuo.Checked = CBool(If(Modello("mcontinuo"), False))
             Dim Nomi As String() = {"REPORTSTART", "PAGESTART", "DETAIL", "PAGEEND", "REPORTEND"}
             For i As Integer = 0 To 4
                 Dim TB As New TextBox With {.Multiline = True, .Dock = DockStyle.Fill, .ScrollBars = ScrollBars.Both, .WordWrap = False, .Font = New Font("Courier New", 10)}
@@ -232,6 +235,7 @@ Friend Class CElencoStampe
             Next
             AddHandler Titolo.TextChanged, Sub() Modificata = True
             AddHandler Orizzontale.CheckedChanged, Sub() Modificata = True
+            AddHandler Continuo.CheckedChanged, Sub() Modificata = True
 
             ' The fields offered: the table's own and those of its additional tables.
             Dim TabellaDB As CDati.CTabellaDB = DB.CreaCTabellaDB(NT.Sistema, Riga("tablename"))
@@ -254,7 +258,7 @@ Friend Class CElencoStampe
                                          CType(Parent.Parent, DevExpress.XtraTab.XtraTabControl).TabPages.Remove(CType(Parent, DevExpress.XtraTab.XtraTabPage))
                                      End Sub
             Dim Barra As New FlowLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True}
-            Barra.Controls.AddRange({New Label With {.Text = NT.TR("TITLE"), .AutoSize = True, .Margin = New Padding(3, 7, 3, 3)}, Titolo, Orizzontale, Inserisci, Chiudi})
+            Barra.Controls.AddRange({New Label With {.Text = NT.TR("TITLE"), .AutoSize = True, .Margin = New Padding(3, 7, 3, 3)}, Titolo, Orizzontale, Continuo, Inserisci, Chiudi})
             Controls.Add(Blocchi)
             Controls.Add(Barra)
         End Sub
@@ -333,6 +337,7 @@ Friend Class CElencoStampe
             If Not Modificata Then Exit Sub
             Modello("titolo") = Titolo.Text
             Modello("inorizzontale") = Orizzontale.Checked
+            Modello("mcontinuo") = Continuo.Checked
             Dim Query As JArray = CType(Modello("stringhesql"), JArray)
             For i As Integer = 0 To 4
                 CType(Modello("blocchi")(i), JObject)("corpo") = InCorpo(Testi(i).Text, Query)

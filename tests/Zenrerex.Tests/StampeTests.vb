@@ -118,6 +118,8 @@ Public Class StampeTests
                     Assert.Equal(B(2), Tabella.Text)
                     Tabella.DropDownItems.Cast(Of ToolStripItem).Single(Function(x) x.Text = B(3)).PerformClick()
                 Next
+                ' Continuous: the Detail block is printed once for each row, with no blank copies after them.
+                Pagina.Controls.OfType(Of FlowLayoutPanel).Single.Controls.OfType(Of CheckBox).Single(Function(x) x.Text = NT.TR("CONTINUOUS")).Checked = True
                 Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
                 ' The card's STAMPA: the preview shows the record and its rows.
                 Azione(fm, "STAMPA")
@@ -154,6 +156,7 @@ Public Class StampeTests
         Assert.Matches("Cliente: Mario Rossi(.|\n)*Riga: Prima riga(.|\n)*Riga: Seconda riga", Anteprima)
         Assert.Matches("Cliente:.*Mario.*Rossi.*Riga:.*Prima.*riga.*Riga:.*Seconda.*riga", Pdf)
         Assert.Single(Text.RegularExpressions.Regex.Matches(Pdf, "Rossi"))
+        Assert.Equal(2, Text.RegularExpressions.Regex.Matches(Pdf, "Riga:").Count)
         Assert.Contains("To: mario@example.test", Mail)
         ' The PDF attached holds the record.
         Dim Allegato = Text.RegularExpressions.Regex.Match(Mail, "content-type: application/pdf;.*?\r?\n\r?\n([A-Za-z0-9+/=\r\n]+)", Text.RegularExpressions.RegexOptions.Singleline Or Text.RegularExpressions.RegexOptions.IgnoreCase)
