@@ -121,6 +121,14 @@ Partial Friend Class CDati
     End Function
 
 
+    ''' <summary>
+    ''' The mask of a cell of category names: the stored mask while the names are those it shows (so a
+    ''' full mask stays full, also with no categories, whose names are none), else the names' own.
+    ''' </summary>
+    Public Function MascheraCategorieUtenti(Sistema As CSistema, Nomi As String, Maschera As Double) As Double
+        Return If(Nomi = GeneraStringaCategorieUtenti(Sistema, Maschera), Maschera, GeneraBitWiseCategorieUtenti(Sistema, Nomi))
+    End Function
+
     ' *************************************************
     ' *      Generazione del bitwise delle categorie  *
     ' *************************************************

@@ -423,16 +423,15 @@ Partial Friend Class CDati
 
     ''' <summary>
     ''' Builds the permission masks from the t* selection columns and writes them into the row
-    ''' before the UPDATE. The row keeps the new masks even when the SQL fails. A column that still
-    ''' shows the names of the row's mask keeps that mask: the full one stays full, also with no user
-    ''' categories (a new database), whose names are none and would give 0 (seen by no one).
+    ''' before the UPDATE (MascheraCategorieUtenti: a column that still shows the names of the row's
+    ''' mask keeps that mask). The row keeps the new masks even when the SQL fails.
     ''' </summary>
     Public Function SalvaRigaTabella(Sistema As CSistema, RigaTabella As DataRow, ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         Try
             RigaTabella("tid") = MMain.NT.NTID
             For Each Coppia As String() In {({"displayable", "tvisualizzabile"}), ({"editable", "teditabile"}), ({"eliminable", "teliminabile"}), ({"syncyes", "tscaricabile_si"}), ({"syncsel", "tscaricabile_sel"})}
-                If RigaTabella(Coppia(1)).ToString <> MMain.DB.GeneraStringaCategorieUtenti(Sistema, RigaTabella(Coppia(0))) Then RigaTabella(Coppia(0)) = MMain.DB.GeneraBitWiseCategorieUtenti(Sistema, RigaTabella(Coppia(1)))
+                RigaTabella(Coppia(0)) = MMain.DB.MascheraCategorieUtenti(Sistema, RigaTabella(Coppia(1)).ToString, RigaTabella(Coppia(0)))
             Next
             Dim Sql_Command As String
 

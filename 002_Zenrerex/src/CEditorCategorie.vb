@@ -82,7 +82,7 @@ Friend Class CEditorCategorie
             For Each R As DataRow In CTabella1.RigheEliminate
                 If Not DB.EliminaDefinitivamenteLight(NT.Sistema, "so_categories", R("gguid"), errore) Then Return False
             Next
-            COpzioni.CategoriePrecedenti = NT.Sistema.CategorieUtenti
+            COpzioni.CategoriePrecedenti.CategorieUtenti = NT.Sistema.CategorieUtenti
             If Not DB.CaricaCategorieUtenti(NT.Sistema, errore) Then Return False
             If Not CaricaCategorie(errore) Then Return False
             RaiseEvent CategorieAggiornate()

@@ -122,7 +122,7 @@ Friend Class CEditorModuli
             Next
             For Each R As DataRow In Righe
                 If R("tformicon").ToString <> DB.TipiIconeMenu(R("formicon").ToString)(0) Then R("formicon") = DB.TipiIconeTONumero(R("tformicon").ToString)
-                If R("tdisplayable").ToString <> DB.GeneraStringaCategorieUtenti(NT.Sistema, R("displayable")) Then R("displayable") = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R("tdisplayable").ToString)
+                R("displayable") = DB.MascheraCategorieUtenti(NT.Sistema, R("tdisplayable").ToString, R("displayable"))
                 If R("tclienttype").ToString <> DB.GeneraStringaCategorieClient(R("clienttype")) Then R("clienttype") = DB.GeneraBitWiseCategorieClient(R("tclienttype").ToString)
                 Dim Valori As New Dictionary(Of String, Object) From {{"ind", R("ind")}, {"formlabel", Trim(R("formlabel").ToString)}, {"formtype", R("formtype")}, {"tablename", R("tablename")},
                     {"formgroup", R("formgroup")}, {"formicon", R("formicon")}, {"displayable", R("displayable")}, {"clienttype", R("clienttype")}, {"barbutton", R("barbutton")}}

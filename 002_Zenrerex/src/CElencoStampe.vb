@@ -146,9 +146,8 @@ Friend Class CElencoStampe
             CTabella1.VistaGriglia.PostEditor()
             For Each R As DataRow In CTabella1.TabellaDati.Rows
                 If R.RowState = DataRowState.Deleted OrElse R("NN") <> True Then Continue For
-                ' Only a changed list of categories is turned into bits: with no categories (a new database)
-                ' the names of a new print's full permission are none, and would give 0 (seen by no one).
-                If R("tdisplayable").ToString <> DB.GeneraStringaCategorieUtenti(NT.Sistema, R("displayable")) Then R("displayable") = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R("tdisplayable").ToString)
+                ' Only a changed list of categories is turned into bits (MascheraCategorieUtenti).
+                R("displayable") = DB.MascheraCategorieUtenti(NT.Sistema, R("tdisplayable").ToString, R("displayable"))
                 If Len(R("gguid")) <= 6 Then
                     Dim Nuovo As String = Guid.NewGuid.ToString
                     If Not COpzioni.InserisciRiga("so_prints", New Dictionary(Of String, Object) From {{"gguid", Nuovo}, {"tablename", R("tablename")}, {"printname", R("printname")},

@@ -122,8 +122,8 @@ Partial Friend Class COpzioni
         Return EseguiSQL("INSERT INTO " & NomeTabella & " ([" & String.Join("],[", Nomi) & "]) VALUES (" & String.Join(",", Nomi.Select(Function(N, I) "@p" & I)) & ")", Campi.Values.ToArray, errore, SottoCodice)
     End Function
 
-    ''' <summary>The categories the panels' names were read under, before CEditorCategorie saved the new list.</summary>
-    Friend Shared CategoriePrecedenti As New List(Of CDati.DatCategoriaBitWise)
+    ''' <summary>Holds the categories the panels' names were read under (set by CEditorCategorie before it loads the new list), for GeneraStringaCategorieUtenti.</summary>
+    Friend Shared CategoriePrecedenti As New CSistema
 
     ''' <summary>
     ''' After the categories changed: each column of Colonne is read again against the new list (the
@@ -142,9 +142,9 @@ Partial Friend Class COpzioni
             For Each R As DataRow In CT.TabellaDati.Rows
                 If R.RowState = DataRowState.Deleted Then Continue For
                 For i As Integer = 0 To Colonne.Length - 1
-                    Dim C As String = Colonne(i), Maschera As Long = CLng(R(Maschere(i)))
-                    Dim Prima As String = String.Join(",", CategoriePrecedenti.Where(Function(K) (Maschera And CLng(K.Indicebitwise)) <> 0).Select(Function(K) K.NomeCategoria))
-                    Dim Testo As String = DB.GeneraStringaCategorieUtenti(NT.Sistema, If(R(C).ToString = Prima, Maschera, DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R(C).ToString)))
+                    Dim C As String = Colonne(i)
+                    Dim Prima As String = DB.GeneraStringaCategorieUtenti(CategoriePrecedenti, R(Maschere(i)))
+                    Dim Testo As String = DB.GeneraStringaCategorieUtenti(NT.Sistema, If(R(C).ToString = Prima, R(Maschere(i)), DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R(C).ToString)))
                     If Testo <> R(C).ToString Then
                         R(C) = Testo
                         R("NN") = True
