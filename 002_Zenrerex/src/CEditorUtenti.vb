@@ -639,6 +639,7 @@ Friend Class CEditorUtenti
                     If Not newstringci = Riga("tcategorie") Then
                         Riga("tcategorie") = newstringci
                         Riga("NN") = True
+                        CTabella1.MODATT = True
                     End If
 
                 End If

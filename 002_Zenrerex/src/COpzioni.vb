@@ -127,14 +127,19 @@ Partial Friend Class COpzioni
 
     ''' <summary>
     ''' After the categories changed: each column of Colonne is read again against the new list (the
-    ''' row is marked changed). A cell that still shows the names of its column of Maschere (the stored
-    ''' mask) under the previous list shows that mask's names; another keeps those of its names that
-    ''' are still in the list. The grid's category editors offer the new list. The bitwise values
-    ''' follow from changed names when the rows are saved.
+    ''' row and the panel are marked changed). A cell that still shows the names of its column of
+    ''' Maschere (the stored mask) under the previous list loses the bits of the deleted categories
+    ''' from that mask and shows its names; another keeps those of its names that are still in the
+    ''' list. The grid's category editors offer the new list. The bitwise values follow from changed
+    ''' names when the rows are saved.
     ''' </summary>
     Friend Shared Function AggiornaCategorie(CT As CTabella, Colonne As String(), Maschere As String(), ByRef errore As CPocketSell.CErrore) As Boolean
         errore.Reset()
         If IsNothing(CT.TabellaDati) Then Return True
+        Dim Eliminate As Long = 0
+        For Each Categoria As CDati.DatCategoriaBitWise In CategoriePrecedenti.CategorieUtenti
+            If Not NT.Sistema.CategorieUtenti.Contains(Categoria) Then Eliminate = Eliminate Or CLng(Categoria.Indicebitwise)
+        Next
         Try
             CT.VistaGriglia.CloseEditor()
             CT.VistaGriglia.PostEditor()
@@ -144,10 +149,12 @@ Partial Friend Class COpzioni
                 For i As Integer = 0 To Colonne.Length - 1
                     Dim C As String = Colonne(i)
                     Dim Prima As String = DB.GeneraStringaCategorieUtenti(CategoriePrecedenti, R(Maschere(i)))
+                    If R(C).ToString = Prima AndAlso (CLng(R(Maschere(i))) And Eliminate) <> 0 Then R(Maschere(i)) = CLng(R(Maschere(i))) And Not Eliminate
                     Dim Testo As String = DB.GeneraStringaCategorieUtenti(NT.Sistema, If(R(C).ToString = Prima, R(Maschere(i)), DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R(C).ToString)))
                     If Testo <> R(C).ToString Then
                         R(C) = Testo
                         R("NN") = True
+                        CT.MODATT = True
                     End If
                 Next
             Next

@@ -138,6 +138,8 @@ Public Class OpzioniTests
                          Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
                          Assert.Equal({"staff", "staff", "", "staff"}, {T("tvisualizzabile"), T("teliminabile"), T("tscaricabile_sel"), M.TabellaDati.Rows(0)("tdisplayable")})
                          E.CTabella1.VistaGriglia.SetRowCellValue(E.CTabella1.VistaGriglia.GetRowHandle(E.CTabella1.TabellaDati.Rows.IndexOf(T)), "tscaricabile_sel", "staff")
+                         Dim U = P.CEditorUtenti1.CTabella1
+                         U.VistaGriglia.SetRowCellValue(U.VistaGriglia.GetRowHandle(U.TabellaDati.Rows.IndexOf(Riga(U, "username='mario'"))), "tcategorie", "staff")
                          Si()
                          Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
                          Dim Pieno As Double = DB.PermessoTotale
@@ -158,6 +160,19 @@ Public Class OpzioniTests
                          Etichetta = Riga(E.CTabella2, "fieldname='prezzo'")("fieldlabel")
                          Diritti = {T("tvisualizzabile"), T("teditabile"), T("teliminabile"), T("tscaricabile_si"), T("tscaricabile_sel")}
                          ClickCella(E.CTabella1, T, "tparametri")
+                         ' staff deleted: its bit leaves the rights, the page and the user; the next category, which takes that bit, has none of them.
+                         Dim K = fm.PaginaOpzioni.CEditorCategorie1.CTabella1
+                         Fuoco(K, "categoryname='staff'")
+                         K.BottoneElimina.PerformClick()
+                         Si()
+                         Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                         Scrivi("auditors")
+                         K.BottoneAggiungi.PerformClick()
+                         Si()
+                         Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
+                         Dim Pieno As Double = DB.PermessoTotale - 1
+                         Assert.Equal({Pieno, Pieno, Pieno, Pieno, 0, Pieno, 0}, NT.Sistema.Tabella("SELECT t.displayable,editable,eliminable,syncyes,syncsel,f.displayable,categories FROM so_tables t,so_forms f,so_localusers u WHERE t.tablename='articoli' AND f.tablename='articoli' AND u.username='mario'").Rows(0).ItemArray.Select(Function(X) CDbl(X)))
+                         Assert.Equal("", fm.PaginaOpzioni.CEditorModuli1.CTabella1.TabellaDati.Rows(0)("tdisplayable"))
                      End Sub, "mario", "segreta"))
         Assert.Equal("Aiuto articoli", Aiuto)
         Assert.Equal("Prezzo di vendita", Etichetta)
