@@ -147,10 +147,10 @@ Partial Friend Class COpzioni
             For Each R As DataRow In CT.TabellaDati.Rows
                 If R.RowState = DataRowState.Deleted Then Continue For
                 For i As Integer = 0 To Colonne.Length - 1
-                    Dim C As String = Colonne(i)
-                    Dim Prima As String = DB.GeneraStringaCategorieUtenti(CategoriePrecedenti, R(Maschere(i)))
-                    If R(C).ToString = Prima AndAlso (CLng(R(Maschere(i))) And Eliminate) <> 0 Then R(Maschere(i)) = CLng(R(Maschere(i))) And Not Eliminate
-                    Dim Testo As String = DB.GeneraStringaCategorieUtenti(NT.Sistema, If(R(C).ToString = Prima, R(Maschere(i)), DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R(C).ToString)))
+                    Dim C As String = Colonne(i), M As String = Maschere(i)
+                    Dim Invariata As Boolean = R(C).ToString = DB.GeneraStringaCategorieUtenti(CategoriePrecedenti, R(M))
+                    If Invariata AndAlso (CLng(R(M)) And Eliminate) <> 0 Then R(M) = CLng(R(M)) And Not Eliminate
+                    Dim Testo As String = DB.GeneraStringaCategorieUtenti(NT.Sistema, If(Invariata, R(M), DB.GeneraBitWiseCategorieUtenti(NT.Sistema, R(C).ToString)))
                     If Testo <> R(C).ToString Then
                         R(C) = Testo
                         R("NN") = True
