@@ -537,7 +537,7 @@ Friend Class CEditorUtenti
                     If Riga("NN") = True Then
                         Riga("tid") = NT.NTID
 
-                        Riga("categories") = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, Riga("tcategorie"))
+                        Riga("categories") = DB.MascheraCategorieUtenti(NT.Sistema, Riga("tcategorie").ToString, Riga("categories"))
                         com = "UPDATE so_localusers SET tid=" & Riga("tid") & ","
                         com &= "eli=" & Riga("eli").ToString & ","
                         com &= "arc=" & Riga("arc").ToString & ","
@@ -545,7 +545,7 @@ Friend Class CEditorUtenti
                         com &= "ut='" & NT.CONVAP(NT.Sistema.NomeUtente) & "',"
                         com &= "optionsadmin=" & Riga("opzioni_admin") & ","
                         com &= "optionsbase=" & Riga("opzioni_base") & ","
-                        com &= "usermail='" & NT.CONVAP(CStr(Riga("usermail"))) & "',"
+                        com &= "usermail='" & NT.CONVAP(CStr(Riga("email_utente"))) & "',"
                         com &= "color=" & Riga("colore") & ","
                         com &= "id=" & Riga("id").ToString & ","
                         com &= "password_hash='" & NT.CONVAP(CStr(Riga("password_hash"))) & "',"
@@ -600,59 +600,7 @@ Friend Class CEditorUtenti
     End Function
 
     Public Function AggiornaCategorieUtenti(ByRef errore As CPocketSell.CErrore) As Boolean
-
-        errore.Reset()
-        CTabella1.VistaGriglia.CloseEditor()
-        CTabella1.VistaGriglia.PostEditor()
-
-        Try
-            CTabella1.VistaGriglia.BeginDataUpdate()
-            For Each Riga As DataRow In CTabella1.TabellaDati.Rows
-                If Not Riga.RowState = DataRowState.Deleted Then
-                    Riga("categories") = DB.GeneraBitWiseCategorieUtenti(NT.Sistema, Riga("tcategorie"))
-                End If
-            Next
-
-            'AGGIORNAMENTO TUTTI GLI ITEMS 
-            For Each ITCT As Object In DirectCast(CTabella1.VistaGriglia.GridControl, DevExpress.XtraEditors.Container.EditorContainer).RepositoryItems
-                If TypeOf (ITCT) Is DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit Then
-                    Dim item As DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit = DirectCast(ITCT, DevExpress.XtraEditors.Repository.RepositoryItemCheckedComboBoxEdit)
-                    If item.Tag = "##categorieutenti##" Then
-                        item.Items.Clear()
-                        For Each CAT As CDati.DatCategoriaBitWise In NT.Sistema.CategorieUtenti
-                            item.Items.Add(CAT.NomeCategoria)
-                        Next
-
-                    End If
-
-
-                End If
-
-            Next
-
-            'AGGIORNAMENTO CAMPO CON TESTO
-            For Each Riga As DataRow In CTabella1.TabellaDati.Rows
-
-                If Not Riga.RowState = DataRowState.Deleted Then
-
-                    Dim newstringci As String = DB.GeneraStringaCategorieUtenti(NT.Sistema, Riga("categories"))
-                    If Not newstringci = Riga("tcategorie") Then
-                        Riga("tcategorie") = newstringci
-                        Riga("NN") = True
-                        CTabella1.MODATT = True
-                    End If
-
-                End If
-
-            Next
-
-            CTabella1.VistaGriglia.EndDataUpdate()
-        Catch ex As Exception
-            errore.CodiceErrore = "E216"
-            errore.MessaggioErrore = ex.Message
-            Return False
-        End Try
-        Return True
+        Return COpzioni.AggiornaCategorie(CTabella1, {"tcategorie"}, {"categories"}, errore)
     End Function
 
     Private Sub CTabella1_PremutoGuida(sender As Object) Handles CTabella1.PremutoGuida

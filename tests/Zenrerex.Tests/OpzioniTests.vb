@@ -138,12 +138,15 @@ Public Class OpzioniTests
                          Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
                          Assert.Equal({"staff", "staff", "", "staff"}, {T("tvisualizzabile"), T("teliminabile"), T("tscaricabile_sel"), M.TabellaDati.Rows(0)("tdisplayable")})
                          E.CTabella1.VistaGriglia.SetRowCellValue(E.CTabella1.VistaGriglia.GetRowHandle(E.CTabella1.TabellaDati.Rows.IndexOf(T)), "tscaricabile_sel", "staff")
+                         ' The first user (stored with bit 1, loaded before the category) shows it; her e-mail edited, both are saved.
                          Dim U = P.CEditorUtenti1.CTabella1
-                         U.VistaGriglia.SetRowCellValue(U.VistaGriglia.GetRowHandle(U.TabellaDati.Rows.IndexOf(Riga(U, "username='mario'"))), "tcategorie", "staff")
+                         Assert.Equal("staff", Riga(U, "username='mario'")("tcategorie"))
+                         U.VistaGriglia.SetRowCellValue(U.VistaGriglia.GetRowHandle(U.TabellaDati.Rows.IndexOf(Riga(U, "username='mario'"))), "email_utente", "mario@depot.test")
                          Si()
                          Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
                          Dim Pieno As Double = DB.PermessoTotale
                          Assert.Equal({Pieno, Pieno, Pieno, Pieno, 1}, NT.Sistema.Tabella("SELECT displayable,editable,eliminable,syncyes,syncsel FROM so_tables WHERE tablename='articoli'").Rows(0).ItemArray.Select(Function(X) CDbl(X)))
+                         Assert.Equal({"1", "mario@depot.test"}, NT.Sistema.Tabella("SELECT categories,usermail FROM so_localusers WHERE username='mario'").Rows(0).ItemArray.Select(Function(X) X.ToString))
                          Assert.Equal(Pieno, CDbl(NT.Sistema.Tabella("SELECT displayable FROM so_forms WHERE tablename='articoli'").Rows(0)(0)))
                      End Sub))
         Azzera_Globali()
