@@ -10,55 +10,7 @@ Partial Class CEditorScriptLUA
 
 
     Public Function AggiornaCategorieUtenti(ByRef errore As CPocketSell.CErrore) As Boolean
-        errore.Reset()
-
-        CTabella1.VistaGriglia.CloseEditor()
-        CTabella1.VistaGriglia.PostEditor()
-
-        Try
-            CTabella1.VistaGriglia.BeginDataUpdate()
-
-            '*** AGG. TUTTE LE RIGHE
-            For Each riga As DataRow In CTabella1.TabellaDati.Rows
-                If riga.RowState <> DataRowState.Deleted Then
-                    riga("scriptenable") = MMain.DB.GeneraBitWiseCategorieUtenti(MMain.NT.Sistema, riga("tabilitato"))
-                End If
-            Next
-
-            For Each obj In CTabella1.VistaGriglia.GridControl.RepositoryItems
-                If TypeOf obj Is RepositoryItemCheckedComboBoxEdit Then
-                    Dim edit As RepositoryItemCheckedComboBoxEdit = DirectCast(obj, RepositoryItemCheckedComboBoxEdit)
-                    If edit.Tag = "##categorieutenti##" Then
-
-                        edit.Items.Clear()
-                        For Each cdb As CDati.DatCategoriaBitWise In MMain.NT.Sistema.CategorieUtenti
-                            edit.Items.Add(cdb.NomeCategoria)
-                        Next
-
-                    End If
-                End If
-            Next
-
-
-            For Each riga As DataRow In CTabella1.TabellaDati.Rows
-                If riga.RowState <> DataRowState.Deleted Then
-                    Dim tab As String = MMain.DB.GeneraStringaCategorieUtenti(MMain.NT.Sistema, riga("scriptenable"))
-
-                    If tab <> riga("tabilitato") Then
-                        riga("tabilitato") = tab
-                        riga("NN") = True
-                    End If
-                End If
-            Next
-
-            CTabella1.VistaGriglia.EndDataUpdate()
-        Catch ex As Exception
-            errore.CodiceErrore = "E204"
-            errore.MessaggioErrore = ex.Message
-            Return False
-        End Try
-
-        Return True
+        Return COpzioni.AggiornaCategorie(CTabella1, {"tabilitato"}, {"scriptenable"}, errore)
     End Function
 
     ' QUESTE VARIABILI DEVONO ESSERE IN OGNI ESTENSIONE DELL'EDITOR
@@ -232,7 +184,7 @@ Partial Class CEditorScriptLUA
             If Riga("NN") = True Then
 
 
-                Riga("scriptenable") = MMain.DB.GeneraBitWiseCategorieUtenti(MMain.NT.Sistema, Riga("tabilitato"))
+                Riga("scriptenable") = MMain.DB.MascheraCategorieUtenti(MMain.NT.Sistema, Riga("tabilitato").ToString, Riga("scriptenable"))
                 Riga("scripttype") = ListaTipiScriptTONumero(Riga("tscripttype"))
                 Riga("scriptclient") = MMain.DB.GeneraBitWiseCategorieClientSO(Riga("ttipo_client"))
 

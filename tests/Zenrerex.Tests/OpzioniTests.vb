@@ -389,12 +389,6 @@ Public Class OpzioniTests
         Inizio()
         Esegui(Passi(Sub(fm)
                          fm.ApriOpzioni()
-                         ' A LUA script runs for the users of the categories it is enabled for: a new system has none yet.
-                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage4
-                         Scrivi("Cassa")
-                         fm.PaginaOpzioni.CEditorCategorie1.CTabella1.BottoneAggiungi.PerformClick()
-                         Si()
-                         Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
                          Dim E = fm.PaginaOpzioni.CEditorScriptLUA1
                          fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage8
                          E.CTabella1.BottoneAggiungi.PerformClick()
