@@ -72,6 +72,8 @@ Friend Class FSceltaSuVGriglia
     Public Property Valore(ByVal Chiave As String) As Object
         Get
             If Tipi(Chiave) = TipoRiga.Password Then Return Password(Chiave)
+            ' A text row never typed in reads as the empty text its editor shows.
+            If Tipi(Chiave) = TipoRiga.Testo Then Return If(Righe(Chiave).Properties.Value, "")
             Return Righe(Chiave).Properties.Value
         End Get
         Set(value As Object)

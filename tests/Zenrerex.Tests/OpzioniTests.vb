@@ -266,8 +266,12 @@ Public Class OpzioniTests
                          Dim E = fm.PaginaOpzioni.CEditorUtenti1
                          Rispondi(GetType(FSceltaSuVGriglia), Sub(f)
                                                                   Dim G = CType(f, FSceltaSuVGriglia)
-                                                                  ' A name already taken and unequal passwords are refused: the dialog stays.
-                                                                  G.Valore("NOME") = "Mario" : G.Valore("P1") = "chiave7" : G.Valore("P2") = "chiave7"
+                                                                  ' No name, a name already taken and unequal passwords are refused: the dialog stays.
+                                                                  G.Valore("P1") = "chiave7" : G.Valore("P2") = "chiave7"
+                                                                  G.SimpleButton1.PerformClick()
+                                                                  Assert.True(G.ChiusoConX)
+                                                                  Assert.Equal(NT.TR("INSERTNAMENEWUSER"), fm.NavButton2.Caption)
+                                                                  G.Valore("NOME") = "Mario"
                                                                   G.SimpleButton1.PerformClick()
                                                                   Assert.True(G.ChiusoConX)
                                                                   G.Valore("NOME") = "luca" : G.Valore("P2") = "chiave8"
