@@ -408,7 +408,7 @@ Friend Class CLUA
             End If
 
 
-            GestoreErrore.errorcode = ""
+            GestoreErrore.errorcode = "E000"
             GestoreErrore.errormessage = ""
 
             If ScriptLUA.CorpoScript <> "" Then

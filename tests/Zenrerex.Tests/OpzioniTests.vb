@@ -410,6 +410,36 @@ Public Class OpzioniTests
     End Sub
 
     <Fact>
+    Public Sub ALUAScriptOnANewCardSetsAFieldOfTheCardOpenedFromItsListPage()
+        Inizio()
+        Esegui(Passi(Sub(fm)
+                         ModuloDiProva.Crea(CDati.TipoModulo.Anagrafica, ModuloDiProva.Campo(CDati.TipoCampo.Testo, "nome"))
+                         fm.ApriOpzioni()
+                         Dim E = fm.PaginaOpzioni.CEditorScriptLUA1
+                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage8
+                         Rispondi(GetType(FSceltaSuTabella), Sub(f)
+                                                                 Fuoco(CType(f, FSceltaSuTabella).CTabella1, "tablename='attivita'")
+                                                                 CType(f, FSceltaSuTabella).SimpleButton2.PerformClick()
+                                                             End Sub)
+                         E.CTabella1.BottoneAggiungi.PerformClick()
+                         ClickVoce(fm, "SCRIPTSCHEDA", CEditorScript.TipoScript.NuovaScheda)
+                         ClickCella(E.CTabella1, Riga(E.CTabella1, "scripttype=1"), "tedita")
+                         Dim Ed = Application.OpenForms.OfType(Of FEditorScriptLUA).Single
+                         Ed.RC.Text = "dataview.setvalue('nome', 'Rossi')"
+                         Ed.SimpleButton2.PerformClick()
+                         Ed.Close()
+                         Assert.True(fm.GeneraMenu(True, Errore), Errore.MessaggioErrore)
+                         Dim Stato As String = fm.NavButton2.Caption
+                         ' The script runs as the card opens and leaves no error in the status bar.
+                         CType(fm.ContenitoreTAB.SelectedTabPage.Controls(0), CAnagrafica).BottoneNuovo.PerformClick()
+                         Dim D = CType(MMain.FormAttivi.Single().Controls(0), CDettaglioMobile)
+                         Assert.Equal("Rossi", D.ElencoCampi("nome").ValoreCampo)
+                         Assert.Equal(Stato, fm.NavButton2.Caption)
+                         D.FORMD.Close()
+                     End Sub))
+    End Sub
+
+    <Fact>
     Public Sub ASpreadsheetIsImportedIntoATable()
         Inizio()
         Dim Foglio As String = Path.Combine(Cartella, "temp", "prodotti.csv")
