@@ -91,6 +91,19 @@ Public Class OpzioniTests
         Return CT.TabellaDati.Select(Filtro).FirstOrDefault
     End Function
 
+    ''' <summary>The LUA scripts panel's + and its menu entry (Voce, Tipo), then the new script's editor: Corpo typed and saved.</summary>
+    Friend Shared Sub NuovoScriptLUA(fm As FMain, Voce As String, Tipo As CEditorScript.TipoScript, Corpo As String)
+        Dim E = fm.PaginaOpzioni.CEditorScriptLUA1
+        fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage8
+        E.CTabella1.BottoneAggiungi.PerformClick()
+        ClickVoce(fm, Voce, Tipo)
+        ClickCella(E.CTabella1, Riga(E.CTabella1, "scripttype=" & CInt(Tipo)), "tedita")
+        Dim Ed = Application.OpenForms.OfType(Of FEditorScriptLUA).Single
+        Ed.RC.Text = Corpo
+        Ed.SimpleButton2.PerformClick()
+        Ed.Close()
+    End Sub
+
     ''' <summary>Focuses the row of a grid (the first that fits Filtro) as a user's click on it does.</summary>
     Friend Shared Function Fuoco(CT As CTabella, Filtro As String) As DataRow
         Dim R = Riga(CT, Filtro)
@@ -393,15 +406,7 @@ Public Class OpzioniTests
         Inizio()
         Esegui(Passi(Sub(fm)
                          fm.ApriOpzioni()
-                         Dim E = fm.PaginaOpzioni.CEditorScriptLUA1
-                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage8
-                         E.CTabella1.BottoneAggiungi.PerformClick()
-                         ClickVoce(fm, "SCRIPTPROGRAMMA", CEditorScript.TipoScript.AperturaProgramma)
-                         ClickCella(E.CTabella1, Riga(E.CTabella1, "scripttype=27"), "tedita")
-                         Dim Ed = Application.OpenForms.OfType(Of FEditorScriptLUA).Single
-                         Ed.RC.Text = "program.showconfirm('Buongiorno ' .. utility.stringtrim('  da LUA '))"
-                         Ed.SimpleButton2.PerformClick()
-                         Ed.Close()
+                         NuovoScriptLUA(fm, "SCRIPTPROGRAMMA", CEditorScript.TipoScript.AperturaProgramma, "program.showconfirm('Buongiorno ' .. utility.stringtrim('  da LUA '))")
                      End Sub))
         Azzera_Globali()
         Dim Messaggio As String = Nothing
@@ -415,19 +420,11 @@ Public Class OpzioniTests
         Esegui(Passi(Sub(fm)
                          ModuloDiProva.Crea(CDati.TipoModulo.Anagrafica, ModuloDiProva.Campo(CDati.TipoCampo.Testo, "nome"))
                          fm.ApriOpzioni()
-                         Dim E = fm.PaginaOpzioni.CEditorScriptLUA1
-                         fm.PaginaOpzioni.XtraTabControl1.SelectedTabPage = fm.PaginaOpzioni.XtraTabPage8
                          Rispondi(GetType(FSceltaSuTabella), Sub(f)
                                                                  Fuoco(CType(f, FSceltaSuTabella).CTabella1, "tablename='attivita'")
                                                                  CType(f, FSceltaSuTabella).SimpleButton2.PerformClick()
                                                              End Sub)
-                         E.CTabella1.BottoneAggiungi.PerformClick()
-                         ClickVoce(fm, "SCRIPTSCHEDA", CEditorScript.TipoScript.NuovaScheda)
-                         ClickCella(E.CTabella1, Riga(E.CTabella1, "scripttype=1"), "tedita")
-                         Dim Ed = Application.OpenForms.OfType(Of FEditorScriptLUA).Single
-                         Ed.RC.Text = "dataview.setvalue('nome', 'Rossi')"
-                         Ed.SimpleButton2.PerformClick()
-                         Ed.Close()
+                         NuovoScriptLUA(fm, "SCRIPTSCHEDA", CEditorScript.TipoScript.NuovaScheda, "dataview.setvalue('nome', 'Rossi')")
                          Assert.True(fm.GeneraMenu(True, Errore), Errore.MessaggioErrore)
                          Dim Stato As String = fm.NavButton2.Caption
                          ' The script runs as the card opens and leaves no error in the status bar.
