@@ -117,7 +117,7 @@ Module MMain
             For Each filepath As String In Directory.GetFiles(PercorsoProgramma, "*.exe")
                 Dim DATO As DatPercorsoFile = SmontaPercorso(filepath)
 
-                If UCase(DATO.NomeFile) = "UPOK.EXE" Then Continue For
+                If UCase(DATO.NomeFile) = "UPOK" Then Continue For
 
                 ' Picks the exe whose name matches a folder in the program path, e.g. "zenrerex.exe"
                 ' inside "...\zenrerex\".
@@ -143,13 +143,14 @@ Module MMain
                 Dim PercorsoFINALE As String = PercorsoProgramma & DATO.NomeFile & ".dll"
 
                 Try
-                    ' File.Copy without overwrite throws if the target exists, so the old dll is
+                    File.Copy(PercorsoTEMPUPDATE & DATO.NomeFile & ".ol2", PercorsoFINALE & ".tmp", True)
+                    ' File.Move throws if the target exists, so the old dll is
                     ' deleted first.
                     If File.Exists(PercorsoFINALE) Then
                         File.Delete(PercorsoFINALE)
                     End If
 
-                    File.Copy(PercorsoTEMPUPDATE & DATO.NomeFile & ".ol2", PercorsoFINALE)
+                    File.Move(PercorsoFINALE & ".tmp", PercorsoFINALE)
                     File.Delete(PercorsoTEMPUPDATE & DATO.NomeFile & ".ol2")
                 Catch ex As Exception
                     ' The .ol2 is removed even on failure, so it is not tried again on the next
