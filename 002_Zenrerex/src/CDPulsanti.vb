@@ -316,10 +316,14 @@ Fine:
             For Each pn In ListaPulsanti
                 RemoveHandler pn.Click, AddressOf PremutoBottone
                 Panel1.Controls.Remove(pn)
+                Dim fnt = pn.Font
+                pn.Dispose()
+                fnt.Dispose()
             Next
             ListaPulsanti.Clear()
             AggiornaDati("")
         End If
+        ftm.Dispose()
     End Sub
 
     Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles PictureBox1.Click
