@@ -305,13 +305,13 @@ Friend Class CDashBoard
     End Property
     ''' <summary>
     ''' Fills the current panels from DashUtente, one WIDGET entry per panel in Pannelli order, then
-    ''' refreshes every widget. The first loop handles widgets still in those panels before
-    ''' Controls.Clear replaces them. A note may be saved to a file the user picks, and a text
+    ''' refreshes every widget. The first loop handles widgets in the panels dropped by the last
+    ''' grid change, then releases them. A note may be saved to a file the user picks, and a text
     ''' widget writes its content back to its file.
     ''' </summary>
     Private Sub CaricaDashBoard()
 
-        For Each Pann In Pannelli
+        For Each Pann In PannelliPrecedenti
             If Pann.Controls.Count > 0 Then
                 Dim ww As IWidget = CType(Pann.Controls(0), IWidget)
 
@@ -344,6 +344,11 @@ Friend Class CDashBoard
                 End If
             End If
         Next
+        PannelliPrecedenti.Clear()
+        For Each C In ControlliPrecedenti
+            C.Dispose()
+        Next
+        ControlliPrecedenti.Clear()
         Dim I As Integer = 0
         Dim Widget As IWidget = Nothing
         For Each Ob As JObject In DashUtente("WIDGET")
@@ -514,6 +519,7 @@ Friend Class CDashBoard
 
 
         Catch ex As Exception
+            FM.VisualizzaErrore(ex.Message)
         End Try
 
     End Sub
@@ -959,6 +965,11 @@ Friend Class CDashBoard
     ''' </summary>
     Public Pannelli As List(Of Panel) = New List(Of Panel)
 
+    ' Panels and page controls dropped by the last grid change, kept until CaricaDashBoard has
+    ' handled their widgets and released them.
+    Private PannelliPrecedenti As List(Of Panel) = New List(Of Panel)
+    Private ControlliPrecedenti As List(Of Control) = New List(Of Control)
+
     ''' <summary>
     ''' Places a white panel in the given cell and appends it to Pannelli. The call order inside
     ''' each TipoGriglia Case therefore fixes which stored widget lands where. In layout 5,
@@ -1006,8 +1017,15 @@ Friend Class CDashBoard
         Set(value As Integer)
             _TipoGriglia = value
 
-            ' Only XtraTabPage1 receives the new table. Pannelli is cleared with it, so panels and
-            ' widgets from the previous layout are no longer reached by any loop here.
+            ' Only XtraTabPage1 receives the new table. Pannelli is cleared with it; panels and
+            ' controls from the previous layout are kept aside for CaricaDashBoard.
+            PannelliPrecedenti.AddRange(Pannelli)
+            For Each C As Control In XtraTabPage1.Controls
+                ControlliPrecedenti.Add(C)
+            Next
+            For Each C As Control In XtraTabPage2.Controls
+                ControlliPrecedenti.Add(C)
+            Next
             XtraTabPage1.Controls.Clear()
             XtraTabPage2.Controls.Clear()
             Pannelli.Clear()
