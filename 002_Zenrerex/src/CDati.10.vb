@@ -264,14 +264,12 @@ Partial Class CDati
         ' Weeks run Monday to Sunday, so a Sunday belongs to the week that began six days earlier,
         ' not the one starting the next day.
         If Data.DayOfWeek = DayOfWeek.Sunday Then
-            ' The round trip through a "dd/MM/yyyy" string drops the time of day, so the result is
-            ' midnight. CDate parses that text with the current culture, so the culture must read
-            ' it in day-month-year order.
-            Return CDate(Data.AddDays(-6).ToString("dd/MM/yyyy"))
+            ' Taking .Date drops the time of day, so the result is midnight.
+            Return Data.AddDays(-6).Date
         Else
             ' DayOfWeek counts Sunday as 0, so Monday is 1 and the offset is 1 minus the day
             ' number. For example, Wednesday (3) moves back 2 days and Monday (1) stays put.
-            Return CDate(Data.AddDays(-Data.DayOfWeek + 1).ToString("dd/MM/yyyy"))
+            Return Data.AddDays(-Data.DayOfWeek + 1).Date
         End If
     End Function
 
@@ -281,11 +279,11 @@ Partial Class CDati
     Public Function TrovaDomenica(Data As Date) As Date
         ' For a Sunday, DayOfWeek is 0, so AddDays adds nothing and the same date comes back.
         If Data.DayOfWeek = DayOfWeek.Sunday Then
-            Return CDate(Data.AddDays(Data.DayOfWeek).ToString("dd/MM/yyyy"))
+            Return Data.AddDays(Data.DayOfWeek).Date
         Else
             ' Counts forward to the coming Sunday. For example, Wednesday (3) moves 7 - 3 = 4 days
             ' and Saturday (6) moves 1 day.
-            Return CDate(Data.AddDays(7 - Data.DayOfWeek).ToString("dd/MM/yyyy"))
+            Return Data.AddDays(7 - Data.DayOfWeek).Date
         End If
     End Function
 
@@ -388,7 +386,7 @@ Partial Class CDati
                 Mese = Mese.AddMonths(-2)
                 Periodi.Add(New Date(Mese.Year, Mese.Month, 1, 0, 0, 0))
                 Dim Data2 As New Date(Mese.Year, Mese.Month, 1, 23, 59, 59)
-                Periodi.Add(Data2.AddMonths(2).AddDays(-1))
+                Periodi.Add(Data2.AddMonths(1).AddDays(-1))
 
             Case TipoPeriodo.AnnoCorrente
                 Periodi.Add(New Date(Now.Year, 1, 1, 0, 0, 0))
