@@ -526,6 +526,7 @@ Partial Friend Class CDati
             With VistaGriglia
 
                 .BeginInit()
+                Try
 
                 ' elimino le colonne gia presenti
                 .Columns.Clear()
@@ -604,7 +605,9 @@ Partial Friend Class CDati
 
                 Next
 
-                .EndInit()
+                Finally
+                    .EndInit()
+                End Try
 
             End With
 
