@@ -56,7 +56,7 @@ Partial Friend Class CDati
                         StabellaLovStd.PreControllo()
                         Dim dro As DataRow = view.GetDataRow(view.FocusedRowHandle)
                         StabellaLovStd.RigaAttuale = dro
-                        If Not IsNothing(dro) Then
+                        If Not IsNothing(dro) AndAlso Not IsDBNull(dro("gguid_" & view.FocusedColumn.FieldName)) Then
                             gguidpadre = CStr(dro("gguid_" & view.FocusedColumn.FieldName))
                         End If
                     End If
@@ -81,12 +81,14 @@ Partial Friend Class CDati
                     ' ShowDialog blocks until the detail window closes, so the list is refreshed
                     ' only after the edit is finished.
                     form.ShowDialog()
+                    Dim gguidDettaglio As String = Dettaglio.GGUID
+                    form.Dispose()
 
                     StabellaLovStd.AggiornaSottoTabella()
                     Dim row As DataRow()
                     ' The refreshed list is searched by the id the detail window holds after
                     ' closing, so the edited record is selected again.
-                    row = CType(StabellaLovStd.Griglia.DataSource, DataTable).Select("gguid='" & Dettaglio.GGUID & "'")
+                    row = CType(StabellaLovStd.Griglia.DataSource, DataTable).Select("gguid='" & gguidDettaglio & "'")
                     If row.Count > 0 Then
                         StabellaLovStd.CampiFatti.Clear()
                         ' The "ABBI" parameter must hold a JSON array; any other value makes the
@@ -141,12 +143,14 @@ Partial Friend Class CDati
 
                     Dettaglio.Etichetta = Dano.EtichettaNuovo
                     form2.ShowDialog()
+                    Dim gguidDettaglio As String = Dettaglio.GGUID
+                    form2.Dispose()
                     ' An empty GGUID after closing means no record got an id, so the list is not
                     ' refreshed.
-                    If Dettaglio.GGUID = "" Then Exit Sub
+                    If gguidDettaglio = "" Then Exit Sub
                     cLStd.AggiornaSottoTabella()
                     Dim row As DataRow()
-                    row = CType(cLStd.Griglia.DataSource, DataTable).Select("gguid='" & Dettaglio.GGUID & "'")
+                    row = CType(cLStd.Griglia.DataSource, DataTable).Select("gguid='" & gguidDettaglio & "'")
                     If row.Count > 0 Then
                         cLStd.CampiFatti.Clear()
 
