@@ -833,6 +833,7 @@ Partial Class CDati
                                 Using br As SolidBrush = New SolidBrush(colstato)
                                     gr.FillRectangle(br, 1, 1, 16, 16)
                                 End Using
+                                gr.Dispose()
 
 
                                 FM.ElencoImmagini.AddImage(newimage, nomestato)
@@ -957,6 +958,7 @@ Partial Class CDati
                                     Using br As SolidBrush = New SolidBrush(colstato)
                                         gr.FillRectangle(br, 1, 1, 16, 16)
                                     End Using
+                                    gr.Dispose()
 
 
                                     FM.ElencoImmagini.AddImage(newimage, nomestato)
