@@ -335,6 +335,7 @@ Partial Friend Class CDati
         Catch ex As Exception
             errore.CodiceErrore = "E001"
             errore.MessaggioErrore = ex.Message
+            Return False
         End Try
         Return True
     End Function
