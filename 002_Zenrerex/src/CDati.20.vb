@@ -459,12 +459,13 @@ Partial Friend Class CDati
                         If IndiceImmagine = -1 Then
 
                             Dim Bmp As New Bitmap(16, 16)
-                            Dim g As Graphics = Graphics.FromImage(Bmp)
+                            Using g As Graphics = Graphics.FromImage(Bmp)
                             Using brush As SolidBrush = New SolidBrush(ColoreDato)
                                 ' The fill starts at (1,1), so a 16x16 swatch keeps a one-pixel
                                 ' untouched row along the top and a one-pixel column along the
                                 ' left.
                                 g.FillRectangle(brush, 1, 1, 16, 16)
+                            End Using
                             End Using
                             FM.ElencoImmagini.AddImage(Bmp, ChiaveImmagine)
 
@@ -851,9 +852,10 @@ Partial Friend Class CDati
                         If IndiceImmagine = -1 Then
 
                             Dim Bmp As New Bitmap(16, 16)
-                            Dim g As Graphics = Graphics.FromImage(Bmp)
+                            Using g As Graphics = Graphics.FromImage(Bmp)
                             Using brush As SolidBrush = New SolidBrush(ColoreDato)
                                 g.FillRectangle(brush, 1, 1, 16, 16)
+                            End Using
                             End Using
                             FM.ElencoImmagini.AddImage(Bmp, ChiaveImmagine)
 
@@ -1851,7 +1853,7 @@ Partial Friend Class CDati
                             itemnumerointero.AllowMouseWheel = False
                             ' Percentage editors are shared by mask. Columns with the same ND in
                             ' this grid use one editor.
-                            If itemnumerointero.Tag = "##" & stringamaschera & "##" Then
+                            If itemnumerointero.Tag = "##P" & numerodecimali & "##" Then
                                 ColonnaGrigliaAggiunta.ColumnEdit = itemnumerointero
                                 RepositoryItemJaggiunto = True
                                 Exit For
@@ -1865,7 +1867,7 @@ Partial Friend Class CDati
                     Dim RepositoryItemNuovo As New DevExpress.XtraEditors.Repository.RepositoryItemCalcEdit
 
 
-                    RepositoryItemNuovo.Tag = "##" & stringamaschera & "##"
+                    RepositoryItemNuovo.Tag = "##P" & numerodecimali & "##"
 
                     RepositoryItemNuovo.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Numeric
                     RepositoryItemNuovo.Mask.EditMask = stringamaschera
