@@ -42,7 +42,7 @@ Partial Class CDati
     errore.Reset()
     Try
       Dim Table As DataTable
-      Table = Sistema.Tabella("Select * FROM so_fields WHERE fieldtype=15 or fieldtype=18 AND eli=0")
+      Table = Sistema.Tabella("Select * FROM so_fields WHERE (fieldtype=15 or fieldtype=18) AND eli=0")
       If Table.Rows.Count = 0 Then
         Table.Dispose()
         Return Elenco 'Non ci sono contatori
@@ -53,11 +53,11 @@ Partial Class CDati
       For Each Rw As DataRow In Table.Rows
         If Rw.RowState <> DataRowState.Deleted Then
           If Rw("fieldtype") = 15 Then
-            If Not Tabelle.ContainsKey(Rw("tablename")) Then
+            If Not Tabelle.ContainsKey(LCase(Rw("tablename"))) Then
               Tabelle.Add(LCase(Rw("tablename")), CreaCTabellaDB(MMain.NT.Sistema, Rw("tablename")))
             End If
             ' Counters are kept only when MMain.NT.NPER accepts the table's Visualizzabile value.
-            If MMain.NT.NPER(Tabelle.Item(Rw("tablename")).Visualizzabile) Then
+            If MMain.NT.NPER(Tabelle.Item(LCase(Rw("tablename"))).Visualizzabile) Then
               Dim Contatore As CCampo = CreaCCampo(Rw)
               Dim Campodata As CCampo = Nothing
               ' The cmpdata parameter names the date field that splits the counter by year.
@@ -151,7 +151,7 @@ Partial Class CDati
                 End If
               Else
                 'Proviamo ad aggiungere le tabelle "Così come sono".
-                If Not Tabelle.ContainsKey(CampoC.NomeTabella) Then
+                If Not Tabelle.ContainsKey(LCase(CampoC.NomeTabella)) Then
                   Tabelle.Add(LCase(CampoC.NomeTabella), CreaCTabellaDB(Sistema, CampoC.NomeTabella))
                 End If
                 Dim ogg As New Dictionary(Of String, Object)
@@ -317,7 +317,7 @@ Partial Class CDati
             'QUANTITA MAGGIORE DEL PREVISTO
             Righemassime.Add(Movimento.Riga)
           End If
-          If Qtanew + Qta < 0 Then
+          If QtaControllo + Qtanew < 0 Then
             'QUANTITA MINORE DEL PREVISTO
             Righeminime.Add(Movimento.Riga)
           End If
