@@ -21,6 +21,7 @@ Partial Friend Class CDati
                         Dim FL As New FSpaziofinito
                         FL.Tipo = FSpaziofinito.TipoFinito.Gratis
                         FL.ShowDialog()
+                        FL.Dispose()
                         Return False
                     Else
                         ' At 5 or fewer free slots the user is warned but the save goes on. For
@@ -29,6 +30,7 @@ Partial Friend Class CDati
                             Dim FL As New FSpaziofinito
                             FL.Tipo = FSpaziofinito.TipoFinito.QuasiGratis
                             FL.ShowDialog()
+                            FL.Dispose()
                         End If
                     End If
 
@@ -239,10 +241,11 @@ Partial Friend Class CDati
                 End If
 
                 Dim LUID As New List(Of String)
+                CUTA = ""
 
-                For Each CU As String In Split(CUTA, "|")
+                For Each CU As String In Split(Dettaglio.ElencoCampi("uta").ValoreCampo, "|")
                     If LUID.Contains(CU) = False Then
-                        CUTA = CU & "|"
+                        CUTA &= CU & "|"
                         LUID.Add(CU)
                     End If
                 Next
