@@ -191,7 +191,7 @@ Partial Friend Class CDati
                                                 ' Unlike the local branch, a failing script here
                                                 ' only shows the error and the save goes on.
                                                 If ret2 = False Then
-                                                    MMain.FM.VisualizzaErrore(errore.MessaggioErrore)
+                                                    If IsNothing(MMain.FM) = False Then MMain.FM.VisualizzaErrore(errore.MessaggioErrore)
                                                 End If
                                             End If
                                         End If
@@ -256,7 +256,7 @@ Partial Friend Class CDati
                                 ' Lua scripts under key 17 only report failures, while the script
                                 ' under the same key above stops the save.
                                 If MMain.LUA.Esegui(Script, errore, True) = False Then
-                                    MMain.FM.VisualizzaErrore(errore.MessaggioErrore)
+                                    If IsNothing(MMain.FM) = False Then MMain.FM.VisualizzaErrore(errore.MessaggioErrore)
                                 End If
                             Next
                         End If
@@ -384,9 +384,9 @@ Partial Friend Class CDati
                                                 Exit For
                                             End If
                                         Case 8
-                                            ' Case 8 needs V1 <= value <= V2, both ends included:
-                                            ' with V1=10 and V2=20, 10 and 20 pass while 21 fails.
-                                            If Riga(MMain.NT.NPAR(Condizione("C").ToString)) > CDbl(MMain.NT.CONVI(Condizione("V1").ToString)) Or
+                                            ' Case 8 holds where case 7 fails: with V1=10 and V2=20,
+                                            ' 10, 20 and 21 pass while 15 fails.
+                                            If Riga(MMain.NT.NPAR(Condizione("C").ToString)) > CDbl(MMain.NT.CONVI(Condizione("V1").ToString)) And
                                             Riga(MMain.NT.NPAR(Condizione("C").ToString)) < CDbl(MMain.NT.CONVI(Condizione("V2").ToString)) Then
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
@@ -425,7 +425,7 @@ Partial Friend Class CDati
                                 Next
                                 ' *NUSER*, *NTID* and *LANG* are replaced after the field
                                 ' placeholders.
-                                SQL = Replace(SQL, "*NUSER*", Sistema.NomeUtente)
+                                SQL = Replace(SQL, "*NUSER*", MMain.NT.CONVAP(Sistema.NomeUtente))
                                 SQL = Replace(SQL, "*NTID*", MMain.NT.NTID.ToString)
 
 
@@ -545,7 +545,7 @@ Partial Friend Class CDati
                                 CType(Script.Script.Globals.Item("tableview"), CLUA.TableView).Tabella = Tabella
                                 CType(Script.Script.Globals.Item("datarow"), CLUA.DataRow).Riga = Riga
 
-                                If MMain.LUA.Esegui(Script, errore, True) = False Then MMain.FM.VisualizzaErrore(errore.MessaggioErrore)
+                                If MMain.LUA.Esegui(Script, errore, True) = False AndAlso IsNothing(MMain.FM) = False Then MMain.FM.VisualizzaErrore(errore.MessaggioErrore)
                             Next
                         End If
                     End If
