@@ -48,7 +48,7 @@ Partial Friend Class CDati
         Catch ex As Exception
             errore.CodiceErrore = "E255"
             errore.MessaggioErrore = ex.Message
-            Return True
+            Return False
         End Try
         Return True
     End Function
@@ -185,7 +185,10 @@ Partial Friend Class CDati
                             DSPV.Add("GU", RP)
                         Else
                             RP = DSPV("GU")
-                            If IsNothing(RP) Then RP = New JArray
+                            If IsNothing(RP) Then
+                                RP = New JArray
+                                DSPV("GU") = RP
+                            End If
                         End If
                         InseritoRiga = False
                         For Each Z As JObject In RP
@@ -210,9 +213,9 @@ Partial Friend Class CDati
                             Qta2 += CSng(Z("Q2"))
                         Next
 
-                        If Qta1 > R(Campo) Then Qta1 = R(Campo)
-                        If Qta2 > R(Campo) Then Qta2 = R(Campo)
-                        If R(Campo) = 0 Then
+                        If Qta1 > TVE.Rows(0).Item(Campo) Then Qta1 = TVE.Rows(0).Item(Campo)
+                        If Qta2 > TVE.Rows(0).Item(Campo) Then Qta2 = TVE.Rows(0).Item(Campo)
+                        If TVE.Rows(0).Item(Campo) = 0 Then
                             Qta1 = 1
                             Qta2 = 1
                         End If
