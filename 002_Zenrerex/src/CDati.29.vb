@@ -57,10 +57,9 @@ Partial Friend Class CDati
                     CU1 = Parametri.Item("CU1")
                 End If
                 If FormattaValore Then
-                    ' With it-IT and no ND, 1234.5 gives "1.234,50 €". CSng keeps about seven
-                    ' significant digits, so large amounts lose their last digits before
-                    ' formatting.
-                    CampoStringa = CSng(ValoreCampo).ToString(M, New Globalization.CultureInfo(CU1))
+                    ' With it-IT and no ND, 1234.5 gives "1.234,50 €". CDbl keeps about fifteen
+                    ' significant digits, so amounts keep their cents when formatted.
+                    CampoStringa = CDbl(ValoreCampo).ToString(M, New Globalization.CultureInfo(CU1))
                 Else
                     Dim nd As Integer = Int(Mid(M, 2))
                     CampoStringa = Replace(Math.Round(Val(Replace(ValoreCampo, ",", ".")), nd).ToString, ",", ".")
