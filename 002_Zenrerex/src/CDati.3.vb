@@ -38,7 +38,7 @@ Partial Friend Class CDati
                              (UCase(Mid(NomeTabella, 1, 3)) = "SO_" _
                             Or UCase(Mid(NomeTabella, 1, 3)) = "LO_" _
                             Or UCase(NomeTabella) = "INFO") Then
-                errore.CodiceErrore = "243"
+                errore.CodiceErrore = "E243"
                 errore.MessaggioErrore = MMain.NT.TR("NODELETETABLE1") '"This table (starting with SO_ or LO_ or INFO) can not be deleted"
                 Return False
             End If
