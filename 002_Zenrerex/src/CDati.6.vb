@@ -404,7 +404,7 @@ Partial Friend Class CDati
                                 If extr("DAT")("TAA").ToString = NomeTabella Then
 
                                     For Each elem As JObject In extr("DAT")("ABBI")
-                                        If UCase(MMain.NT.NPAR(elem("TO").ToString)) = NomeCampo Then
+                                        If UCase(MMain.NT.NPAR(elem("TO").ToString)) = UCase(NomeCampo) Then
                                             If Not Estrai Then
                                                 errore.MessaggioErrore = Replace(MMain.NT.TR("NODELETEFIELD6"), "*C*", NomeCampo) & riga("tablename")
                                                 Return False
@@ -420,8 +420,9 @@ Partial Friend Class CDati
                                             End If
                                         End If
                                     Next
+                                    If extr("DAT")("ABBIV") IsNot Nothing Then
                                     For Each elem As JObject In extr("DAT")("ABBIV")
-                                        If UCase(MMain.NT.NPAR(elem("TO").ToString)) = NomeCampo Then
+                                        If UCase(MMain.NT.NPAR(elem("TO").ToString)) = UCase(NomeCampo) Then
                                             If Not Estrai Then
                                                 errore.MessaggioErrore = Replace(MMain.NT.TR("NODELETEFIELD6"), "*C*", NomeCampo) & riga("tablename")
                                                 Return False
@@ -437,6 +438,7 @@ Partial Friend Class CDati
                                             End If
                                         End If
                                     Next
+                                    End If
                                 End If
                             End If
                         Next
@@ -508,7 +510,7 @@ Partial Friend Class CDati
                     ' references from other tables (tipo 12) and TO targets inside this table
                     ' (tipo 13).
                     For Each s As JObject In tr("subtab")
-                        If NomeTabella = s("ntab").ToString Then
+                        If NomeTabella = s("ntab").ToString Or riga("tablename") = NomeTabella Then
                             For Each elem As JObject In s("ABBI")
                                 If InStr(UCase(elem("FROM").ToString), UCase("[" & NomeCampo & "]")) > 0 And riga("fieldname") <> NomeCampo And riga("tablename") <> NomeTabella Then
                                     If Not Estrai Then
