@@ -179,7 +179,7 @@ Partial Friend Class CDati
                         ' CampoS(0) is the column name and CampoS(1) the field kind: 2 is image,
                         ' 28 is file. Any other kind deletes the stored file but does not clear
                         ' the field.
-                        If RigaRiga(CampoS(0)) <> "" Then
+                        If Not IsDBNull(RigaRiga(CampoS(0))) AndAlso RigaRiga(CampoS(0)) <> "" Then
                             Dim Ggguidentry As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(RigaRiga(CampoS(0)))
 
                             If Not IsNothing(Ggguidentry) Then
