@@ -275,7 +275,7 @@ Partial Friend Class CDati
                 End If
             End If
 
-            Me.SostituizioneChiaviSpeciali(Sistema, Stringa)
+            Stringa = Me.SostituizioneChiaviSpeciali(Sistema, Stringa)
 
             Return Stringa
         Catch ex As Exception
@@ -326,7 +326,7 @@ Partial Friend Class CDati
 
             Next
 
-            Me.SostituizioneChiaviSpeciali(Sistema, Stringa)
+            Stringa = Me.SostituizioneChiaviSpeciali(Sistema, Stringa)
 
             Return Stringa
         Catch ex As Exception
@@ -377,7 +377,7 @@ Partial Friend Class CDati
 
             Next
 
-            Me.SostituizioneChiaviSpeciali(Sistema, Stringa)
+            Stringa = Me.SostituizioneChiaviSpeciali(Sistema, Stringa)
 
             Return Stringa
         Catch ex As Exception
@@ -432,7 +432,7 @@ Partial Friend Class CDati
 
             Next
 
-            Me.SostituizioneChiaviSpeciali(Sistema, Stringa)
+            Stringa = Me.SostituizioneChiaviSpeciali(Sistema, Stringa)
 
             Return Stringa
         Catch ex As Exception
