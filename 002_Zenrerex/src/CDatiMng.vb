@@ -83,7 +83,7 @@ Partial Friend Class CDati
                             If Sistema.IndiceScript.ContainsKey(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.AcquisizioneContatoreScheda) Then
                                 Dim script As IScript = Sistema.IndiceScript(Dettaglio.NomeTabella & "-" & CEditorScript.TipoScript.AcquisizioneContatoreScheda)
                                 If script.Execute(FM, NT, DB, Dettaglio, errore) = False Then
-                                    FM.VisualizzaErrore(errore.MessaggioErrore)
+                                    If Not IsNothing(FM) Then FM.VisualizzaErrore(errore.MessaggioErrore)
                                 End If
                             End If
 
@@ -319,9 +319,13 @@ Partial Friend Class CDati
                             Dim img As Image
                             Dim imm As New MemoryStream
                             img = NT.ScalaImmagine(temp.Thumb, 120, 120, False)
-                            If Not Sistema.SalvaFile("UPDATE " & Dettaglio.NomeTabella & " SET thumb_" & temp.NomeCampo & "=@f WHERE GGUID='" & NT.CONVAP(Dettaglio.ElencoCampi("gguid").ValoreCampo) & "'", CDati.CTEMPFile.TipoFile.Immagine, img, Dettaglio.ElencoCampi("gguid").ValoreCampo, True, errore) Then
-                                Return False
-                            End If
+                            Try
+                                If Not Sistema.SalvaFile("UPDATE " & Dettaglio.NomeTabella & " SET thumb_" & temp.NomeCampo & "=@f WHERE GGUID='" & NT.CONVAP(Dettaglio.ElencoCampi("gguid").ValoreCampo) & "'", CDati.CTEMPFile.TipoFile.Immagine, img, Dettaglio.ElencoCampi("gguid").ValoreCampo, True, errore) Then
+                                    Return False
+                                End If
+                            Finally
+                                If img IsNot Nothing AndAlso img IsNot temp.Thumb Then img.Dispose()
+                            End Try
                         End If
                     End If
 
