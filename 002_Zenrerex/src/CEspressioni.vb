@@ -171,7 +171,7 @@ Friend Class CEspressioni
                                 Exit For
                             End If
                         Case CCondizione.TipoCondizioniTrigger.Campo_Costante_compreso
-                            If (Riga(MMain.NT.NPAR(condizione.Item("C").ToString)) > CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V1").ToString))) Or Riga(MMain.NT.NPAR(condizione.Item("C").ToString)) < CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V2").ToString)))) Then
+                            If (Riga(MMain.NT.NPAR(condizione.Item("C").ToString)) > CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V1").ToString))) And Riga(MMain.NT.NPAR(condizione.Item("C").ToString)) < CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V2").ToString)))) Then
                                 condizioniSod = False
                                 Exit For
                             End If
@@ -310,7 +310,7 @@ Friend Class CEspressioni
                                 Exit For
                             End If
                         Case CCondizione.TipoCondizioniTrigger.Campo_Costante_compreso
-                            If (Dettaglio.ElencoCampi(MMain.NT.NPAR(condizione.Item("C").ToString)).ValoreCampo > CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V1").ToString))) Or Dettaglio.ElencoCampi(MMain.NT.NPAR(condizione.Item("C").ToString)).ValoreCampo < CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V2").ToString)))) Then
+                            If (Dettaglio.ElencoCampi(MMain.NT.NPAR(condizione.Item("C").ToString)).ValoreCampo > CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V1").ToString))) And Dettaglio.ElencoCampi(MMain.NT.NPAR(condizione.Item("C").ToString)).ValoreCampo < CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V2").ToString)))) Then
                                 condizioniSod = False
                                 Exit For
                             End If
