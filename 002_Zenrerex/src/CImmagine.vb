@@ -406,10 +406,10 @@ Class CImmagine
                         If WImage <> 0 And HImage <> 0 Then
                             If ImageOrig.Width <= ImageOrig.Height Then
                                 Dim ar As Single = ImageOrig.Width / ImageOrig.Height
-                                TextEdit1.Image = New Bitmap(New Bitmap(FDialog1.FileName), New Size(WImage, HImage / ar))
+                                TextEdit1.Image = New Bitmap(ImageOrig, New Size(WImage, HImage / ar))
                             Else
                                 Dim ar As Single = ImageOrig.Height / ImageOrig.Width
-                                TextEdit1.Image = New Bitmap(New Bitmap(FDialog1.FileName), New Size(WImage / ar, HImage))
+                                TextEdit1.Image = New Bitmap(ImageOrig, New Size(WImage / ar, HImage))
                             End If
                         End If
                         ' Each load gets a fresh guid, so the new pending entry never collides
@@ -424,7 +424,9 @@ Class CImmagine
                             ' Only the latest load for this field stays pending. The replaced guid
                             ' is carried forward in GGUIDRifOLD of the new entry.
                             If Me.Dettaglio.ElencoTEMPFile.ContainsKey(OLDGuidFile) Then
+                                Dim GGUIDRifOLDPrec As String = Me.Dettaglio.ElencoTEMPFile(OLDGuidFile).GGUIDRifOLD
                                 Me.Dettaglio.ElencoTEMPFile.Remove(OLDGuidFile)
+                                If GGUIDRifOLDPrec <> "" Then OLDGuidFile = GGUIDRifOLDPrec
                             End If
                         End If
                         Dim dd As New Dictionary(Of String, String)
@@ -494,6 +496,8 @@ Class CImmagine
                             Dim FI As New FImmagine
                             FI.PictureEdit1.Image = fotodasalvare
                             FI.ShowDialog()
+                            FI.Dispose()
+                            fotodasalvare.Dispose()
 
                         End If
                     End If
