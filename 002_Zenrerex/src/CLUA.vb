@@ -1413,9 +1413,9 @@ salto1:
                                 If TF.Name = "<P>" Then
                                     TF.Text = newpagenumber.ToString
                                     FA.Testo.TextFields.Remove(TF, True)
+                                    okA = True
+                                    Exit For
                                 End If
-                                okA = True
-                                Exit For
                             End If
                         Next
                     Loop
@@ -1592,7 +1592,11 @@ salto1:
                             Dettaglio.ElencoCampi.Item(fieldname).Controllo(False) = ConvertedData
                         End If
                     Else
-                        Dettaglio.ElencoCampi.Item(fieldname).Controllo(False) = Nothing
+                        Dettaglio.ElencoCampi.Item(fieldname).ValoreCampo = Nothing
+                        Dettaglio.CambioValoreCampo(Dettaglio.ElencoCampi(fieldname))
+                        If IsNothing(Dettaglio.ElencoCampi.Item(fieldname).Controllo) = False Then
+                            Dettaglio.ElencoCampi.Item(fieldname).Controllo(False) = Nothing
+                        End If
                     End If
                 Else
                     Dettaglio.ElencoCampi.Item(fieldname).ValoreCampo = value
@@ -1952,7 +1956,7 @@ salto1:
     Friend Class Utility
 
         Public Function urlencode(value As String) As String
-            Return System.Uri.EscapeUriString(value)
+            Return System.Uri.EscapeDataString(value)
         End Function
 
         Public Function regex(expression As String, value As String) As List(Of String)
@@ -1962,6 +1966,10 @@ salto1:
             Dim exp As New System.Text.RegularExpressions.Regex(expression)
             Dim m As System.Text.RegularExpressions.Match = exp.Match(cleanvalue)
             Do While m.Success
+                If m.Value = "" Then
+                    m = m.NextMatch()
+                    Continue Do
+                End If
                 If lista.Contains(m.Value) = False Then lista.Add(m.Value)
                 cleanvalue = Replace(cleanvalue, m.Value, "")
                 m = exp.Match(cleanvalue)
@@ -1995,7 +2003,7 @@ salto1:
         End Function
 
         Public Function formatnum(number As Double, numberdecimal As Integer) As String
-            Return Replace(Replace(FormatNumber(number, numberdecimal), ".", ""), ",", ".")
+            Return Replace(Replace(FormatNumber(number, numberdecimal), System.Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator, ""), System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator, ".")
         End Function
 
         Public Function formatdate(timestamp As Double, formato As String) As String
@@ -2266,7 +2274,7 @@ salto1:
                 End If
                 Campo.ValoreCampo = val
                 If IsNothing(Campo.Controllo) = False Then
-                    Campo.Controllo(False) = value
+                    Campo.Controllo(False) = val
                 End If
             End If
         End Sub
@@ -2354,13 +2362,15 @@ salto1:
 
         Public Function convertfiletobase64zip() As String
             ''This converts the file to a zip, to base 64 data.
-            Dim zf As New Ionic.Zip.ZipFile
-            zf.FlattenFoldersOnExtract = True
-            zf.AddFile(file.FullName)
-            Dim zippedFileStream As New System.IO.MemoryStream()
-            zf.Save(zippedFileStream)
-            zippedFileStream.ToArray()
-            Return Convert.ToBase64String(zippedFileStream.ToArray())
+            Using zf As New Ionic.Zip.ZipFile
+                zf.FlattenFoldersOnExtract = True
+                zf.AddFile(file.FullName)
+                Using zippedFileStream As New System.IO.MemoryStream()
+                    zf.Save(zippedFileStream)
+                    zippedFileStream.ToArray()
+                    Return Convert.ToBase64String(zippedFileStream.ToArray())
+                End Using
+            End Using
         End Function
 
         Public Function convertfiletobase64() As String
