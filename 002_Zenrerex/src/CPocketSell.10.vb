@@ -707,10 +707,11 @@ Partial Class CPocketSell
 
             ElseIf Oggetto = "ARCHIVIO" Then 'Inserisce nell'archivio
 
-                ' Val turns a non-numeric Tag(2) into 0. A failure is reported without leaving the
-                ' branch, so the flag and the notice below follow either way.
+                ' Val turns a non-numeric Tag(2) into 0. A failure is reported and leaves the
+                ' branch, so the flag and the notice below follow only a success.
                 If Not MMain.DB.InserisciInArchivio(MMain.NT.Sistema, D, Val(e.Item.Tag(2)), MMain.Errore) Then
                     MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                    Exit Sub
                 End If
 
                 D.MODATT = True
@@ -749,6 +750,7 @@ Partial Class CPocketSell
 
                 If Not MMain.DB.RipristinaDaCestino(D, MMain.Errore) Then
                     MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                    Exit Sub
                 End If
 
                 MMain.FM.VisualizzaWarning(TR("RESTOREDCARD"))
@@ -816,10 +818,11 @@ Partial Class CPocketSell
                     End If
                 Next
 
-                ' From here on, failures are only reported, so the cleanup steps still run after a
-                ' failed delete.
+                ' A failed delete stops here. After it, failures are only reported, so the
+                ' remaining cleanup steps still run.
                 If Not MMain.DB.EliminaDefinitivamente(MMain.NT.Sistema, D.NomeTabella, D.ElencoCampi("gguid").ValoreCampo, MMain.Errore) Then
                     MMain.FM.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                    Exit Sub
                 End If
 
                 If Not MMain.DB.ControllaDocumentiInSospeso(Sistema, MMain.Errore) Then
