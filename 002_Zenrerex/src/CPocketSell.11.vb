@@ -133,6 +133,7 @@ Partial Friend Class CPocketSell
                 .Tabella = tabella
                 .Commento = tabella.Commenti(0)
                 .ShowDialog()
+                .Dispose()
             End With
         Else
             FM.ResettaPopMenu()
