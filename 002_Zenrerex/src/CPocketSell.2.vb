@@ -21,6 +21,7 @@ Partial Friend Class CPocketSell
             ElseIf LCase(infofile.EstensioneFile) = EstensionePacchetto Then
                 '.bix
                 Dim zip As New Ionic.Zip.ZipFile
+                Try
 
                 ' The attachments are added before serializing because InserisciFileXEsportazione
                 ' appends their metadata to Pacchetto under "file". Serializing first would leave
@@ -44,6 +45,9 @@ Partial Friend Class CPocketSell
                 zip.Save(PercorsoFile)
                 zip.Dispose()
                 zip = Nothing
+                Finally
+                    If Not IsNothing(zip) Then zip.Dispose()
+                End Try
             ElseIf LCase(infofile.EstensioneFile) = "ec" & LCase(EstensionePacchetto) Then
                 '.ecbix - esportazione cliente
                 Dim sPacc As String = JsonConvert.SerializeObject(Pacchetto)
@@ -294,6 +298,7 @@ Partial Friend Class CPocketSell
         Try
             ' Batches the grid changes so the view refreshes once at EndDataUpdate.
             Tabella.VistaGriglia.BeginDataUpdate()
+            Try
 
             Dim NewRows As New List(Of System.Data.DataRow)
 
@@ -344,8 +349,25 @@ Partial Friend Class CPocketSell
                 End If
             Next
 
+            ' The rows that followed the focused row go back after the pasted ones.
+            For Each dr As DataRow In NewRows
+                Tabella.TabellaDati.Rows.Add(dr)
+            Next
 
-            Tabella.VistaGriglia.EndDataUpdate()
+            Dim Index As Integer = 1
+            For Each dr As DataRow In Tabella.TabellaDati.Rows
+                If dr.RowState <> DataRowState.Deleted Then
+                    If dr("ind") <> Index Then
+                        dr("ind") = Index
+                        If dr.Table.Columns.Contains("NN") Then dr("NN") = True
+                    End If
+                    Index = Index + 1
+                End If
+            Next
+
+            Finally
+                Tabella.VistaGriglia.EndDataUpdate()
+            End Try
         Catch EX As Exception
             errore.CodiceErrore = "E365"
             errore.MessaggioErrore = EX.Message
