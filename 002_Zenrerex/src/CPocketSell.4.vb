@@ -62,7 +62,7 @@ Partial Friend Class CPocketSell
     ''' <returns></returns>
     Public Function CARATTERE(Font As Newtonsoft.Json.Linq.JObject) As System.Drawing.Font
         'Prende l'oggetto Font memorizzato in un campo della tabella
-        Dim FONT_SENZA_STILE As New System.Drawing.Font(Font.Item("F").ToString, Font.Item("S").ToObject(Of Single))
+        Using FONT_SENZA_STILE As New System.Drawing.Font(Font.Item("F").ToString, Font.Item("S").ToObject(Of Single))
         'Definisce i vari stili possibili del carattere (Regular, Bold,Italic,Underline,Strikeout
         Dim STILE As Integer = 0
         ' The flag values match FontStyle: Bold 1, Italic 2, Underline 4, Strikeout 8. All of F,
@@ -74,6 +74,7 @@ Partial Friend Class CPocketSell
         'Recupera lo stile del font
         Dim STILE_PER_FONT As FontStyle = CType(STILE, FontStyle)
         Return New System.Drawing.Font(Font.Item("F").ToString, Font.Item("S").ToObject(Of Single), STILE_PER_FONT)
+        End Using
 
 
     End Function
@@ -292,10 +293,10 @@ Partial Friend Class CPocketSell
             If Not Risultato.Contains(varMatch.Value) Then
                 Risultato.Add(varMatch.Value)
             End If
-            ' Every occurrence of the match is removed before searching again, so each token is
+            ' Every whole-token occurrence of the match is removed before searching again, so each token is
             ' returned once, in order of first appearance. For example, "[a]+{b}*[a]" gives "[a]",
             ' "{b}".
-            StringaApp = Replace(StringaApp, varMatch.Value, "")
+            StringaApp = rgx.Replace(StringaApp, Function(m) If(m.Value = varMatch.Value, "", m.Value))
             varMatch = rgx.Match(StringaApp)
         End While
         Return Risultato
