@@ -245,7 +245,7 @@ Partial Class CPocketSell
             If Mid(Res(1), P, 1) = "." Then Exit While
             P -= 1
         End While
-        Res(3) = Mid(Res(1), P + 1) 'estensione file
+        Res(3) = If(P > 0, Mid(Res(1), P + 1), "") 'estensione file
         If P > 0 Then
             Res(4) = Left(Res(1), P - 1) ' nome file senza estensione
         Else
@@ -256,7 +256,7 @@ Partial Class CPocketSell
         DatPercorso.EstensioneFile = Res(3)
         DatPercorso.NomeFile = Res(4)
         DatPercorso.PercorsoFile = Res(2)
-        DatPercorso.NomeFileCompleto = DatPercorso.NomeFile & "." & DatPercorso.EstensioneFile
+        DatPercorso.NomeFileCompleto = Res(1)
         Return DatPercorso
     End Function
 
