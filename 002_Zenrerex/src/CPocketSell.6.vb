@@ -236,6 +236,7 @@ Partial Friend Class CPocketSell
         RimpiazzaCaratteri.Add("ù", "u")
         RimpiazzaCaratteri.Add("ú", "u")
         RimpiazzaCaratteri.Add("û", "u")
+        RimpiazzaCaratteri.Add("ü", "u")
         RimpiazzaCaratteri.Add("ý", "y")
         RimpiazzaCaratteri.Add("þ", "b")
         RimpiazzaCaratteri.Add("ÿ", "y")
@@ -259,7 +260,7 @@ Partial Friend Class CPocketSell
         RimpiazzaCaratteri.Add("<", "")
         RimpiazzaCaratteri.Add("=", "")
         RimpiazzaCaratteri.Add(">", "")
-        RimpiazzaCaratteri.Add("? ", "")
+        RimpiazzaCaratteri.Add("?", "")
         RimpiazzaCaratteri.Add("@", "")
         RimpiazzaCaratteri.Add("[", "")
         RimpiazzaCaratteri.Add("\", "")
@@ -419,8 +420,8 @@ Partial Friend Class CPocketSell
             _PercorsoCNP = value
 
             Try
+                If CNPRINTER IsNot Nothing AndAlso CNPRINTER.State <> ConnectionState.Closed Then CNPRINTER.Close()
                 CNPRINTER = New OleDbConnection
-                If CNPRINTER.State <> ConnectionState.Closed Then CNPRINTER.Close()
                 If File.Exists(_PercorsoCNP) Then
                     CNPRINTER.ConnectionString = "Provider= Microsoft.Jet.OLEDB.4.0;Data Source=" & _PercorsoCNP & ";Persist Security Info=False;Jet OLEDB:Database Password=" + "<DB_PASSWORD>"
                     CNPRINTER.Open()
@@ -445,8 +446,8 @@ Partial Friend Class CPocketSell
             _PercorsoMCP = value
 
             Try
+                If CNMCP IsNot Nothing AndAlso CNMCP.State <> ConnectionState.Closed Then CNMCP.Close()
                 CNMCP = New OleDbConnection
-                If CNMCP.State <> ConnectionState.Closed Then CNMCP.Close()
                 If File.Exists(_PercorsoMCP) Then
                     CNMCP.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _PercorsoMCP & ";Persist Security Info=False;Jet OLEDB:Database Password=" + "<DB_PASSWORD>"
                     CNMCP.Open()
