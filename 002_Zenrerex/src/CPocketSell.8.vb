@@ -107,6 +107,7 @@ Partial Class CPocketSell
                 Dettaglio.BLOCCAMODATT = True
                 If MMain.CE.CalcolaEspressioniDettaglio(Dettaglio, MMain.Errore) = False Then
                     Dettaglio.VisualizzaErrore(MMain.Errore.MessaggioErrore)
+                    Dettaglio.BLOCCAMODATT = False
                     Exit Sub
                 End If
                 Dettaglio.BLOCCAMODATT = False
@@ -274,7 +275,7 @@ Partial Class CPocketSell
                 Dim TestoCampo As String = ""
 
                 If Riga.Table.Columns.Contains(NomeCampoDB) Then
-                    TestoCampo = FormattaCampoTemplateMail(TipoCampo, Riga(NomeCampoDB), Maschera)
+                    TestoCampo = FormattaCampoTemplateMail(TipoCampo, If(IsDBNull(Riga(NomeCampoDB)), Nothing, Riga(NomeCampoDB)), Maschera)
                 Else
                     TestoCampo = FormattaCampoTemplateMail(TipoCampo, Nothing, Maschera)
                 End If
@@ -327,8 +328,18 @@ Partial Class CPocketSell
                             Dim ds() As String = Split(Maschera, "|")
                             ' A mask "2|it-IT" gives format "c2" in culture it-IT, so the empty
                             ' value prints as zero with two decimals in that currency.
-                            Dim Formato As String = "c" & ds(0)
-                            Dim Cult As New CultureInfo(ds(1))
+                            Dim Formato As String = "c2"
+                            Dim Cult As New CultureInfo("it-IT")
+                            If ds.Length > 1 Then
+                                Formato = "c" & ds(0)
+                                Cult = New CultureInfo(ds(1))
+                            Else
+                                Dim Dati As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Maschera)
+                                If IsNothing(Dati) = False Then
+                                    Formato = Dati.Item("ND").ToString
+                                    Cult = New CultureInfo(Dati.Item("CU1").ToString)
+                                End If
+                            End If
                             Dim Numero As Integer = 0
                             Return Numero.ToString(Formato, Cult)
                         Else
@@ -377,10 +388,9 @@ Partial Class CPocketSell
                 Case CDati.TipoCampo.Valuta
                     Dim Mask As String = "c2"
                     Dim Cultura As String = "it-IT"
-                    Dim Numero As Single = CType(Valore, Single)
+                    Dim Numero As Decimal = CType(Valore, Decimal)
                     ' Here MS is JSON with ND (format string, e.g. "c2") and CU1 (culture name),
-                    ' while the null branch splits MS as "digits|culture"; the same mask must not
-                    ' be fed to both.
+                    ' while the null branch also accepts MS as "digits|culture".
                     If Maschera <> "" Then
                         Dim Dati As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Maschera)
                         If IsNothing(Dati) = False Then
