@@ -213,7 +213,7 @@ Partial Class CPocketSell
                     ' A sub-table whose name ends with SuffissoRighe is redirected to the target
                     ' table name plus the same suffix. For example, source "A" & SuffissoRighe
                     ' goes into "B" & SuffissoRighe.
-                    If LCase(Mid(sT, Len(sT) - Len(SuffissoRighe) + 1)) = LCase(SuffissoRighe) Then
+                    If LCase(Microsoft.VisualBasic.Right(sT, Len(SuffissoRighe))) = LCase(SuffissoRighe) Then
                         NomeTabAgg = D.NomeTabella & SuffissoRighe
                     End If
 
