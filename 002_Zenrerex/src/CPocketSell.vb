@@ -48,9 +48,11 @@ Friend Partial Class CPocketSell
 
         ' Copying into a Bitmap makes the call bind to the Bitmap overload. Passing the Image as
         ' it is would call this overload again without end.
-        Dim Img As New Bitmap(ImmagineIniziale)
+        Using Img As New Bitmap(ImmagineIniziale)
 
-        ScalaImmagine = ScalaImmagine(Img, Larghezza, Altezza, SfondoBianco)
+            ScalaImmagine = ScalaImmagine(Img, Larghezza, Altezza, SfondoBianco)
+
+        End Using
 
     End Function
 
@@ -352,7 +354,7 @@ Friend Partial Class CPocketSell
 
                             For Each RigaImg As DataRow In tabImg.Rows
 
-                                If Not RigaImg(el(1)) = "" Then
+                                If Not RigaImg(el(1)).ToString = "" Then
 
 
                                     ' A row whose value is not valid JSON, or whose file cannot be
@@ -365,16 +367,14 @@ Friend Partial Class CPocketSell
                                         Dim Immaginebyte As Byte() = DB.RecuperaFile(Sistema, el(0), id)
 
                                         If Not IsNothing(Immaginebyte) Then
-                                            Dim ms As New IO.MemoryStream(Immaginebyte)
-                                            Dim img1 As Image = Image.FromStream(ms)
-                                            Dim img As Image = New Bitmap(ms)
+                                            Using ms As New IO.MemoryStream(Immaginebyte), img1 As Image = Image.FromStream(ms), img As Image = New Bitmap(ms)
 
                                             ' The target is square, so the order of the height and
                                             ' width arguments makes no difference here. Every
                                             ' thumbnail is 120x120.
-                                            Dim NewImg As Image = ScalaImmagine(img, 120, 120)
+                                            Using NewImg As Image = ScalaImmagine(img, 120, 120)
 
-                                            Dim MemImg As New IO.MemoryStream()
+                                            Using MemImg As New IO.MemoryStream()
 
                                             ' The bitmap from ScalaImmagine is an in-memory
                                             ' 32bppArgb image, so TipoImmagine picks PNG here and
@@ -385,15 +385,20 @@ Friend Partial Class CPocketSell
                                             ' prefixed with "thumb_".
                                             Dim sql As String = "UPDATE " & el(0) & " SET thumb_" & el(1) & "=@immagine WHERE GGUID='" & Replace(RigaImg("gguid").ToString, "'", "''") & "'"
 
-                                            Dim SqlImg As New OleDbCommand(sql, Sistema.CN)
+                                            Using SqlImg As New OleDbCommand(sql, Sistema.CN)
 
-                                            Dim img2 As Byte() = MemImg.GetBuffer
+                                            Dim img2 As Byte() = MemImg.ToArray
 
                                             Dim ParImg As New OleDbParameter("@immagine", SqlDbType.Image)
                                             ParImg.Value = img2
                                             SqlImg.Parameters.Add(ParImg)
 
                                             SqlImg.ExecuteNonQuery()
+
+                                            End Using
+                                            End Using
+                                            End Using
+                                            End Using
 
                                         End If
 
