@@ -66,11 +66,13 @@ Friend Class CReportScriptAZ
 
     Private Sub NavButton14_ElementClick(sender As Object, e As DevExpress.XtraBars.Navigation.NavElementEventArgs) Handles NavButton14.ElementClick
 
-        Dim frmDialog As New ColorDialog
+        Using frmDialog As New ColorDialog
 
         If (frmDialog.ShowDialog() <> DialogResult.Cancel) Then
             RC.InsertText(Str(NT.COLORE(frmDialog.Color)), True)
         End If
+
+        End Using
 
     End Sub
 
