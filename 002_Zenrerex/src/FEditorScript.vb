@@ -238,9 +238,8 @@ Partial Friend Class FEditorScript
             End If
 
 
-            ' This writes the same UTF-8 text as the TXT export; only the filter and extension
-            ' differ.
-            RC.SaveToFile(dlg.FileName, System.Text.Encoding.UTF8)
+            ' This writes the editor content in RTF format.
+            File.WriteAllText(dlg.FileName, RC.Rtf)
 
 
             Exit Sub
@@ -281,6 +280,7 @@ Partial Friend Class FEditorScript
             _pr.Margins.Bottom = 38
 
             _pr.CreateDocument(True)
+            _pr.ShowPreviewDialog()
 
             Exit Sub
 

@@ -22,8 +22,25 @@ Namespace DevExpress.XtraPrintingLinks
         Public Property PaperKind As PaperKind = PaperKind.A4
         Public Property Component As Object
 
-        ''' <summary>Builds the pages; showing or printing them is a call of its own, which the project does not make.</summary>
+        ''' <summary>Builds the pages; showing or printing them is a call of its own (ShowPreviewDialog).</summary>
         Public Sub CreateDocument(ByVal buildPagesInBackground As Boolean)
+        End Sub
+
+        ''' <summary>
+        ''' Shows the component's text on a picture of an A4 page (827 x 1169 hundredths of an inch) with the
+        ''' link's margins and orientation, so that no printer is needed.
+        ''' </summary>
+        Public Sub ShowPreviewDialog()
+            Dim Controllo As System.Windows.Forms.Control = CType(Component, System.Windows.Forms.Control)
+            Dim Larghezza As Integer = If(Landscape, 1169, 827), Altezza As Integer = If(Landscape, 827, 1169)
+            Using Pagina As New System.Drawing.Bitmap(Larghezza, Altezza), Anteprima As New System.Windows.Forms.Form With {.AutoScroll = True, .Size = New System.Drawing.Size(900, 700)}
+                Using G As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(Pagina)
+                    G.Clear(System.Drawing.Color.White)
+                    G.DrawString(Controllo.Text, Controllo.Font, System.Drawing.Brushes.Black, New System.Drawing.RectangleF(Margins.Left, Margins.Top, Larghezza - Margins.Left - Margins.Right, Altezza - Margins.Top - Margins.Bottom))
+                End Using
+                Anteprima.Controls.Add(New System.Windows.Forms.PictureBox With {.Image = Pagina, .SizeMode = System.Windows.Forms.PictureBoxSizeMode.AutoSize})
+                Anteprima.ShowDialog()
+            End Using
         End Sub
     End Class
 
