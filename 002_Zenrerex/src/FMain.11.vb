@@ -215,6 +215,7 @@ Partial Friend Class FMain
         Catch ex As Exception
             Errore.CodiceErrore = "E392A"
             Errore.MessaggioErrore = ex.Message
+            FM.VisualizzaErrore(Errore.MessaggioErrore)
         End Try
 
     End Sub
@@ -312,7 +313,10 @@ Partial Friend Class FMain
                 NT.Sistema.CN.Close()
                 DB.ElencoTabelleDB.Clear()
                 ApriDatabase(sis.NomeSistema, NT.AccountAttuale, True)
-                NT.Sistema = sis
+                If NT.Sistema IsNot sis Then
+                    If NT.Sistema.CN.State = ConnectionState.Closed Then NT.Sistema.CN.Open()
+                    DB.CaricaTabelleBase(NT.Sistema, errore)
+                End If
 
             End If
 
