@@ -11,6 +11,8 @@ Partial Friend Class FMain
 
         errore.Reset()
 
+        Dim aggiornamentoAperto As Boolean = False
+
         Try
             CercoMessaggio = True
 
@@ -23,6 +25,7 @@ Partial Friend Class FMain
             TileNavPane4.Buttons.Clear()
 
             AccordionControl1.BeginUpdate()
+            aggiornamentoAperto = True
 
             AccordionControl1.Elements.Clear()
 
@@ -217,6 +220,7 @@ Partial Friend Class FMain
                                     c.TabellaDB = MMain.DB.CreaCTabellaDB(MMain.NT.Sistema, c.NomeTabella)
                                     If IsNothing(c.TabellaDB) Then
                                         errore.MessaggioErrore = MMain.NT.TR("PROBLEMREADDATATABLE") & " " & c.NomeTabella
+                                        AccordionControl1.EndUpdate()
                                         Return False
                                     Else
                                         ' Without view permission on the table, the module is
@@ -305,6 +309,7 @@ Partial Friend Class FMain
 
                         ' Eliminated modules are still stored, and they are skipped when menu
                         ' entries are built.
+                        listadlls.Add(row("tablename") & "-" & row("formtype"))
                         Moduli.Add(c)
 
                     End If
@@ -682,6 +687,7 @@ Partial Friend Class FMain
             Next
 
             AccordionControl1.EndUpdate()
+            aggiornamentoAperto = False
 
             ' A kept options page takes priority over opening the first menu entry.
             If IsNothing(Pagineopzioni) = False Then
@@ -700,6 +706,7 @@ Partial Friend Class FMain
             ' returns False.
             errore.CodiceErrore = "E100"
             errore.MessaggioErrore = ex.Message
+            If aggiornamentoAperto Then AccordionControl1.EndUpdate()
             Return False
         End Try
 
