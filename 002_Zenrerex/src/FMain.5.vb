@@ -131,7 +131,8 @@ Partial Class FMain
                 VoceMenuAttuale = VoceDoc.Voce
                 Dim TROVATO As Boolean = False
                 For Each TabPagina As DevExpress.XtraTab.XtraTabPage In ContenitoreTAB.TabPages
-                    ' Every tab is expected to hold at least one control here.
+                    ' Tabs with no controls are skipped here.
+                    If TabPagina.Controls.Count = 0 Then Continue For
                     Dim Pagina As Control = TabPagina.Controls(0)
                     If TypeOf Pagina Is IPagina Then
                         Dim PaginaIPagina As IPagina = Pagina
@@ -417,10 +418,10 @@ Partial Class FMain
         Try
             Dim CDettaglio As CDettaglio
             CDettaglio = CaricaDettaglioSchema(NomeTabella, GGUID, GGUIDSchema, errore)
-            CDettaglio.IconaBianca = TrovaIconaBianca(NomeTabella)
             If IsNothing(CDettaglio) Then
                 Return Nothing
             Else
+                CDettaglio.IconaBianca = TrovaIconaBianca(NomeTabella)
                 Return CDettaglio
 
             End If
@@ -486,10 +487,10 @@ Partial Class FMain
         Try
             Dim CDettaglio As CDettaglioMobile
             CDettaglio = CaricaDettaglioMobile(NomeTabella, GGUID, errore)
-            CDettaglio.IconaBianca = TrovaIconaBianca(NomeTabella)
             If IsNothing(CDettaglio) Then
                 Return Nothing
             Else
+                CDettaglio.IconaBianca = TrovaIconaBianca(NomeTabella)
                 Return CDettaglio
             End If
         Catch ex As Exception
