@@ -102,12 +102,12 @@ Partial Friend Class FMain
         End If
     End Sub
     ''' <summary>
-    ''' This is called by a Timers.Timer on a pool thread. It marshals to the UI thread only while
-    ''' GiraIcona is True, so no invokes are queued after the spin stops.
+    ''' This is called by a Timers.Timer on a pool thread. It marshals to the UI thread while
+    ''' GiraIcona is True or the timer exists, so the UI thread can stop the timer after the spin ends.
     ''' </summary>
     Private Sub AnimazioneIconaSinc()
         If FM.InvokeRequired Then
-            If GiraIcona Then
+            If GiraIcona Or Not IsNothing(tricona) Then
                 Dim dr As New CallBackIconaSinc(AddressOf AnimazioneIconaSinc)
                 FM.Invoke(dr)
             End If
@@ -119,7 +119,7 @@ Partial Friend Class FMain
             Else
                 If Not GiraIcona And IsNothing(tricona) Then
                     Try
-                        tricona.Stop()
+                        If Not IsNothing(tricona) Then tricona.Stop()
                         NavButton3.Glyph = My.Resources.Resources.r1
                         ContaIcona = 1
                     Catch ex As Exception
@@ -165,6 +165,15 @@ Partial Friend Class FMain
             End If
         End If
     End Sub
+    Private Sub MostraErroreScript()
+        If Me.InvokeRequired Then
+            Me.Invoke(New CallBackIconaSinc(AddressOf MostraErroreScript))
+            Return
+        End If
+        FM.VisualizzaErrore(Errore.MessaggioErrore)
+        TableLayoutPanel2.Visible = True
+        PictureBox1.Visible = False
+    End Sub
     ''' <summary>
     ''' This runs on TRDSYNC. It returns at once while NT.SINCRONIZZO is set.
     ''' </summary>
@@ -179,6 +188,8 @@ Partial Friend Class FMain
             SezioneInAggiornamento = Nothing
 
             If Not IsNothing(tricona) Then
+                tricona.Stop()
+                tricona.Dispose()
                 tricona = Nothing
             End If
 
@@ -198,18 +209,14 @@ Partial Friend Class FMain
             ' error but does not stop the sync.
             If NT.Sistema.IndiceScript.ContainsKey("**" & NomeProgramma & "-" & 36) Then
                 If NT.Sistema.IndiceScript("**" & NomeProgramma & "-" & 36).Execute(FM, NT, DB, Errore) = False Then
-                    FM.VisualizzaErrore(Errore.MessaggioErrore)
-                    TableLayoutPanel2.Visible = True
-                    PictureBox1.Visible = False
+                    MostraErroreScript()
                 End If
             End If
 
             If NT.Sistema.IndiceScriptLUA.ContainsKey("**" & NomeProgramma & "-" & 36) Then
                 For Each S In NT.Sistema.IndiceScriptLUA("**" & NomeProgramma & "-" & 36)
                     If LUA.Esegui(S, Errore, True) = False Then
-                        FM.VisualizzaErrore(Errore.MessaggioErrore)
-                        TableLayoutPanel2.Visible = True
-                        PictureBox1.Visible = False
+                        MostraErroreScript()
                     End If
                 Next
             End If
@@ -265,7 +272,7 @@ Partial Friend Class FMain
                                 ' SezioneInAggiornamento.
                                 If TypeOf Pagina Is CAnagrafica Then
                                     SezioneInAggiornamento = Pagina
-                                    Timer2.Start()
+                                    Me.Invoke(New CallBackIconaSinc(AddressOf Timer2.Start))
                                 End If
                             End If
                         End If
@@ -275,24 +282,20 @@ Partial Friend Class FMain
 
 
             GiraIcona = False
-            SezioneInAggiornamento = Nothing
+            If Not Timer2.Enabled Then SezioneInAggiornamento = Nothing
 
             AggiornaTitoloForm()
 
             If NT.Sistema.IndiceScript.ContainsKey("**" & NomeProgramma & "-" & 37) Then
                 If NT.Sistema.IndiceScript("**" & NomeProgramma & "-" & 37).Execute(FM, NT, DB, Errore) = False Then
-                    FM.VisualizzaErrore(Errore.MessaggioErrore)
-                    TableLayoutPanel2.Visible = True
-                    PictureBox1.Visible = False
+                    MostraErroreScript()
                 End If
             End If
 
             If NT.Sistema.IndiceScriptLUA.ContainsKey("**" & NomeProgramma & "-" & 37) Then
                 For Each S In NT.Sistema.IndiceScriptLUA("**" & NomeProgramma & "-" & 37)
                     If LUA.Esegui(S, Errore, True) = False Then
-                        FM.VisualizzaErrore(Errore.MessaggioErrore)
-                        TableLayoutPanel2.Visible = True
-                        PictureBox1.Visible = False
+                        MostraErroreScript()
                     End If
                 Next
             End If
