@@ -36,6 +36,7 @@ Partial Friend Class FMain
             'Copio il form visualizzato
             Dim img As Drawing.Bitmap = New Drawing.Bitmap(TableLayoutPanel2.Width, TableLayoutPanel2.Height)
             TableLayoutPanel2.DrawToBitmap(img, New Rectangle(0, 0, TableLayoutPanel2.Width, TableLayoutPanel2.Height))
+            If IsNothing(PictureBox1.Image) = False Then PictureBox1.Image.Dispose()
             PictureBox1.Image = img
             PictureBox1.Visible = True
             TableLayoutPanel2.Visible = False
@@ -81,6 +82,7 @@ Partial Friend Class FMain
                     If NT.Sistema.Amministratore = True Then
                         Dim FB As New FSpaziofinito With {.CodiceErrore = errore.CodiceErrore, .Tipo = FSpaziofinito.TipoFinito.Cloud}
                         FB.ShowDialog()
+                        FB.Dispose()
                     End If
                 End If
                 TableLayoutPanel2.Visible = True
@@ -264,6 +266,10 @@ Partial Friend Class FMain
         Catch ex As Exception
             errore.CodiceErrore = "E102"
             errore.MessaggioErrore = ex.Message
+            Me.VisualizzaAttesa("", "") = False
+            TableLayoutPanel2.Visible = True
+            PictureBox1.Visible = False
+            Return False
         End Try
 
         Return True
@@ -298,10 +304,10 @@ Partial Friend Class FMain
 
                                 Dim Righe() As DataRow = Tabella.Select("gguid='" & Riga("gguid") & "'")
                                 If Righe.Count > 0 Then
-                                    ' A matching row whose eli still equals the page's Cestino is
-                                    ' overwritten in place. Otherwise it has left the current view
-                                    ' and is removed.
-                                    If Riga("eli") = Anagrafica.Cestino Then
+                                    ' A matching row whose arc and eli still equal the page's
+                                    ' NumeroArchivio and Cestino is overwritten in place. Otherwise
+                                    ' it has left the current view and is removed.
+                                    If Riga("arc") = Anagrafica.NumeroArchivio And Riga("eli") = Anagrafica.Cestino Then
                                         'ricarica solo la riga
                                         For Each R As DataRow In Righe
                                             ' The same DataRow instance is skipped, because
