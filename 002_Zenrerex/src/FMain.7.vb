@@ -210,14 +210,14 @@ Partial Friend Class FMain
                 If ApriOpzione = True Then
                     ApriOpzioni()
                     'riapro le opzioni se non ho cambiare qualcosa
-                    If RicostruisciPagine = True Then
+                    If RicostruisciPagine = True AndAlso Not IsNothing(PaginaOpzioni) Then
                         If PaginaOpzioni.CaricaOpzioni(errore) = False Then
                             FM.VisualizzaErrore(errore.MessaggioErrore)
                         End If
                     End If
                 ElseIf RiapriReport = True Then
                     ApriReport()
-                    If PaginaReport.CaricaReport(errore) = False Then
+                    If Not IsNothing(PaginaReport) AndAlso PaginaReport.CaricaReport(errore) = False Then
                         FM.VisualizzaErrore(errore.MessaggioErrore)
                     End If
                 ElseIf RiapriMyIxrirex = True Then

@@ -40,6 +40,7 @@ Partial Friend Class FMain
                 tb.Controls.Add(PaginaOpzioni)
                 ContenitoreTAB.SelectedTabPage = tb
             Else
+                PaginaOpzioni = Nothing
                 FM.VisualizzaErrore(Errore.MessaggioErrore)
             End If
         End If
@@ -255,13 +256,14 @@ Partial Friend Class FMain
         ' opened.
         Dim aut As Boolean = False
         If Not NT.AccountMCP(NT.AccountAttuale).UtenteRegistrato Then
-            Dim lff As New FLoginServer()
-            lff.ShowDialog()
-            If lff.UtenteConfermato Then
-                aut = True
-            Else
-                Exit Sub
-            End If
+            Using lff As New FLoginServer()
+                lff.ShowDialog()
+                If lff.UtenteConfermato Then
+                    aut = True
+                Else
+                    Exit Sub
+                End If
+            End Using
 
         End If
 
@@ -330,6 +332,7 @@ Partial Friend Class FMain
         Else
             PaginaReport = New CElencoReport()
             If PaginaReport.CaricaReport(Errore) = False Then
+                PaginaReport = Nothing
                 FM.VisualizzaErrore(Errore.MessaggioErrore)
                 Exit Sub
             End If
