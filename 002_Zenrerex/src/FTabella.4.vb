@@ -438,6 +438,7 @@ Partial Friend Class FTabella
         If FS.ChiusoConX = False Then
             RigaEditor.Properties.Value = RigaEditor.Properties.Value & "[" & FS.RigaSelezionata("nomecampo") & "]"
         End If
+        FS.Dispose()
 
     End Sub
 
@@ -461,6 +462,7 @@ Partial Friend Class FTabella
             R.Properties.Value = F.Testo.Text
             VGridControl1.EndDataUpdate()
         End If
+        F.Dispose()
     End Sub
 
 End Class
