@@ -380,7 +380,7 @@ Module MMain
             If ETrovati = False Then ' caso infrequente
                 Dim comando As OleDb.OleDbCommand = NT.CNMCP.CreateCommand
                 comando.CommandText = "DELETE FROM MCP"
-                Dim RecordCanc As Integer = comando.ExecuteReader.RecordsAffected
+                Dim RecordCanc As Integer = comando.ExecuteNonQuery()
                 NT.AccountMCP.Clear()
             End If
 
@@ -422,6 +422,7 @@ Module MMain
             AvviaMain.Start()
         Catch ex As Exception
             MsgBox(ex.Message, 48, NomeProgramma)
+            End
         End Try
 
         Dim FormSplash = New FSplash
