@@ -54,7 +54,7 @@ Partial Friend Class CDati
             End If
         Next
 
-        Return Replace(Maschera, MaskCodice, Format(ValoreContatore, FormatCodice), 1)
+        Return Replace(Maschera, MaskCodice, Format(ValoreContatore, FormatCodice), 1, 1)
 
     End Function
 
