@@ -6,8 +6,8 @@
 Friend Class CCondizione
 
     ''' <summary>
-    ''' The codes stored in CO, in the order of Etichette. Code 7 holds when the value lies strictly
-    ''' between V1 and V2, code 8 when it lies between V2 and V1 included, as both readers check them.
+    ''' The codes stored in CO, in the order of Etichette. Code 7 (between) holds when the value lies
+    ''' strictly between V1 and V2, code 8 (not between) where code 7 fails, as all readers check them.
     ''' </summary>
     Public Enum TipoCondizioniTrigger
         Nessuna = 0

@@ -69,7 +69,7 @@ Partial Friend Class CDati
                                                 If Not ((r.Item(Item.Item("TAQTA").ToString)) <= CDbl(NT.CONVI(Item.Item("VAL1").ToString)) Or (r.Item(Item.Item("TAQTA").ToString)) >= CDbl(NT.CONVI(Item.Item("VAL2").ToString))) Then
                                                 Else : RowsDel.Add(r) : Continue For : End If
                                             Case 8 'Non compreso tra valori V1-V2
-                                                If Not ((r.Item(Item.Item("TAQTA").ToString)) > CDbl(NT.CONVI(Item.Item("VAL1").ToString)) Or (r.Item(Item.Item("TAQTA").ToString)) < CDbl(NT.CONVI(Item.Item("VAL2").ToString))) Then
+                                                If Not ((r.Item(Item.Item("TAQTA").ToString)) > CDbl(NT.CONVI(Item.Item("VAL1").ToString)) And (r.Item(Item.Item("TAQTA").ToString)) < CDbl(NT.CONVI(Item.Item("VAL2").ToString))) Then
                                                 Else : RowsDel.Add(r) : Continue For : End If
                                             Case 9 'Contiene
                                                 If DB.ConvertiValoreRigaInStringa(Sistema, Tabella.Columns(Item.Item("TAQTA").ToString), r.Item(Item.Item("TAQTA").ToString), False).Contains(Item.Item("VAL1").ToString) = False Then : RowsDel.Add(r) : End If

@@ -622,9 +622,9 @@ Partial Friend Class CDati
                                     Exit For
                                 End If
                             Case 8
-                                ' Code 8 passes when V2 <= value <= V1, so V1 is the upper bound
-                                ' here. For example, V1=10 and V2=5 accept 5 through 10.
-                                If Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo > CDbl(MMain.NT.CONVI(CDbl(c("V1").ToString()))) Or Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo < CDbl(MMain.NT.CONVI(CDbl(c("V2").ToString()))) Then
+                                ' Code 8 passes where code 7 fails. For example, V1=5 and V2=10
+                                ' accept 5, 10 and 11 but reject 6.
+                                If Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo > CDbl(MMain.NT.CONVI(CDbl(c("V1").ToString()))) And Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo < CDbl(MMain.NT.CONVI(CDbl(c("V2").ToString()))) Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
