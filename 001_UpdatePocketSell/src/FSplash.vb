@@ -35,6 +35,7 @@ Public Class FSplash
         EseguibileAttuale = PercorsoProgramma & NomeEXE & ".exe"
         PercorsoVecchieVer = PercorsoProgramma & "oldversions\" & NTID().ToString & "\"
 
+        File.Copy(FileNuovo, EseguibileAttuale & ".tmp", True)
         ' The main program ends right after starting the updater and may still hold its exe.
         For Tentativo As Integer = 1 To 20
             Try
@@ -48,7 +49,7 @@ Public Class FSplash
             End Try
         Next
 
-        File.Copy(FileNuovo, EseguibileAttuale, True)
+        File.Move(EseguibileAttuale & ".tmp", EseguibileAttuale)
         File.Delete(FileNuovo)
         File.WriteAllText(PercorsoProgramma & "DESCUPDATE.txt", Descrizione)
     End Sub

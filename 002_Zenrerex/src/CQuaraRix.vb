@@ -470,8 +470,7 @@ Partial Friend Class CPocketSell
 
                 'Copio UPOK.EXE
                 If IO.File.Exists(PercorsoTempUpdate & "upok.ol1") Then
-                    IO.File.Delete(PercorsoProgramma & "upok.exe")
-                    IO.File.Copy(PercorsoTempUpdate & "upok.ol1", PercorsoProgramma & "upok.exe")
+                    IO.File.Copy(PercorsoTempUpdate & "upok.ol1", PercorsoProgramma & "upok.exe", True)
                     IO.File.Delete(PercorsoTempUpdate & "upok.ol1")
 
                     Dim Trovato As Boolean = False
