@@ -180,7 +180,7 @@ Partial Class CDati
                         ' Percentage, decimal and currency editors are all CalcEdits. Their tag
                         ' prefixes ("P", "n", culture name) keep them from being confused with
                         ' each other.
-                        If (calc.Tag = "##" & MascheraPercentuale & "##") Then
+                        If (calc.Tag = "##P" & nd & "##") Then
                             R.Properties.RowEdit = calc
                             tr = True
                             Exit For
@@ -188,7 +188,7 @@ Partial Class CDati
                     Next
                     If (tr = False) Then
                         Dim Calc As RepositoryItemCalcEdit = New RepositoryItemCalcEdit()
-                        Calc.Tag = "##" & MascheraPercentuale & "##"
+                        Calc.Tag = "##P" & nd & "##"
                         Calc.Mask.MaskType = MaskType.Numeric
                         Calc.Mask.EditMask = MascheraPercentuale
                         Calc.Mask.UseMaskAsDisplayFormat = True
