@@ -30,9 +30,8 @@ Partial Friend Class CDati
                     M = "n" & Parametri.Item("ND").ToString
                 End If
                 If FormattaValore Then
-                    ' CSng limits precision to about seven significant digits, and the separators
-                    ' come from the current thread culture.
-                    CampoStringa = CSng(ValoreCampo).ToString(M)
+                    ' The separators come from the current thread culture.
+                    CampoStringa = CDbl(ValoreCampo).ToString(M)
                 Else
                     ' Mid from position 2 drops the format letter, so "n3" gives 3 decimals. ND
                     ' must hold a whole number, otherwise Int throws here.
@@ -72,7 +71,7 @@ Partial Friend Class CDati
                     M = "n" & Parametri.Item("ND").ToString
                 End If
                 If FormattaValore Then
-                    CampoStringa = CSng(ValoreCampo).ToString(M)
+                    CampoStringa = CDbl(ValoreCampo).ToString(M)
                 Else
                     Dim nd As Integer = Int(Mid(M, 2))
                     CampoStringa = Replace(Math.Round(Val(Replace(ValoreCampo, ",", ".")), nd).ToString, ",", ".")

@@ -362,9 +362,7 @@ Partial Class CPocketSell
                     Dim Mask As String = "n2"
                     If Maschera <> "" Then Mask = Maschera
 
-                    ' Values go through Single, which keeps about 7 significant digits:
-                    ' 12345678.91 prints as 12345680.
-                    Dim Numero As Single = CType(Valore, Single)
+                    Dim Numero As Double = CType(Valore, Double)
                     If Numero = 0 Then
                         Return ""
                     Else
@@ -378,7 +376,7 @@ Partial Class CPocketSell
                     ' prints as 12.5 percent with those decimals.
                     If Mask = "P0" Then Mask = "P"
 
-                    Dim Numero As Single = CType(Valore, Single)
+                    Dim Numero As Double = CType(Valore, Double)
                     If Numero = 0 Then
                         Return ""
                     Else
