@@ -389,7 +389,7 @@ Partial Friend Class CDati
                                         End If
                                     Next
                                     'ABBIV
-                                    For Each tp As JObject In splt("DAT")("ABBIV")
+                                    For Each tp As JObject In If(splt("DAT")("ABBIV"), New JArray)
                                         If InStr(UCase(tp("FROM").ToString()), UCase("[" & Operazione("NC") & "]")) > 0 Then
                                             tp("FROM") = Replace(tp("FROM").ToString(), "[" & Operazione("NC") & "]", "")
                                         End If
@@ -424,7 +424,7 @@ Partial Friend Class CDati
                             findElement = True
                             While (findElement = True)
                                 findElement = False
-                                For Each tp As JObject In splt("DAT")("ABBIV")
+                                For Each tp As JObject In If(splt("DAT")("ABBIV"), New JArray)
                                     If UCase(NT.NPAR(tp("TO").ToString())) = UCase(Operazione("NC")) Then
                                         CType(splt("DAT")("ABBIV"), JArray).Remove(tp)
                                         findElement = True
