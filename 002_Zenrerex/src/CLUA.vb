@@ -2267,7 +2267,7 @@ salto1:
         Public Sub setvalue(value As Object)
             If IsNothing(Campo) = False Then
                 Dim val As Object = value
-                If Campo.TipoCampo = CDati.TipoCampo.Data Then
+                If Campo.TipoCampo = CDati.TipoCampo.Data AndAlso Not IsNothing(value) Then
                     Dim CDataRecuperata As Double = CDbl(value)
                     Dim Inizio As New DateTime(1970, 1, 1, 0, 0, 0, 0)
                     val = Inizio.AddSeconds(CDataRecuperata)
