@@ -918,6 +918,8 @@ Friend Class CStampa
                                 End If
 
                                 TestoBase.TextFields.Remove(campo, True)
+                                ContinuoPag = True
+                                Exit For
                             End If
                             If Mid(campo.Name, 1, 2) = "<p" Then
                                 If Not ModalitaContinua Then
@@ -926,9 +928,9 @@ Friend Class CStampa
                                     campo.Text = ""
                                 End If
                                 TestoBase.TextFields.Remove(campo, True)
+                                ContinuoPag = True
+                                Exit For
                             End If
-                            ContinuoPag = True
-                            Exit For
                         End If
                     End If
                 Next
