@@ -1361,7 +1361,7 @@ Friend Class CStampa
                                     End If
                                     If Sbianca Then Valore = Nothing
 
-                                    If IsNothing(Valore) Then
+                                    If IsNothing(Valore) OrElse IsDBNull(Valore) Then
                                         Select Case CampoD
                                             'Campo testo
                                             Case CDati.TipoCampo.Elenco,
