@@ -136,7 +136,9 @@ Partial Class CDati
                     If Riga.Item(CampoTestuale.NomeCampo) <> "" Then
                         gguidfileold = (Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Riga.Item(CampoTestuale.NomeCampo))).Item("gguidfile").ToString
                         If Tabella.ElencoTEMPFile.ContainsKey(gguidfileold) Then
+                            Dim GGUIDRifOLDPrec As String = Tabella.ElencoTEMPFile(gguidfileold).GGUIDRifOLD
                             Tabella.ElencoTEMPFile.Remove(gguidfileold)
+                            If GGUIDRifOLDPrec <> "" Then gguidfileold = GGUIDRifOLDPrec
                         End If
                     End If
 
@@ -371,7 +373,9 @@ Partial Class CDati
                     If Riga.Item(CampoTestuale.NomeCampo) <> "" Then
                         gguidfileold = (Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Riga.Item(CampoTestuale.NomeCampo))).Item("gguidfile").ToString
                         If Tabella.ElencoTEMPFile.ContainsKey(gguidfileold) Then
+                            Dim GGUIDRifOLDPrec As String = Tabella.ElencoTEMPFile(gguidfileold).GGUIDRifOLD
                             Tabella.ElencoTEMPFile.Remove(gguidfileold)
+                            If GGUIDRifOLDPrec <> "" Then gguidfileold = GGUIDRifOLDPrec
                         End If
                     End If
 
@@ -476,7 +480,9 @@ Partial Class CDati
                 If Riga.Item(CampoTestuale.NomeCampo) <> "" Then
                     gguidfileold = (Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Riga.Item(CampoTestuale.NomeCampo))).Item("gguidfile").ToString
                     If Tabella.ElencoTEMPFile.ContainsKey(gguidfileold) Then
+                        Dim GGUIDRifOLDPrec As String = Tabella.ElencoTEMPFile(gguidfileold).GGUIDRifOLD
                         Tabella.ElencoTEMPFile.Remove(gguidfileold)
+                        If GGUIDRifOLDPrec <> "" Then gguidfileold = GGUIDRifOLDPrec
                     End If
                 End If
 
