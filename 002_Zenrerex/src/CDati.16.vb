@@ -366,7 +366,7 @@ Partial Class CDati
                     ImgFile = New MemoryStream
 
                     ImgThumb.Save(ImgFile, NT.TipoImmagine(ImgThumb))
-                    Riga.Item("thumb_" & CampoTestuale.NomeCampo) = ImgFile.GetBuffer
+                    Riga.Item("thumb_" & CampoTestuale.NomeCampo) = ImgFile.ToArray
 
                     FileGUID = Guid.NewGuid.ToString
 
@@ -473,7 +473,7 @@ Partial Class CDati
                 Tabella = Vista.Tag
                 ImgFile = New MemoryStream
                 ImgMem.Save(ImgFile, NT.TipoImmagine(ImgMem))
-                Riga.Item("thumb_" & CampoTestuale.NomeCampo) = ImgFile.GetBuffer
+                Riga.Item("thumb_" & CampoTestuale.NomeCampo) = ImgFile.ToArray
 
                 FileGUID = Guid.NewGuid.ToString
 
@@ -593,7 +593,7 @@ Partial Class CDati
                 ImgThumbStream = New MemoryStream
                 ImgThumb.Save(ImgThumbStream, NT.TipoImmagine(ImgThumb))
 
-                Riga.Item("thumb_" & CampoTestuale.NomeCampo) = ImgThumbStream.GetBuffer
+                Riga.Item("thumb_" & CampoTestuale.NomeCampo) = ImgThumbStream.ToArray
                 Riga.Item("NN") = True
 
                 If Not Tabella.ElencoTEMPFile.ContainsKey(Ridictonario.Item("gguidfile").ToString) Then

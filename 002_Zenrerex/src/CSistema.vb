@@ -1450,7 +1450,7 @@ Class CSistema
                         Dim im As Image
                         im = File
                         im.Save(ms, MMain.NT.TipoImmagine(im))
-                        b = ms.GetBuffer
+                        b = ms.ToArray
                     End If
                     Dim ft As New OleDb.OleDbParameter("@f", SqlDbType.Image)
                     ft.Value = b
@@ -1485,7 +1485,7 @@ Class CSistema
                     Dim im As Image
                     im = File
                     im.Save(ms, MMain.NT.TipoImmagine(im))
-                    b = ms.GetBuffer
+                    b = ms.ToArray
                 Else
                     b = File
                 End If

@@ -270,7 +270,7 @@ Friend Class CStampa
                                         Dim mstream As New IO.MemoryStream
                                         Dim myImage As Drawing.Image = New Bitmap(Immagine)
                                         myImage.Save(mstream, MMain.NT.TipoImmagine(myImage))
-                                        Dim imgT1 As Byte() = mstream.GetBuffer
+                                        Dim imgT1 As Byte() = mstream.ToArray
                                         Dim prmImmagine As New OleDbParameter("@immagine", SqlDbType.Image)
                                         prmImmagine.Value = imgT1
                                         cmdImmagine.Parameters.Add(prmImmagine)
