@@ -362,7 +362,7 @@ Partial Class CDati
 
                     Tabella = Vista.Tag
                     ImgMem = New Bitmap(OFD.FileName)
-                    ImgThumb = NT.ScalaImmagine(New Bitmap(OFD.FileName), 120, 120)
+                    ImgThumb = NT.ScalaImmagine(ImgMem, 120, 120)
                     ImgFile = New MemoryStream
 
                     ImgThumb.Save(ImgFile, NT.TipoImmagine(ImgThumb))
@@ -558,6 +558,7 @@ Partial Class CDati
                 Dim f As New FImmagine
                 f.PictureEdit1.Image = ImgMem
                 f.ShowDialog()
+                f.Dispose()
 
             Case "SCARICAIMMAGINESI"
 
@@ -625,6 +626,7 @@ Partial Class CDati
 
                 f.PictureEdit1.Image = ImgMem
                 f.ShowDialog()
+                f.Dispose()
 
         End Select
 

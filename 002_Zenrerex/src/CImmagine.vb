@@ -488,6 +488,7 @@ Class CImmagine
                                 Dim FI As New FImmagine
                                 FI.PictureEdit1.Image = TextEdit1.Image
                                 FI.ShowDialog()
+                                FI.Dispose()
                             End If
                             Exit Sub
                         Else
@@ -553,6 +554,7 @@ Class CImmagine
                     Dim FI As New FImmagine
                     FI.PictureEdit1.Image = fotodasalvare
                     FI.ShowDialog()
+                    FI.Dispose()
                 End If
 
             ' Choosing No leaves the field and the pending file list unchanged.

@@ -548,6 +548,7 @@ Partial Class CPocketSell
                 FSC.Commento = e.Item.Tag(2)
 
                 FSC.ShowDialog()
+                FSC.Dispose()
 
             ElseIf Oggetto = "AGGIORNAESPRESSIONI" Then
 

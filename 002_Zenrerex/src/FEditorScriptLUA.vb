@@ -177,8 +177,9 @@ Partial Friend Class FEditorScriptLUA
     End Sub
 
     Private Sub NavButton4_ElementClick(sender As Object, e As DevExpress.XtraBars.Navigation.NavElementEventArgs) Handles NavButton4.ElementClick
-        Dim Dialogo As New ColorDialog
-        If Dialogo.ShowDialog() <> DialogResult.Cancel Then RC.InsertText(NT.COLORE(Dialogo.Color).ToString, True)
+        Using Dialogo As New ColorDialog
+            If Dialogo.ShowDialog() <> DialogResult.Cancel Then RC.InsertText(NT.COLORE(Dialogo.Color).ToString, True)
+        End Using
     End Sub
 
     Private Sub RC_KeyDown(sender As Object, e As KeyEventArgs) Handles RC.KeyDown
