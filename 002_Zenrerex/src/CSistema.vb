@@ -1538,7 +1538,7 @@ Class CSistema
         Try
             Dim dbcommand As OleDb.OleDbCommand = CN.CreateCommand
             dbcommand.CommandText = StringaSQL
-            Dim nrecord As Integer = dbcommand.ExecuteReader.RecordsAffected
+            Dim nrecord As Integer = dbcommand.ExecuteNonQuery()
             If BloccaSinc = False Then
                 MMain.DB.DASINCRONIZZARE = True
             End If
