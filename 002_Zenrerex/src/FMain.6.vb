@@ -259,7 +259,7 @@ Partial Friend Class FMain
                         ' Dashboards refresh for every changed table. The welcome page never
                         ' refreshes. Other pages refresh only when their module table matches.
                         If TypeOf Pagina Is CDashBoard Then
-                            TryCast(Pagina, CDashBoard).AggiornaDati(tabella)
+                            Me.Invoke(New MethodInvoker(Sub() TryCast(Pagina, CDashBoard).AggiornaDati(tabella)))
 
                         Else
 
