@@ -90,8 +90,11 @@ Public Class SchedaTests
                 Dim Immagine As CImmagine = D.ElencoCampi("foto").Controllo
                 CType(Controlli(Immagine.TextEdit1).OfType(Of Button).First(Function(B) B.Tag Is Immagine.TextEdit1.Properties.ContextButtons(0)), Button).PerformClick()
                 Assert.True(D.MODATT)
+                ' Two assigned users (ids separated by "|"): the note row is stamped with both.
+                D.ElencoCampi("uta").ValoreCampo = "1|2"
                 D.BottoneSalva.PerformClick()
                 Assert.Equal(NT.TR("SAVECOMPLETE"), D.LabelStato.Text)
+                Assert.Equal("1|2", NT.Sistema.Tabella("SELECT uta FROM note").Rows(0)(0))
                 Dim G As String = D.GGUID
                 D.BottoneChiudi.PerformClick()
                 Assert.Empty(FormAttivi)
@@ -104,6 +107,11 @@ Public Class SchedaTests
                 Assert.Equal("chiuso", Riga(D, "stato")(True))
                 Assert.Equal({"prima riga"}, D.TabelleAggiuntive("note").TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) R("testo")))
                 Assert.Equal(New Size(40, 30), CType(D.ElencoCampi("foto").Controllo, CImmagine).TextEdit1.Image.Size)
+
+                ' Duplicated as the card's DUPLICA action does (offered with a Pro licence only): the copy has the note row.
+                Dim Copia = NT.DuplicaDettaglio(D, "clienti", "", Errore)
+                Assert.True(Copia IsNot Nothing, Errore.MessaggioErrore)
+                Assert.Equal({"prima riga"}, Copia.TabelleAggiuntive("note").TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) R("testo")))
 
                 ' Changed, and its window closed: it asks whether to save (yes).
                 Scrivi(D, "nome", "Luigi")
