@@ -130,6 +130,11 @@ Public Class DashboardTests
                               SQL("INSERT INTO so_notifications (gguid,utc,notificationtitle,notificationdescription,[date],[read]) VALUES (@p0,@p1,@p2,@p3,@p4,0)", "n1", "mario", "Ordinare", "farina", Today)
                               SQL("INSERT INTO so_notifications (gguid,utc,notificationtitle,notificationdescription,[date],[read]) VALUES (@p0,@p1,@p2,@p3,@p4,1)", "n2", "mario", "Letto", "", Today)
                               Dim D = ApriCruscotto(fm)
+                              ' Two months ago (LAST2MONTH) counts the sale of two months ago, not last month's.
+                              SQL("INSERT INTO vendite (gguid,prodotto,importo,data) VALUES (@p0,@p1,@p2,@p3)", "v4", "Pane", 1, Today.AddMonths(-2))
+                              SQL("INSERT INTO vendite (gguid,prodotto,importo,data) VALUES (@p0,@p1,@p2,@p3)", "v5", "Pane", 1, Today.AddMonths(-1))
+                              Assert.Equal("1", CType(Aggiungi(D, 0, "INDICATOREWIDGET", "TABLE", "vendite", "DATEFIELD", "Data", "PERIOD", NT.TR("LAST2MONTH")), CDIndicatore).GaugeControl1.Gauges(0).Text)
+                              SQL("DELETE FROM vendite WHERE gguid IN ('v4','v5')")
                               Menu(D, 0, "12Q")
                               Assert.Equal(9, D.Pannelli.Count)
                               Aggiungi(D, 0, "ISTOGRAMMAWIDGET", "TABLE", "vendite", "GROUP", "Prodotto", "FIELD", "Importo")
@@ -174,6 +179,10 @@ Public Class DashboardTests
                                Dim T = CType(Aggiungi(D, 1, "TESTOWIDGET"), CDTesto)
                                Assert.Equal("prima", T.MemoEdit1.Text)
                                T.MemoEdit1.Text = "seconda"
+                               ' A new grid shape keeps the typed text, in its file and in the widget.
+                               Menu(D, 0, "12Q")
+                               Assert.Equal("seconda", File.ReadAllText(Appunti))
+                               Assert.Equal("seconda", CType(D.Pannelli(1).Controls(0), CDTesto).MemoEdit1.Text)
                                Aggiungi(D, 2, "BOTTONI")
                                Menu(D, 3, "NESSUNWIDGET")
                            End Sub)

@@ -96,8 +96,9 @@ Public Class ParametriTabellaTests
                                          T.SimpleButton4.PerformClick()
                                      End Sub)
         Passi.Add(GetType(FEspressioni), Regola("nomecampo", "[doppio]", "valori", "[eta]*2"))
-        Passi.Add(GetType(FTrigger), Regola("nomecampo", "[nome]", "stringasql", "SELECT eta FROM clienti WHERE nome='[nome]'", "abbinamenti", Nothing))
-        Passi.Add(GetType(FEditorRegole), Regola("FROM", "[eta]", "TO", "[eta]"))
+        Passi.Add(GetType(FTrigger), Regola("nomecampo", "[nome]", "stringasql", "SELECT eta FROM clienti WHERE nome='[nome]'", "abbinamenti", Nothing, "condizioni", Nothing))
+        ' The trigger's condition, in its own dialog: doppio not between 10 and 20.
+        Passi.Add(GetType(FEditorRegole), Sub(f) If f.Text.EndsWith(NT.TR("CONDITIONS")) Then Regola("C", "[doppio]", "CO", NT.TR("NOTBETWEEN"), "V1", "10", "V2", "20")(f) Else Regola("FROM", "[eta]", "TO", "[eta]")(f))
         Passi.Add(GetType(FEditorAbbinamento), Sub(f)
                                                    CType(f, FEditorAbbinamento).Testo.Text = "[nome]"
                                                    CType(f, FEditorAbbinamento).SimpleButton1.PerformClick()
@@ -138,6 +139,18 @@ Public Class ParametriTabellaTests
                                  SchedaTests.Scrivi(D, "nome", "Mario")
                                  Assert.Equal(21, CDbl(SchedaTests.Riga(D, "eta")(True)))
                                  Assert.Equal(42, CDbl(SchedaTests.Riga(D, "doppio")(True)))
+                                 ' Its condition: doppio at 15 keeps it from firing (eta is cleared), at 5 it fires.
+                                 SchedaTests.Scrivi(D, "doppio", 15D)
+                                 Assert.Equal(0, CDbl(SchedaTests.Riga(D, "eta")(True)))
+                                 SchedaTests.Scrivi(D, "doppio", 5D)
+                                 Assert.Equal(21, CDbl(SchedaTests.Riga(D, "eta")(True)))
+                                 ' One more expression, which cannot be computed while eta is 0: after it fails once, the card still computes doppio.
+                                 Assert.True(COpzioni.EseguiSQL("UPDATE so_tables SET expressions=@p0 WHERE tablename='clienti'", {"[{""key"":""[doppio]"",""exp"":""1+100%[eta]""},{""key"":""[doppio]"",""exp"":""[eta]*2""}]"}, Errore, "T4"), Errore.MessaggioErrore)
+                                 Assert.True(DB.CaricaTabelleBase(NT.Sistema, Errore), Errore.MessaggioErrore)
+                                 D = SchedaTests.Apri("")
+                                 SchedaTests.Scrivi(D, "eta", 0D)
+                                 SchedaTests.Scrivi(D, "eta", 4D)
+                                 Assert.Equal(8, CDbl(SchedaTests.Riga(D, "doppio")(True)))
                                  f.Close()
                              End Sub}})
     End Sub
