@@ -17,8 +17,8 @@ Friend Class CCondizione
         Campo_Costante_minore_uguale = 4
         Campo_Costante_maggiore = 5
         Campo_Costante_maggiore_uguale = 6
-        Campo_Costante_non_compreso = 7
-        Campo_Costante_compreso = 8
+        Campo_Costante_compreso = 7
+        Campo_Costante_non_compreso = 8
         Campo_Costante_contiene = 9
     End Enum
 

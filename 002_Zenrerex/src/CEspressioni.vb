@@ -165,12 +165,12 @@ Friend Class CEspressioni
                                 condizioniSod = False
                                 Exit For
                             End If
-                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_non_compreso
+                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_compreso
                             If (Riga(MMain.NT.NPAR(condizione.Item("C").ToString)) <= CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V1").ToString))) Or Riga(MMain.NT.NPAR(condizione.Item("C").ToString)) >= CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V2").ToString)))) Then
                                 condizioniSod = False
                                 Exit For
                             End If
-                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_compreso
+                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_non_compreso
                             If (Riga(MMain.NT.NPAR(condizione.Item("C").ToString)) > CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V1").ToString))) And Riga(MMain.NT.NPAR(condizione.Item("C").ToString)) < CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V2").ToString)))) Then
                                 condizioniSod = False
                                 Exit For
@@ -304,12 +304,12 @@ Friend Class CEspressioni
                                 condizioniSod = False
                                 Exit For
                             End If
-                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_non_compreso
+                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_compreso
                             If (Dettaglio.ElencoCampi(MMain.NT.NPAR(condizione.Item("C").ToString)).ValoreCampo <= CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V1").ToString))) Or Dettaglio.ElencoCampi(MMain.NT.NPAR(condizione.Item("C").ToString)).ValoreCampo >= CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V2").ToString)))) Then
                                 condizioniSod = False
                                 Exit For
                             End If
-                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_compreso
+                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_non_compreso
                             If (Dettaglio.ElencoCampi(MMain.NT.NPAR(condizione.Item("C").ToString)).ValoreCampo > CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V1").ToString))) And Dettaglio.ElencoCampi(MMain.NT.NPAR(condizione.Item("C").ToString)).ValoreCampo < CDbl(MMain.NT.CONVI(CDbl(condizione.Item("V2").ToString)))) Then
                                 condizioniSod = False
                                 Exit For
