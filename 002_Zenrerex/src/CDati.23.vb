@@ -584,51 +584,51 @@ Partial Friend Class CDati
                     For Each c As Newtonsoft.Json.Linq.JObject In T("cond")
                         'CONTROLLO FORMALE DEL DATO
                         Select Case CInt(c("CO"))
-                            Case 1
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_uguale
                                 If MMain.DB.ConvertiValoreCampoInStringa(Sistema, Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())), Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo, True) <> c("V1").ToString() Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
-                            Case 2
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_diverso
                                 If MMain.DB.ConvertiValoreCampoInStringa(Sistema, Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())), Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo, True) = c("V1").ToString() Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
-                            Case 3
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_minore
                                 If Not (Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo < CDbl(MMain.NT.CONVI(CDbl(c("V1").ToString())))) Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
-                            Case 4
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_minore_uguale
                                 If Not (Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo <= CDbl(MMain.NT.CONVI(CDbl(c("V1").ToString())))) Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
-                            Case 5
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_maggiore
                                 If Not (Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo > CDbl(MMain.NT.CONVI(CDbl(c("V1").ToString())))) Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
-                            Case 6
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_maggiore_uguale
                                 If Not (Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo >= CDbl(MMain.NT.CONVI(CDbl(c("V1").ToString())))) Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
-                            Case 7
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_compreso
                                 ' Code 7 passes only strictly between V1 and V2. For example, V1=5
                                 ' and V2=10 accept 6 but reject 5 and 10.
                                 If Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo <= CDbl(MMain.NT.CONVI(CDbl(c("V1").ToString()))) Or Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo >= CDbl(MMain.NT.CONVI(CDbl(c("V2").ToString()))) Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
-                            Case 8
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_non_compreso
                                 ' Code 8 passes where code 7 fails. For example, V1=5 and V2=10
                                 ' accept 5, 10 and 11 but reject 6.
                                 If Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo > CDbl(MMain.NT.CONVI(CDbl(c("V1").ToString()))) And Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo < CDbl(MMain.NT.CONVI(CDbl(c("V2").ToString()))) Then
                                     RitornoTrigger = False
                                     Exit For
                                 End If
-                            Case 9
+                            Case CCondizione.TipoCondizioniTrigger.Campo_Costante_contiene
                                 If Not MMain.DB.ConvertiValoreCampoInStringa(Sistema, Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())), Dettaglio.ElencoCampi(MMain.NT.NPAR(c("C").ToString())).ValoreCampo, True).Contains(c("V1").ToString()) Then
                                     RitornoTrigger = False
                                     Exit For

@@ -344,37 +344,37 @@ Partial Friend Class CDati
                             If Trigger("cond").Count > 0 Then
                                 For Each Condizione As JObject In Trigger("cond")
                                     Select Case CInt(Condizione("CO"))
-                                        Case 1
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_uguale
                                             If MMain.DB.ConvertiValoreRigaInStringa(Sistema, Tabella.TabellaDati.Columns(MMain.NT.NPAR(Condizione("C").ToString)), Riga(MMain.NT.NPAR(Condizione("C").ToString)), True) <> Condizione("V1").ToString Then
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
                                             End If
-                                        Case 2
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_diverso
                                             If MMain.DB.ConvertiValoreRigaInStringa(Sistema, Tabella.TabellaDati.Columns(MMain.NT.NPAR(Condizione("C").ToString)), Riga(MMain.NT.NPAR(Condizione("C").ToString)), True) = Condizione("V1").ToString Then
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
                                             End If
-                                        Case 3
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_minore
                                             If Not Riga(MMain.NT.NPAR(Condizione("C").ToString)) < CDbl(MMain.NT.CONVI(Condizione("V1").ToString)) Then
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
                                             End If
-                                        Case 4
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_minore_uguale
                                             If Not Riga(MMain.NT.NPAR(Condizione("C").ToString)) <= CDbl(MMain.NT.CONVI(Condizione("V1").ToString)) Then
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
                                             End If
-                                        Case 5
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_maggiore
                                             If Not Riga(MMain.NT.NPAR(Condizione("C").ToString)) > CDbl(MMain.NT.CONVI(Condizione("V1").ToString)) Then
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
                                             End If
-                                        Case 6
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_maggiore_uguale
                                             If Not Riga(MMain.NT.NPAR(Condizione("C").ToString)) >= CDbl(MMain.NT.CONVI(Condizione("V1").ToString)) Then
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
                                             End If
-                                        Case 7
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_compreso
                                             ' Case 7 needs V1 < value < V2, both ends excluded:
                                             ' with V1=10 and V2=20, 15 passes while 10 and 20
                                             ' fail.
@@ -383,7 +383,7 @@ Partial Friend Class CDati
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
                                             End If
-                                        Case 8
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_non_compreso
                                             ' Case 8 holds where case 7 fails: with V1=10 and V2=20,
                                             ' 10, 20 and 21 pass while 15 fails.
                                             If Riga(MMain.NT.NPAR(Condizione("C").ToString)) > CDbl(MMain.NT.CONVI(Condizione("V1").ToString)) And
@@ -391,7 +391,7 @@ Partial Friend Class CDati
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
                                             End If
-                                        Case 9
+                                        Case CCondizione.TipoCondizioniTrigger.Campo_Costante_contiene
                                             If MMain.DB.ConvertiValoreRigaInStringa(Sistema, Tabella.TabellaDati.Columns(MMain.NT.NPAR(Condizione("C").ToString)), Riga(MMain.NT.NPAR(Condizione("C").ToString)), True).Contains(Condizione("V1").ToString) = False Then
                                                 RigaNondeveIniziareTrigger = False
                                                 Exit For
