@@ -44,13 +44,13 @@ Friend Partial Class CPocketSell
         End Set
     End Property
 
-    Public Function ScalaImmagine(ImmagineIniziale As Image, Altezza As Integer, Larghezza As Integer, Optional SfondoBianco As Boolean = False) As Bitmap
+    Public Function ScalaImmagine(ImmagineIniziale As Image, Larghezza As Integer, Altezza As Integer, Optional SfondoBianco As Boolean = False) As Bitmap
 
         ' Copying into a Bitmap makes the call bind to the Bitmap overload. Passing the Image as
         ' it is would call this overload again without end.
         Using Img As New Bitmap(ImmagineIniziale)
 
-            ScalaImmagine = ScalaImmagine(Img, Larghezza, Altezza, SfondoBianco)
+            ScalaImmagine = ScalaImmagine(Img, Altezza, Larghezza, SfondoBianco)
 
         End Using
 
