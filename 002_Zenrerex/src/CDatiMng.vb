@@ -317,7 +317,6 @@ Partial Friend Class CDati
                     If temp.Tipo = CTEMPFile.TipoFile.Immagine Then
                         If Not IsNothing(temp.Thumb) Then
                             Dim img As Image
-                            Dim imm As New MemoryStream
                             img = NT.ScalaImmagine(temp.Thumb, 120, 120, False)
                             Try
                                 If Not Sistema.SalvaFile("UPDATE " & Dettaglio.NomeTabella & " SET thumb_" & temp.NomeCampo & "=@f WHERE GGUID='" & NT.CONVAP(Dettaglio.ElencoCampi("gguid").ValoreCampo) & "'", CDati.CTEMPFile.TipoFile.Immagine, img, Dettaglio.ElencoCampi("gguid").ValoreCampo, True, errore) Then

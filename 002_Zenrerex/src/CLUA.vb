@@ -2367,7 +2367,6 @@ salto1:
                 zf.AddFile(file.FullName)
                 Using zippedFileStream As New System.IO.MemoryStream()
                     zf.Save(zippedFileStream)
-                    zippedFileStream.ToArray()
                     Return Convert.ToBase64String(zippedFileStream.ToArray())
                 End Using
             End Using

@@ -62,7 +62,6 @@ Partial Friend Class CPocketSell
     ''' <returns></returns>
     Public Function CARATTERE(Font As Newtonsoft.Json.Linq.JObject) As System.Drawing.Font
         'Prende l'oggetto Font memorizzato in un campo della tabella
-        Using FONT_SENZA_STILE As New System.Drawing.Font(Font.Item("F").ToString, Font.Item("S").ToObject(Of Single))
         'Definisce i vari stili possibili del carattere (Regular, Bold,Italic,Underline,Strikeout
         Dim STILE As Integer = 0
         ' The flag values match FontStyle: Bold 1, Italic 2, Underline 4, Strikeout 8. All of F,
@@ -74,7 +73,6 @@ Partial Friend Class CPocketSell
         'Recupera lo stile del font
         Dim STILE_PER_FONT As FontStyle = CType(STILE, FontStyle)
         Return New System.Drawing.Font(Font.Item("F").ToString, Font.Item("S").ToObject(Of Single), STILE_PER_FONT)
-        End Using
 
 
     End Function
