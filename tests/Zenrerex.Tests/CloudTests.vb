@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json.Linq
 
-' Cloud databases (issue 23), through the server stand-in (stubs/Server) run as a child process on a
+' Cloud databases, through the server stand-in (stubs/Server) run as a child process on a
 ' free port of this machine. Two installations of the program: the harness has one program folder, so
 ' each installation's Data\ (its accounts in MCP.mdb and its copy of the databases) is set aside and
 ' put back in turn; each runs the program through MMain.Main with its own account and files.

@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 Imports DevExpress.XtraBars.Alerter
 Imports Newtonsoft.Json.Linq
 
-' The online services (issue 22): each test starts the server stand-in (stubs/Server) on a free
+' The online services: each test starts the server stand-in (stubs/Server) on a free
 ' loopback port with a data folder of its own, and ZENREREX_SERVER points the program at it.
 Public Class OnlineTests
 

@@ -1,6 +1,6 @@
 Imports DevExpress.XtraBars
 
-' Packages (issue 17): a database's structure and data exported from the main window or the database
+' Packages: a database's structure and data exported from the main window or the database
 ' list, installed into a new empty database through the Help menu or the command line, and undone.
 Public Class PacchettiTests
 

@@ -2,7 +2,7 @@ Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraVerticalGrid
 Imports Newtonsoft.Json.Linq
 
-' A table's parameters (issue 18): FTabella opened from the options page, each of its dialogs
+' A table's parameters: FTabella opened from the options page, each of its dialogs
 ' changing its part, saved by OK, read again after a restart and applied by a record card.
 Public Class ParametriTabellaTests
 

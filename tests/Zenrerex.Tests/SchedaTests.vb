@@ -3,7 +3,7 @@ Imports DevExpress.XtraEditors.Controls
 Imports DevExpress.XtraVerticalGrid
 Imports Newtonsoft.Json.Linq
 
-' The record card (issue 15): opened from the main window, filled through its own controls, saved,
+' The record card: opened from the main window, filled through its own controls, saved,
 ' reopened, changed and deleted through the program's own save and delete paths.
 Public Class SchedaTests
 
