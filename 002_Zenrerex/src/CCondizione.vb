@@ -1,6 +1,6 @@
 ''' <summary>
 ''' A condition of a trigger, {C: "[field]", CO: code, V1, V2}: the trigger runs only when all its
-''' conditions hold (CEspressioni for read triggers, CDati.23 and .27 for write triggers). FTrigger
+''' conditions hold (CEspressioni for read triggers, CDati.SalvataggioDettaglio and .SalvataggioTabella for write triggers). FTrigger
 ''' and FTriggerW edit the list under the column Colonna gives.
 ''' </summary>
 Friend Class CCondizione

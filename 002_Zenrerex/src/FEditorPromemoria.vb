@@ -1,7 +1,7 @@
 ''' <summary>
 ''' A table's reminder templates {DES, CDATA, CTITLE, CDESC}: the new-reminder menu of its rows
 ''' offers each one, pre-filling the reminder's date field, title and description
-''' (CPocketSell.9 and .10). FTabella reads the rows back when PromemoriaCorretti.
+''' (CPocketSell.ClickDestro and .ComandiPopup). FTabella reads the rows back when PromemoriaCorretti.
 ''' </summary>
 Friend Class FEditorPromemoria
 

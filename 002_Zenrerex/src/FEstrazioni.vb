@@ -2,7 +2,7 @@ Imports Newtonsoft.Json.Linq
 
 ''' <summary>
 ''' A table's extractions: when a card is saved, the rows of one of its additional tables (FROM) are
-''' grouped (GRUP) and summed (SUM) into the table TO, rebuilt each time when R is 1 (CDati.23).
+''' grouped (GRUP) and summed (SUM) into the table TO, rebuilt each time when R is 1 (CDati.SalvataggioDettaglio).
 ''' FTabella reads the rows back when EstrazioniCorrette.
 ''' </summary>
 Friend Class FEstrazioni

@@ -3,8 +3,8 @@ Imports Newtonsoft.Json
 ''' <summary>
 ''' A table's value allocators {DES, DAT}: a card's value is split over the rows of the table TAA,
 ''' its fields CDP, CRIP, CVP, PAP on this table and CDA, CVA, PAA on TAA, with the pairings ABBI
-''' and ABBIV (the card's allocator panel; CSistema.CaricaConfermeRipartitori and CDati.6, .8, .9
-''' read DAT too). The grid shows DAT's keys as columns; OK puts them together into "imposta",
+''' and ABBIV (the card's allocator panel; CSistema.CaricaConfermeRipartitori and CDati.CampoEliminabile,
+''' .ArchivioCestino, .EliminazioneDefinitiva read DAT too). The grid shows DAT's keys as columns; OK puts them together into "imposta",
 ''' which FTabella reads back when RipartitoriCorretti.
 ''' </summary>
 Friend Class FRipartitori

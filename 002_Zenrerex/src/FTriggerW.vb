@@ -1,6 +1,6 @@
 ''' <summary>
 ''' A table's write triggers: when a card is saved and the conditions hold, the SQL runs with the
-''' card's [field] values (CDati.23; CDati.27 for the rows of a table). FTabella reads the rows back
+''' card's [field] values (CDati.SalvataggioDettaglio; CDati.SalvataggioTabella for the rows of a table). FTabella reads the rows back
 ''' when TriggerCorretti.
 ''' </summary>
 Friend Class FTriggerW

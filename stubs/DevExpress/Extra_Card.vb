@@ -1,5 +1,5 @@
 ' Stand-in for DevExpress (DevExpress.XtraEditors): part of the DevExpress stand-in, written from the
-' project's calls. Members the record card's code (CDati.18: typing into a lookup) calls that the
+' project's calls. Members the record card's code (CDati.SottoTabella: typing into a lookup) calls that the
 ' editors' stand-in lacks.
 
 Namespace DevExpress.XtraEditors
