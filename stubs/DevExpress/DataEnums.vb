@@ -1,6 +1,5 @@
 ' Stand-in for DevExpress (DevExpress.Data): part of the DevExpress stand-in, written from the project's calls.
-' Declared by part 2 (grids, pivot grid): the grid's column sort order and the pivot grid's summary kinds.
-' The project's files never name them, so part 1 (which owns DevExpress.Data) has no reason to write them.
+' The grid's column sort order and the pivot grid's summary kinds.
 
 Namespace DevExpress.Data
     Public Enum ColumnSortOrder

@@ -1,5 +1,5 @@
 ' Stand-in for DevExpress (DevExpress.XtraEditors.BarCodeControl): part of the DevExpress stand-in, written from
-' the project's calls. Declared by part 3 (barcodes) because part 1 has not got it; it may move to part 1's files.
+' the project's calls.
 ' It draws its text, plainly, on its back colour: the symbology is kept but no bars are coded.
 Imports DevExpress.XtraEditors.Controls
 Imports DevExpress.XtraPrinting.BarCode

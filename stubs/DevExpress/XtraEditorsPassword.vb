@@ -1,5 +1,5 @@
 ' Stand-in for DevExpress (DevExpress.XtraEditors): members the start forms (FInputBox, FStart, FSplash,
-' FSceltaSuVGriglia) use that the rest of the stand-in lacks, to be folded into XtraEditors*.vb.
+' FSceltaSuVGriglia) use that the rest of the stand-in lacks.
 Imports DevExpress.XtraEditors.Repository
 Namespace DevExpress.XtraEditors.Repository
     Partial Public Class RepositoryItemTextEdit

@@ -1,7 +1,7 @@
 ' Stand-in for DevExpress (DevExpress.XtraCharts, DevExpress.XtraGauges): the charts and gauges the
-' dashboard widgets (CDGrafico*, CDObbiettivoR, CDIndicatore) use, to be folded into the charts and
-' gauges part. Plain controls that draw the values they are given: bars, lines or pie slices of a
-' series' points; a round scale filled up to its value; a digital display of a text.
+' dashboard widgets (CDGrafico*, CDObbiettivoR, CDIndicatore) use. Plain controls that draw the values
+' they are given: bars, lines or pie slices of a series' points; a round scale filled up to its value;
+' a digital display of a text.
 Imports System.Collections.ObjectModel
 Imports System.Drawing.Drawing2D
 
