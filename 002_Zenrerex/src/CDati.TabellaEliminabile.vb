@@ -114,7 +114,7 @@ Partial Friend Class CDati
                             If UCase(rowSel("tablename")) = UCase(TableName) Then
                                 Dim _param As Dictionary(Of String, Object)
                                 _param = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(rowSel("param"))
-                                If rowSel("formtype") = 4 Then
+                                If rowSel("formtype") = TipoModulo.Documento Then
                                     errore.CodiceErrore = "E246"
                                     errore.MessaggioErrore = MMain.NT.TR("NODELETETABLE3") '"This table can not be deleted becouse is the master of a repetitive tavle.")
                                     Return False

@@ -142,13 +142,13 @@ Partial Friend Class FMain
             Dim hodlladisplayeble As Boolean = False
 
             For Each row As DataRow In dttable.Rows
-                If row.RowState <> DataRowState.Deleted AndAlso row("formtype") <> 0 Then
+                If row.RowState <> DataRowState.Deleted AndAlso row("formtype") <> CDati.TipoModulo.Nessuno Then
                     hodlladisplayeble = True
-                    If (row("formtype") <> 1 And row("formtype") <> -1) AndAlso listadlls.Contains(row("tablename") & "-" & row("formtype")) Then
+                    If (row("formtype") <> CDati.TipoModulo.DashBoard And row("formtype") <> CDati.TipoModulo.DLL) AndAlso listadlls.Contains(row("tablename") & "-" & row("formtype")) Then
                         hodlladisplayeble = False
                     End If
                     Dim chiaveesterna As String = ""
-                    If row("formtype") = -1 Then
+                    If row("formtype") = CDati.TipoModulo.DLL Then
                         hodlladisplayeble = False
                         Dim lista As New List(Of String)(NT.Sistema.ListaSezioniEsterne.Keys)
                         For Each dllname As String In lista
