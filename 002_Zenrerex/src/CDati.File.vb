@@ -93,6 +93,17 @@ Partial Friend Class CDati
     End Function
 
     ''' <summary>
+    ''' Drops the pending load GGUIDFile from Elenco and returns the guid that a new load replaces: the one
+    ''' that pending load had replaced, if any, so that the saved original is still removed by the save.
+    ''' </summary>
+    Public Function TogliFileInSospeso(Elenco As Dictionary(Of String, CTEMPFile), GGUIDFile As String) As String
+        If Not Elenco.ContainsKey(GGUIDFile) Then Return GGUIDFile
+        Dim Precedente As String = Elenco(GGUIDFile).GGUIDRifOLD
+        Elenco.Remove(GGUIDFile)
+        Return If(Precedente <> "", Precedente, GGUIDFile)
+    End Function
+
+    ''' <summary>
     ''' Looks for content in lo_file first, then in the disk archive. Returns Nothing when nothing
     ''' is found or on error, and sets MMain.Errore only for errors.
     ''' </summary>

@@ -135,11 +135,7 @@ Partial Class CDati
 
                     If Riga.Item(CampoTestuale.NomeCampo) <> "" Then
                         gguidfileold = (Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Riga.Item(CampoTestuale.NomeCampo))).Item("gguidfile").ToString
-                        If Tabella.ElencoTEMPFile.ContainsKey(gguidfileold) Then
-                            Dim GGUIDRifOLDPrec As String = Tabella.ElencoTEMPFile(gguidfileold).GGUIDRifOLD
-                            Tabella.ElencoTEMPFile.Remove(gguidfileold)
-                            If GGUIDRifOLDPrec <> "" Then gguidfileold = GGUIDRifOLDPrec
-                        End If
+                        gguidfileold = TogliFileInSospeso(Tabella.ElencoTEMPFile, gguidfileold)
                     End If
 
                     Dim ElencoFile As New Dictionary(Of String, String)
@@ -372,11 +368,7 @@ Partial Class CDati
 
                     If Riga.Item(CampoTestuale.NomeCampo) <> "" Then
                         gguidfileold = (Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Riga.Item(CampoTestuale.NomeCampo))).Item("gguidfile").ToString
-                        If Tabella.ElencoTEMPFile.ContainsKey(gguidfileold) Then
-                            Dim GGUIDRifOLDPrec As String = Tabella.ElencoTEMPFile(gguidfileold).GGUIDRifOLD
-                            Tabella.ElencoTEMPFile.Remove(gguidfileold)
-                            If GGUIDRifOLDPrec <> "" Then gguidfileold = GGUIDRifOLDPrec
-                        End If
+                        gguidfileold = TogliFileInSospeso(Tabella.ElencoTEMPFile, gguidfileold)
                     End If
 
                     Dim ElencoFile As New Dictionary(Of String, String)
@@ -479,11 +471,7 @@ Partial Class CDati
 
                 If Riga.Item(CampoTestuale.NomeCampo) <> "" Then
                     gguidfileold = (Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Riga.Item(CampoTestuale.NomeCampo))).Item("gguidfile").ToString
-                    If Tabella.ElencoTEMPFile.ContainsKey(gguidfileold) Then
-                        Dim GGUIDRifOLDPrec As String = Tabella.ElencoTEMPFile(gguidfileold).GGUIDRifOLD
-                        Tabella.ElencoTEMPFile.Remove(gguidfileold)
-                        If GGUIDRifOLDPrec <> "" Then gguidfileold = GGUIDRifOLDPrec
-                    End If
+                    gguidfileold = TogliFileInSospeso(Tabella.ElencoTEMPFile, gguidfileold)
                 End If
 
                 Dim ElencoFile As New Dictionary(Of String, String)

@@ -52,12 +52,7 @@ Friend Class CFile
                 Case 0
                     Dim OFD As New OpenFileDialog With {.Filter = MMain.NT.TR("FILEOFLOAD"), .Title = MMain.NT.TR("SELECTFILEOFLOAD")}
                     If OFD.ShowDialog <> DialogResult.OK OrElse OFD.FileName = "" Then Exit Sub
-                    Dim Vecchio As String = GGUIDFile
-                    If Dettaglio.ElencoTEMPFile.ContainsKey(Vecchio) Then
-                        Dim GGUIDRifOLDPrec As String = Dettaglio.ElencoTEMPFile(Vecchio).GGUIDRifOLD
-                        Dettaglio.ElencoTEMPFile.Remove(Vecchio)
-                        If GGUIDRifOLDPrec <> "" Then Vecchio = GGUIDRifOLDPrec
-                    End If
+                    Dim Vecchio As String = MMain.DB.TogliFileInSospeso(Dettaglio.ElencoTEMPFile, GGUIDFile)
                     Dim Nuovo As String = Guid.NewGuid.ToString
                     Dim Nome As String = MMain.NT.SmontaPercorso(OFD.FileName).NomeFileCompleto
                     Dettaglio.ElencoTEMPFile.Add(Nuovo, New CDati.CTEMPFile With {.Operazione = CDati.CTEMPFile.TipoOperazione.Inserimento, .Tipo = CDati.CTEMPFile.TipoFile.File,

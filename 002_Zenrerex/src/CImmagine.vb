@@ -423,11 +423,7 @@ Class CImmagine
 
                             ' Only the latest load for this field stays pending. The replaced guid
                             ' is carried forward in GGUIDRifOLD of the new entry.
-                            If Me.Dettaglio.ElencoTEMPFile.ContainsKey(OLDGuidFile) Then
-                                Dim GGUIDRifOLDPrec As String = Me.Dettaglio.ElencoTEMPFile(OLDGuidFile).GGUIDRifOLD
-                                Me.Dettaglio.ElencoTEMPFile.Remove(OLDGuidFile)
-                                If GGUIDRifOLDPrec <> "" Then OLDGuidFile = GGUIDRifOLDPrec
-                            End If
+                            OLDGuidFile = MMain.DB.TogliFileInSospeso(Me.Dettaglio.ElencoTEMPFile, OLDGuidFile)
                         End If
                         Dim dd As New Dictionary(Of String, String)
                         dd.Add("gguidfile", GFS)
