@@ -9,6 +9,20 @@ Imports System.Net
 
 Partial Friend Class CPocketSell
 
+    ''' <summary>Numbers ind 1, 2, ... in the order the rows stand in the table, marking each changed row NN.</summary>
+    Private Sub RinumeraRighe(Tabella As CTabella)
+        Dim Index As Integer = 1
+        For Each riga As DataRow In Tabella.TabellaDati.Rows
+            If riga.RowState <> DataRowState.Deleted Then
+                If riga("ind") <> Index Then
+                    riga("ind") = Index
+                    riga("NN") = True
+                End If
+                Index = Index + 1
+            End If
+        Next
+    End Sub
+
     Public Function IncollaRigheTabella(Tabella As CTabella, ByRef errore As CErrore) As Boolean
 
 
@@ -83,16 +97,7 @@ Partial Friend Class CPocketSell
                 Next
             End If
 
-            Dim Index As Integer = 1
-            For Each riga As DataRow In Tabella.TabellaDati.Rows
-                If riga.RowState <> DataRowState.Deleted Then
-                    If riga("ind") <> Index Then
-                        riga("ind") = Index
-                        riga("NN") = True
-                    End If
-                    Index = Index + 1
-                End If
-            Next
+            RinumeraRighe(Tabella)
 
             If Not (Tabella.ForzaRicalcoloEspressioni(errore)) Then Return False
 
@@ -156,16 +161,7 @@ Partial Friend Class CPocketSell
                 Next
             End If
 
-            Dim Index As Integer = 1
-            For Each riga As DataRow In Tabella.TabellaDati.Rows
-                If riga.RowState <> DataRowState.Deleted Then
-                    If riga("ind") <> Index Then
-                        riga("ind") = Index
-                        riga("NN") = True
-                    End If
-                    Index = Index + 1
-                End If
-            Next
+            RinumeraRighe(Tabella)
 
             If Not (Tabella.ForzaRicalcoloEspressioni(errore)) Then Return False
 

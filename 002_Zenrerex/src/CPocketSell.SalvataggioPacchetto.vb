@@ -354,16 +354,7 @@ Partial Friend Class CPocketSell
                 Tabella.TabellaDati.Rows.Add(dr)
             Next
 
-            Dim Index As Integer = 1
-            For Each dr As DataRow In Tabella.TabellaDati.Rows
-                If dr.RowState <> DataRowState.Deleted Then
-                    If dr("ind") <> Index Then
-                        dr("ind") = Index
-                        If dr.Table.Columns.Contains("NN") Then dr("NN") = True
-                    End If
-                    Index = Index + 1
-                End If
-            Next
+            RinumeraRighe(Tabella)
 
             Finally
                 Tabella.VistaGriglia.EndDataUpdate()
