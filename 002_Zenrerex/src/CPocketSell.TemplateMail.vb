@@ -312,6 +312,15 @@ Partial Class CPocketSell
         Return Testo
     End Function
 
+    ''' <summary>Reads a currency mask's JSON, ND (format string) and CU1 (culture name), into Formato and Cultura.</summary>
+    Private Sub LeggiMascheraValuta(Maschera As String, ByRef Formato As String, ByRef Cultura As String)
+        Dim Dati As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Maschera)
+        If IsNothing(Dati) = False Then
+            Formato = Dati.Item("ND").ToString
+            Cultura = Dati.Item("CU1").ToString
+        End If
+    End Sub
+
     Private Function FormattaCampoTemplateMail(Tipo As CDati.TipoCampo, Valore As Object, Maschera As String) As String
         Dim Testo As String = ""
 
@@ -329,19 +338,15 @@ Partial Class CPocketSell
                             ' A mask "2|it-IT" gives format "c2" in culture it-IT, so the empty
                             ' value prints as zero with two decimals in that currency.
                             Dim Formato As String = "c2"
-                            Dim Cult As New CultureInfo("it-IT")
+                            Dim Cultura As String = "it-IT"
                             If ds.Length > 1 Then
                                 Formato = "c" & ds(0)
-                                Cult = New CultureInfo(ds(1))
+                                Cultura = ds(1)
                             Else
-                                Dim Dati As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Maschera)
-                                If IsNothing(Dati) = False Then
-                                    Formato = Dati.Item("ND").ToString
-                                    Cult = New CultureInfo(Dati.Item("CU1").ToString)
-                                End If
+                                LeggiMascheraValuta(Maschera, Formato, Cultura)
                             End If
                             Dim Numero As Integer = 0
-                            Return Numero.ToString(Formato, Cult)
+                            Return Numero.ToString(Formato, New CultureInfo(Cultura))
                         Else
                             Return Format(0, Maschera)
                         End If
@@ -389,13 +394,7 @@ Partial Class CPocketSell
                     Dim Numero As Decimal = CType(Valore, Decimal)
                     ' Here MS is JSON with ND (format string, e.g. "c2") and CU1 (culture name),
                     ' while the null branch also accepts MS as "digits|culture".
-                    If Maschera <> "" Then
-                        Dim Dati As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(Maschera)
-                        If IsNothing(Dati) = False Then
-                            Mask = Dati.Item("ND").ToString
-                            Cultura = Dati.Item("CU1").ToString
-                        End If
-                    End If
+                    If Maschera <> "" Then LeggiMascheraValuta(Maschera, Mask, Cultura)
 
                     ' A stored zero prints as "", while a missing value prints a formatted zero in
                     ' the branch above.
