@@ -420,8 +420,7 @@ Partial Friend Class CDati
                                             End If
                                         End If
                                     Next
-                                    If extr("DAT")("ABBIV") IsNot Nothing Then
-                                    For Each elem As JObject In extr("DAT")("ABBIV")
+                                    For Each elem As JObject In If(extr("DAT")("ABBIV"), New JArray)
                                         If UCase(MMain.NT.NPAR(elem("TO").ToString)) = UCase(NomeCampo) Then
                                             If Not Estrai Then
                                                 errore.MessaggioErrore = Replace(MMain.NT.TR("NODELETEFIELD6"), "*C*", NomeCampo) & riga("tablename")
@@ -438,7 +437,6 @@ Partial Friend Class CDati
                                             End If
                                         End If
                                     Next
-                                    End If
                                 End If
                             End If
                         Next

@@ -323,7 +323,7 @@ Partial Friend Class CDati
                                     Return False
                                 End If
                             Finally
-                                If img IsNot Nothing AndAlso img IsNot temp.Thumb Then img.Dispose()
+                                img.Dispose()
                             End Try
                         End If
                     End If

@@ -119,7 +119,6 @@ Partial Friend Class FMain
             Else
                 If Not GiraIcona And IsNothing(tricona) Then
                     Try
-                        If Not IsNothing(tricona) Then tricona.Stop()
                         NavButton3.Glyph = My.Resources.Resources.r1
                         ContaIcona = 1
                     Catch ex As Exception
