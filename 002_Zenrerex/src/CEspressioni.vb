@@ -186,7 +186,7 @@ Friend Class CEspressioni
             If condizioniSod Then 'se tutte le condizioni sono soddisfatte
                 Dim sql = Trigger.Item("sql").ToString
                 If sql <> "" Then
-                    If Not InserisciValoriCampi(Dettaglio, Tabella, Riga, sql, TipoFunzione.Nessuna, errore, False, False) Then
+                    If Not InserisciValoriCampi(Dettaglio, Tabella, Riga, sql, TipoFunzione.Nessuna, errore, True, False) Then
                         Return False
                     End If
                     'Ordinamento per indice
@@ -338,7 +338,7 @@ Friend Class CEspressioni
             If condizioniSod Then 'se tutte le condizioni sono soddisfatte
                 Dim sql = Trigger.Item("sql").ToString
                 If sql <> "" Then
-                    If Not InserisciValoriCampi(Dettaglio, Nothing, Nothing, sql, TipoFunzione.Nessuna, errore, False, False) Then
+                    If Not InserisciValoriCampi(Dettaglio, Nothing, Nothing, sql, TipoFunzione.Nessuna, errore, True, False) Then
                         Return False
                     End If
                     'Ordinamento per indice
@@ -817,7 +817,7 @@ Friend Class CEspressioni
                                 If PerEspressione Then
                                     If Not IsNumeric(ValoreSTR) Then ValoreSTR = "0"
                                 End If
-                                Stringa = Replace(Stringa, codice, ValoreSTR)
+                                Stringa = Replace(Stringa, codice, If(PerSQL, MMain.DB.PreparaCampoXSQL(Dettaglio.ElencoCampi(CampoBD).TipoCampo, MMain.NT.Sistema.TipoDB, Dettaglio.ElencoCampi(CampoBD).ValoreCampo), ValoreSTR))
                             Else
                                 Stringa = Replace(Stringa, codice, "0")
                             End If

@@ -96,7 +96,7 @@ Public Class ParametriTabellaTests
                                          T.SimpleButton4.PerformClick()
                                      End Sub)
         Passi.Add(GetType(FEspressioni), Regola("nomecampo", "[doppio]", "valori", "[eta]*2"))
-        Passi.Add(GetType(FTrigger), Regola("nomecampo", "[nome]", "stringasql", "SELECT eta FROM clienti WHERE nome='[nome]'", "abbinamenti", Nothing, "condizioni", Nothing))
+        Passi.Add(GetType(FTrigger), Regola("nomecampo", "[nome]", "stringasql", "SELECT eta FROM clienti WHERE nome=[nome]", "abbinamenti", Nothing, "condizioni", Nothing))
         ' The trigger's condition, in its own dialog: doppio not between 10 and 20.
         Passi.Add(GetType(FEditorRegole), Sub(f) If f.Text.EndsWith(NT.TR("CONDITIONS")) Then Regola("C", "[doppio]", "CO", NT.TR("NOTBETWEEN"), "V1", "10", "V2", "20")(f) Else Regola("FROM", "[eta]", "TO", "[eta]")(f))
         Passi.Add(GetType(FEditorAbbinamento), Sub(f)
@@ -144,6 +144,14 @@ Public Class ParametriTabellaTests
                                  Assert.Equal(0, CDbl(SchedaTests.Riga(D, "eta")(True)))
                                  SchedaTests.Scrivi(D, "doppio", 5D)
                                  Assert.Equal(21, CDbl(SchedaTests.Riga(D, "eta")(True)))
+                                 ' A name with a quote is looked up as well.
+                                 SchedaTests.Scrivi(D, "nome", "D'Amico")
+                                 SchedaTests.Scrivi(D, "eta", 30D)
+                                 D.BottoneSalva.PerformClick()
+                                 D.BottoneChiudi.PerformClick()
+                                 D = SchedaTests.Apri("")
+                                 SchedaTests.Scrivi(D, "nome", "D'Amico")
+                                 Assert.Equal(30, CDbl(SchedaTests.Riga(D, "eta")(True)))
                                  ' One more expression, which cannot be computed while eta is 0: after it fails once, the card still computes doppio.
                                  Assert.True(COpzioni.EseguiSQL("UPDATE so_tables SET expressions=@p0 WHERE tablename='clienti'", {"[{""key"":""[doppio]"",""exp"":""1+100%[eta]""},{""key"":""[doppio]"",""exp"":""[eta]*2""}]"}, Errore, "T4"), Errore.MessaggioErrore)
                                  Assert.True(DB.CaricaTabelleBase(NT.Sistema, Errore), Errore.MessaggioErrore)
