@@ -189,6 +189,7 @@ Partial Class CDati
                         Dim TEMPFile As CDati.CTEMPFile
 
                         Tanella = Vista.Tag
+                        FileGUID = TogliFileInSospeso(Tanella.ElencoTEMPFile, FileGUID)
                         TEMPFile = New CDati.CTEMPFile
 
                         TEMPFile.NomeFileIniziale = ""
@@ -424,6 +425,7 @@ Partial Class CDati
                         Dim TEMPFile As CDati.CTEMPFile
 
                         Tanella = Vista.Tag
+                        FileGUID = TogliFileInSospeso(Tanella.ElencoTEMPFile, FileGUID)
                         TEMPFile = New CDati.CTEMPFile
 
                         TEMPFile.NomeFileIniziale = ""

@@ -63,7 +63,9 @@ Public Class TabellaTests
     <Fact>
     Public Sub EditableListChecksRequiredFieldsFillsCountersAndRecalculatesExpressions()
         Azzera()
-        Esegui(AvvioTests.PrimaInstallazione(
+        Dim Allegato As String = IO.Path.Combine(IO.Path.GetTempPath(), "allegato.txt")
+        IO.File.WriteAllText(Allegato, "testo")
+        Dim P = AvvioTests.PrimaInstallazione(
             Sub(fm)
                 Dim Contatore As String = Guid.NewGuid.ToString
                 Assert.True(COpzioni.InserisciRiga("so_counters", New Dictionary(Of String, Object) From {
@@ -73,7 +75,8 @@ Public Class TabellaTests
                 Dim Nome = ModuloDiProva.Campo(CDati.TipoCampo.Testo, "nome", "Nome")
                 Nome.Obbligatorio = True
                 ModuloDiProva.Crea(CDati.TipoModulo.Tabella, Nome, Numero, ModuloDiProva.Campo(CDati.TipoCampo.NumeroVirgola, "quantita"),
-                                   ModuloDiProva.Campo(CDati.TipoCampo.NumeroVirgola, "prezzo"), ModuloDiProva.Campo(CDati.TipoCampo.NumeroVirgola, "totale"))
+                                   ModuloDiProva.Campo(CDati.TipoCampo.NumeroVirgola, "prezzo"), ModuloDiProva.Campo(CDati.TipoCampo.NumeroVirgola, "totale"),
+                                   ModuloDiProva.Campo(CDati.TipoCampo.File, "allegato"))
                 Assert.True(COpzioni.EseguiSQL("UPDATE so_tables SET expressions=@p0 WHERE tablename='attivita'", {"[{""key"":""[totale]"",""exp"":""[quantita]*[prezzo]""}]"}, Errore, "T4"), Errore.MessaggioErrore)
                 Assert.True(DB.CaricaTabelleBase(NT.Sistema, Errore), Errore.MessaggioErrore)
                 Assert.True(fm.GeneraMenu(True, Errore), Errore.MessaggioErrore)
@@ -99,13 +102,24 @@ Public Class TabellaTests
                 Assert.Equal(42, CInt(NT.Sistema.Tabella("SELECT countervalue FROM so_counters WHERE gguid=@p0", Contatore).Rows(0)(0)))
                 ' The list is read again: the saved row keeps its number.
                 Assert.Equal({"42"}, Colonna(T, "numero"))
+                ' On the saved row, a file loaded and deleted before a save leaves the row without a file.
+                T.VistaGriglia.FocusedRowHandle = 0
+                T.VistaGriglia.FocusedColumn = T.VistaGriglia.Columns("file_allegato")
+                For Each Verbo In {"CARICAFILE", "CANCELLAFILE"}
+                    DB.PremoBottonePOPDaGriglia(Nothing, New DevExpress.XtraBars.ItemClickEventArgs(New DevExpress.XtraBars.BarButtonItem With {.Tag = New Object() {Verbo, T.VistaGriglia}}, Nothing))
+                Next
+                Bottone(T, "SALVA").PerformClick()
+                Assert.Equal("", NT.Sistema.Tabella("SELECT allegato FROM attivita").Rows(0)(0).ToString)
+                Assert.Equal(0, NT.Sistema.Tabella("SELECT gguidrif FROM lo_file").Rows.Count)
                 ' A row deleted from the list goes to the bin when saved.
                 T.VistaGriglia.FocusedRowHandle = 0
                 T.BottoneElimina.PerformClick()
                 Bottone(T, "SALVA").PerformClick()
                 Assert.Empty(Colonna(T, "numero"))
                 Assert.Equal(1, CInt(NT.Sistema.Tabella("SELECT eli FROM attivita").Rows(0)(0)))
-            End Sub))
+            End Sub)
+        P.Add(FinestraFile, Sub(f) ScegliFile(f, Allegato))
+        Esegui(P)
     End Sub
 
 End Class
