@@ -343,7 +343,7 @@ Partial Friend Class CDati
                 ' True.
                 If Not pannello.Load(Ce) Then
                     errore.CodiceErrore = "P-EX-SAVE"
-                    errore.CodiceErrore = errore.MessaggioErrore
+                    errore.MessaggioErrore = Ce.Message
                 End If
             Next
             stepp = "11"
