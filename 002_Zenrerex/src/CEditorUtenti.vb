@@ -560,8 +560,8 @@ Friend Class CEditorUtenti
                             Dim jsone As Dictionary(Of String, Object)
 
                             jsone = New Dictionary(Of String, Object)
-                            jsone.Add("is_user", Riga("opzioni_admin"))
-                            jsone.Add("is_admin", Riga("opzioni_base"))
+                            jsone.Add("is_user", Riga("opzioni_base"))
+                            jsone.Add("is_admin", Riga("opzioni_admin"))
 
                             Dim jsonstring As String = JsonConvert.SerializeObject(jsone)
 

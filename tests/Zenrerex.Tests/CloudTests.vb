@@ -125,6 +125,12 @@ Public Class CloudTests
                     Risposte.Clear()
                     Risposte("NOME") = "ospite@example.test"
                     fm.PaginaOpzioni.CEditorUtenti1.PremoBottonePOP(Nothing, PacchettiTests.Voce("UTENTECLOUD"))
+                    ' The guest given the admin options: so_users tells the cloud it is an admin.
+                    Dim U = fm.PaginaOpzioni.CEditorUtenti1.CTabella1.VistaGriglia
+                    U.SetRowCellValue(Enumerable.Range(0, U.RowCount).First(Function(h) U.GetDataRow(h)("username").ToString = "ospite@example.test"), "opzioni_admin", 1)
+                    Assert.True(fm.PaginaOpzioni.CEditorUtenti1.Salva(Errore), Errore.MessaggioErrore)
+                    Dim Ruoli = JObject.Parse(NT.Sistema.Tabella("SELECT [param] FROM so_users WHERE [username]='ospite@example.test'").Rows(0)(0).ToString)
+                    Assert.Equal({1, 0}, {CInt(Ruoli("is_admin")), CInt(Ruoli("is_user"))})
                     Using W As New Net.WebClient
                         W.UploadString(Indirizzo & "/_master/?action=admin_cloud", New JObject From {{"db", Base}, {"users", 2}}.ToString)
                     End Using
