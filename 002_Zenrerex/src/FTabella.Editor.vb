@@ -238,6 +238,7 @@ Partial Friend Class FTabella
             ' Replaced only when the dialog confirms the templates.
             TemplatePromemoria.Clear()
             For Each Rm As DataRow In selettoreripartitori.CTabella1.TabellaDati.Rows
+                If Rm.RowState = DataRowState.Deleted Then Continue For
                 Dim campo As New JObject
                 campo.Add("DES", CType(Rm("descrizione"), String))
                 campo.Add("CDATA", CType(Rm("campodata"), String))
