@@ -122,6 +122,7 @@ Partial Friend Class CPocketSell
         Try
 
             Tabella.VistaGriglia.BeginDataUpdate()
+            Try
 
             Dim RigheNuove As New List(Of DataRow)
 
@@ -165,7 +166,9 @@ Partial Friend Class CPocketSell
 
             If Not (Tabella.ForzaRicalcoloEspressioni(errore)) Then Return False
 
-            Tabella.VistaGriglia.EndDataUpdate()
+            Finally
+                Tabella.VistaGriglia.EndDataUpdate()
+            End Try
 
         Catch ex As Exception
             errore.CodiceErrore = "E366"
