@@ -50,16 +50,16 @@ Partial Friend Class CDati
                                             Case 2 'Diverso
                                                 If DB.ConvertiValoreRigaInStringa(Sistema, Tabella.Columns(Item.Item("TAQTA").ToString), r.Item(Item.Item("TAQTA").ToString), False) <> Item.Item("VAL1").ToString Then
                                                 Else : RowsDel.Add(r) : Continue For : End If
-                                            Case 3 'Maggiore
+                                            Case 3 'Minore
                                                 If (r.Item(Item.Item("TAQTA").ToString)) < CDbl(NT.CONVI(Item.Item("VAL1").ToString)) Then
                                                 Else : RowsDel.Add(r) : Continue For : End If
-                                            Case 4 'Maggiore o uguale
+                                            Case 4 'Minore o uguale
                                                 If (r.Item(Item.Item("TAQTA").ToString)) <= CDbl(NT.CONVI(Item.Item("VAL1").ToString)) Then
                                                 Else : RowsDel.Add(r) : Continue For : End If
-                                            Case 5 'Minore
+                                            Case 5 'Maggiore
                                                 If (r.Item(Item.Item("TAQTA").ToString)) > CDbl(NT.CONVI(Item.Item("VAL1").ToString)) Then
                                                 Else : RowsDel.Add(r) : Continue For : End If
-                                            Case 6 'Minore o uguale
+                                            Case 6 'Maggiore o uguale
                                                 If (r.Item(Item.Item("TAQTA").ToString)) >= CDbl(NT.CONVI(Item.Item("VAL1").ToString)) Then
                                                 Else : RowsDel.Add(r) : Continue For : End If
                                             Case 7 'Compreso tra valori V1-V2
@@ -105,9 +105,8 @@ Partial Friend Class CDati
 
                     'Controllo Tabelle
                     Dim dispTabellaNeg As New List(Of DataRow)
-                    ' These two lists are shared by every entry this state adds, and each entry
-                    ' holds a reference to them. Each entry therefore also shows rows found by the
-                    ' other checks of the same state, including ones added later.
+                    ' Each entry this state adds holds these two lists; they are made new after
+                    ' each entry, so that it shows only the rows its own check found.
                     Dim dispTabellaPos As New List(Of DataRow)
                     For Each Item As JObject In o(1)
                         If Item("CKTAQTA").ToObject(Of Integer)() = 1 Then
@@ -131,6 +130,7 @@ Partial Friend Class CDati
                             ' Entry layout is {negative message, positive message, negative rows,
                             ' positive rows}.
                             DisponibilitaTotale.Add({Item.Item("MSAMIN").ToString, Item.Item("MSAMAX").ToString, dispTabellaNeg, dispTabellaPos})
+                            dispTabellaNeg = New List(Of DataRow) : dispTabellaPos = New List(Of DataRow)
                         End If
                         If Item("CKTDQTA").ToObject(Of Integer)() = 1 Then
                             For Each MovDett As DatMovDistinta In o(3)
@@ -139,6 +139,7 @@ Partial Friend Class CDati
                                 If Not ControllaDisponibilitaDistinta(Sistema, Dettaglio, MovDett, dispTabellaNeg, dispTabellaPos, errore) Then Return False
                             Next
                             DisponibilitaTotale.Add({Item.Item("MSDMIN").ToString, Item.Item("MSDMAX").ToString, dispTabellaNeg, dispTabellaPos})
+                            dispTabellaNeg = New List(Of DataRow) : dispTabellaPos = New List(Of DataRow)
                         End If
                     Next
                 End If
