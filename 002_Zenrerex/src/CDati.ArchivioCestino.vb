@@ -240,7 +240,7 @@ Partial Friend Class CDati
                 Dim errore2 As New CZenrerex.CError
                 If p.Delete(errore2) = False Then
                     errore.CodiceErrore = "P-EX-SAVE"
-                    errore.CodiceErrore = errore.MessaggioErrore
+                    errore.MessaggioErrore = errore2.Message
                     Return False
                 End If
             Next
