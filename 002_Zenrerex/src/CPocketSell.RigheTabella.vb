@@ -64,7 +64,7 @@ Partial Friend Class CPocketSell
                 For Each campo As Generic.Dictionary(Of String, Object) In elenco
                     If Tabella.ElencoCampi.ContainsKey(campo("NC")) Then
                         Riga(campo("NC")) = campo("VA")
-                        If campo("TC") = CDati.TipoCampo.SottoTabella And Riga.Table.Columns.Contains("gguid_" & campo("NC")) Then
+                        If (campo("TC") = CDati.TipoCampo.SottoTabella Or campo("TC") = CDati.TipoCampo.Albero) And Riga.Table.Columns.Contains("gguid_" & campo("NC")) Then
                             Riga("gguid_" & campo("NC")) = campo("SO")(0)
                         End If
                         If campo("TC") = CDati.TipoCampo.StatoDocumento And Riga.Table.Columns.Contains("dat_" & campo("NC")) Then

@@ -74,6 +74,12 @@ Public Class SchedaTests
         Dim Passi = AvvioTests.PrimaInstallazione(
             Sub(fm)
                 CreaClienti()
+                ' A tree field in note, of the tree Reparti.
+                Dim Radice As String = Guid.NewGuid.ToString
+                Dim Reparto As New CDati.CCampo(CDati.TipoCampo.Albero, "note", "reparto", "Reparto") With {.Editabile = DB.PermessoTotale, .Visualizzabile = DB.PermessoTotale, .VisualizzaColonna = True}
+                Reparto.Parametri("TREE") = Radice
+                Assert.True(COpzioni.InserisciRiga("so_trees", New Dictionary(Of String, Object) From {{"gguid", Radice}, {"nodename", "Reparti"}, {"root", 1}}, Errore, "T5") AndAlso
+                            DB.SalvaCampo(Reparto, NT.Sistema, Errore) AndAlso DB.CaricaTabelleBase(NT.Sistema, Errore), Errore.MessaggioErrore)
                 Dim D = Apri("")
                 ' A required field left empty: the save is refused with the code's own message.
                 D.BottoneSalva.PerformClick()
@@ -87,6 +93,7 @@ Public Class SchedaTests
                 Dim Note As CTabella = D.TabelleAggiuntive("note")
                 Note.BottoneAggiungi.PerformClick()
                 Note.VistaGriglia.SetRowCellValue(Note.VistaGriglia.FocusedRowHandle, "testo", "prima riga")
+                Note.VistaGriglia.GetDataRow(Note.VistaGriglia.FocusedRowHandle)("gguid_reparto") = Radice
                 Dim Immagine As CImmagine = D.ElencoCampi("foto").Controllo
                 CType(Controlli(Immagine.TextEdit1).OfType(Of Button).First(Function(B) B.Tag Is Immagine.TextEdit1.Properties.ContextButtons(0)), Button).PerformClick()
                 Assert.True(D.MODATT)
@@ -112,6 +119,15 @@ Public Class SchedaTests
                 Dim Copia = NT.DuplicaDettaglio(D, "clienti", "", Errore)
                 Assert.True(Copia IsNot Nothing, Errore.MessaggioErrore)
                 Assert.Equal({"prima riga"}, Copia.TabelleAggiuntive("note").TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) R("testo")))
+
+                ' The note row copied and pasted from its right-click menu: the new row keeps its tree node.
+                Note = D.TabelleAggiuntive("note")
+                For Each Verbo In {"COPIARIGHETABELLA", "INCOLLARIGHETABELLA"}
+                    NT.ClickDestroRigaDettaglioTabella(Note, Note.TabellaDati.Rows(0), Nothing)
+                    Dim V = fm.BM.Items.Cast(Of DevExpress.XtraBars.BarItem).Last(Function(I) TypeOf I.Tag Is Object() AndAlso Verbo.Equals(CType(I.Tag, Object())(1)))
+                    NT.PremoBottonePOPDettaglio(V, New DevExpress.XtraBars.ItemClickEventArgs(V, Nothing))
+                Next
+                Assert.Equal({Radice, Radice}, Note.TabellaDati.Rows.Cast(Of DataRow).Select(Function(R) R("gguid_reparto").ToString))
 
                 ' Changed, and its window closed: it asks whether to save (yes).
                 Scrivi(D, "nome", "Luigi")
