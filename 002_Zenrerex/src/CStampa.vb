@@ -185,7 +185,7 @@ Friend Class CStampa
             Else
                 ccc = Dettaglio.ElencoCampi("gguid").ValoreCampo
             End If
-            If Not EseguiSQL("INSERT INTO " & Dettaglio.NomeTabella & "(gguid,utc,tidc,tid) VALUES ('" & ccc & "','" & Sistema.NomeUtente & "'," & MMain.NT.NTID & "," & MMain.NT.NTID & ")", errore) Then Return Nothing
+            If Not EseguiSQL("INSERT INTO " & Dettaglio.NomeTabella & "(gguid,utc,tidc,tid) VALUES ('" & ccc & "','" & MMain.NT.CONVAP(Sistema.NomeUtente) & "'," & MMain.NT.NTID & "," & MMain.NT.NTID & ")", errore) Then Return Nothing
             Dim SQL As String = "UPDATE " & Dettaglio.NomeTabella & " SET "
             Dim CampoDaSalvare As Boolean = False
             Dim Eseguicomando As Boolean = False
@@ -419,12 +419,12 @@ Friend Class CStampa
                                     SQL &= MMain.NT.NTID & ","
                                     SQL &= Dettaglio.ElencoCampi("eli").ValoreCampo & ","
                                     SQL &= Dettaglio.ElencoCampi("arc").ValoreCampo & ","
-                                    SQL &= "'" & Sistema.NomeUtente & "',"
+                                    SQL &= "'" & MMain.NT.CONVAP(Sistema.NomeUtente) & "',"
                                     SQL &= "'" & Sistema.IDUtente & "',"
                                     SQL &= "'',"
                                     SQL &= "'" & Dettaglio.ElencoCampi("gguid").ValoreCampo & "',"
                                     SQL &= IndiceRiga.ToString & ","
-                                    SQL &= "'" & Sistema.NomeUtente & "',"
+                                    SQL &= "'" & MMain.NT.CONVAP(Sistema.NomeUtente) & "',"
                                     SQL &= MMain.NT.NTID & ","
                                     SQL &= "'" & Dettaglio.NomeTabella & "',"
                                     SQL &= "'',"
@@ -1600,6 +1600,7 @@ Friend Class CStampa
                                     'creo il memory stream e salvo il file
                                     Dim ms As New System.IO.MemoryStream(b, 0, b.Length)
                                     ms.Write(b, 0, b.Length)
+                                    ms.Position = 0
 
                                     Dim img1 As Drawing.Image = Drawing.Image.FromStream(ms, True)
                                     Dim HS As Integer = CInt(oImage.Size.Height / 15 / 100 * oImage.VerticalScaling)
@@ -1829,7 +1830,7 @@ Friend Class CStampa
                 Else
                     GGUID = rigaTabella.Item("gguid")
                 End If
-                If Not EseguiSQL("INSERT INTO " & NomeTabella & "(gguid,gguidp,tap,tid,ut,ind,dsp,dsc,dsq1,dsq2,utc,tidc) VALUES ('" & GGUID & "','" & GGUIDP & "','" & TAP & "'," & MMain.NT.NTID & ",'" & MMain.NT.Sistema.NomeUtente & "'," & IndiceRiga.ToString & ",'','',0,0,'" & MMain.NT.CONVAP(Sistema.NomeUtente) & "'," & MMain.NT.NTID & ")", errore) Then Return False
+                If Not EseguiSQL("INSERT INTO " & NomeTabella & "(gguid,gguidp,tap,tid,ut,ind,dsp,dsc,dsq1,dsq2,utc,tidc) VALUES ('" & GGUID & "','" & GGUIDP & "','" & TAP & "'," & MMain.NT.NTID & ",'" & MMain.NT.CONVAP(MMain.NT.Sistema.NomeUtente) & "'," & IndiceRiga.ToString & ",'','',0,0,'" & MMain.NT.CONVAP(Sistema.NomeUtente) & "'," & MMain.NT.NTID & ")", errore) Then Return False
                 SQL = "UPDATE " & NomeTabella & " SET "
                 EseguiComando = False
                 Dim nci As Integer = 0

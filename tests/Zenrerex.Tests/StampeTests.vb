@@ -121,7 +121,8 @@ Public Class StampeTests
                 ' Continuous: the Detail block is printed once for each row, with no blank copies after them.
                 Pagina.Controls.OfType(Of FlowLayoutPanel).Single.Controls.OfType(Of CheckBox).Single(Function(x) x.Text = NT.TR("CONTINUOUS")).Checked = True
                 Assert.True(fm.SalvaPagineSpeciali(Errore), Errore.MessaggioErrore)
-                ' The card's STAMPA: the preview shows the record and its rows.
+                ' The card's STAMPA, by a cloud guest whose mail (its user name) has an apostrophe: the preview shows the record and its rows.
+                NT.Sistema.NomeUtente = "o'brien@example.test"
                 Azione(fm, "STAMPA")
                 Dim A = Application.OpenForms.OfType(Of FAnteprimaStampa).Single
                 Anteprima = A.Testo.Text
