@@ -90,7 +90,7 @@ Partial Friend Class CDati
                                 ' evaluated.
                                 If CInt(Item.Item("TSAV")) = 0 Then
                                     errore.CodiceErrore = "E000"
-                                    errore.MessaggioErrore = Item.Item("MESS").ToString
+                                    errore.MessaggioErrore = Item.Item("MES").ToString
                                     Return False
                                 Else
                                     If NT.CBOX(CStr(Item.Item("MES")), FMessaggio.TipoPulsanti.SINO, FMessaggio.TipoIcona.Domanda) = FMessaggio.TipoMessaggio.No Then
