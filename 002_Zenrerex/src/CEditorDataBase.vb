@@ -901,7 +901,7 @@ Friend Class CEditorDataBase
                         Elenco2.Add(ss)
                     Next
                     If Elenco2.Count > 0 Then
-                        If Not Sincro.InviaContatori(NT.AccountMCP(NT.AccountAttuale), NT.Sistema, Elenco2, Errore) Then
+                        If Not Sincro.InviaContatori(NT.AccountMCP(NomeAccountAttuale), SDB, Elenco2, Errore) Then
                             FM.VisualizzaErrore(Errore.MessaggioErrore)
                             Exit Sub
                         End If
@@ -911,6 +911,8 @@ Friend Class CEditorDataBase
                 FM.TileNavPane1.Appearance.BackColor = Color.DarkOrange
                 If Not Sincro.InstallaPacchetto(NT.AccountMCP(NomeAccountAttuale), SDB, True, pstruttura, False, True, False, False, Errore, FM.NavButton2, FM.TileNavPane1, False) Then
                     FM.VisualizzaErrore(Errore.MessaggioErrore)
+                    If Chiudere Then SDB.CN.Close()
+                    Exit Sub
                 End If
                 If Not SDB.SalvaSettaggi(Errore) Then
                     FM.VisualizzaErrore(Errore.MessaggioErrore)
