@@ -63,8 +63,8 @@ Public Class TabellaTests
     <Fact>
     Public Sub EditableListChecksRequiredFieldsFillsCountersAndRecalculatesExpressions()
         Azzera()
-        Dim Allegato As String = IO.Path.Combine(IO.Path.GetTempPath(), "allegato.txt")
-        IO.File.WriteAllText(Allegato, "testo")
+        Dim Allegato As String = Path.Combine(Path.GetTempPath, "zenrerex_allegato.txt")
+        File.WriteAllText(Allegato, "testo")
         Dim P = AvvioTests.PrimaInstallazione(
             Sub(fm)
                 Dim Contatore As String = Guid.NewGuid.ToString
